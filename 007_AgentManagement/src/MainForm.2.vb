@@ -1,0 +1,4 @@
+Partial Public Class MainForm
+    Inherits Form
+
+End Class

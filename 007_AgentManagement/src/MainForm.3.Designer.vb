@@ -1,0 +1,54 @@
+Partial Class MainForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents mnuMain As System.Windows.Forms.MenuStrip
+    Friend WithEvents tsMain As System.Windows.Forms.ToolStrip
+    Friend WithEvents mnuFile As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuFileExit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tsMainSave As System.Windows.Forms.ToolStripButton
+    Friend WithEvents pnlSeparatorTop As System.Windows.Forms.Panel
+    Friend WithEvents HelpMenu As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuFileSave As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tsFileDummy As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuHelpAbout As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuOptions As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuOptionsReadOnlyDD As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuOptionsReadOnly As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuOptionsReadonlyPassword As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuHelpUpdates As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tmrServiceCheck As System.Windows.Forms.Timer
+    Friend WithEvents tmrLabelFade As System.Windows.Forms.Timer
+    Friend WithEvents tsMainMsg As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents tsMainForceScan As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tmrScanWatcher As System.Windows.Forms.Timer
+    Friend WithEvents mnuTools As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuToolsLocalAgent As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tcMain As System.Windows.Forms.TabControl
+    Friend WithEvents tpStatus As System.Windows.Forms.TabPage
+    Friend WithEvents pnlStatus As System.Windows.Forms.Panel
+    Friend WithEvents gbStatusServer As System.Windows.Forms.GroupBox
+    Friend WithEvents pbStatusQueue As System.Windows.Forms.PictureBox
+    Friend WithEvents lblStatusQueue As System.Windows.Forms.Label
+    Friend WithEvents lblStatusServerComm As System.Windows.Forms.Label
+    Friend WithEvents pbStatusServerComm As System.Windows.Forms.PictureBox
+    Friend WithEvents gbStatusSummary As System.Windows.Forms.GroupBox
+    Friend WithEvents tvStatusSummary As System.Windows.Forms.TreeView
+    Friend WithEvents gbStatusService As System.Windows.Forms.GroupBox
+    Friend WithEvents lblStatusScanProgress As System.Windows.Forms.Label
+    Friend WithEvents pbStatusDCARunning As System.Windows.Forms.PictureBox
+    Friend WithEvents pbStatusDCAInstalled As System.Windows.Forms.PictureBox
+    Friend WithEvents lblStatusDCARunning As System.Windows.Forms.Label
+    Friend WithEvents bDCAStatus As System.Windows.Forms.Button
+    Friend WithEvents lblStatusDCAInstalled As System.Windows.Forms.Label
+    Friend WithEvents lblDCAStatusDescr As System.Windows.Forms.Label
+    Friend WithEvents tpCommunication As System.Windows.Forms.TabPage
+    Friend WithEvents pnlCommunication As System.Windows.Forms.Panel
+    Friend WithEvents gbCommunicationSettings As System.Windows.Forms.GroupBox
+    Friend WithEvents lblCommunicationWSTimeout As System.Windows.Forms.Label
+    Friend WithEvents lblCommunicationWSSeconds As System.Windows.Forms.Label
+    Friend WithEvents nudCommunicationWSTimeout As System.Windows.Forms.NumericUpDown
+    Friend WithEvents gbCommunicationMethod As System.Windows.Forms.GroupBox
+    Friend WithEvents pbCommunicationStatus As System.Windows.Forms.PictureBox
+    Friend WithEvents bCommunicationTest As System.Windows.Forms.Button
+    Friend WithEvents tpScan As System.Windows.Forms.TabPage
+End Class

@@ -1,0 +1,55 @@
+Imports System
+
+Public Class ScheduleClock
+
+#Region "Properties"
+
+	Public LastCheckpoint As DateTime
+
+#End Region
+
+#Region "Methods"
+
+	Public Function NextOccurrence(ByVal patternText As String, ByVal startTime As DateTime) As DateTime
+
+		' Remove the UTC offset from the specified date/time
+		' Calculate the next date that has passed using the RecurrencePattern
+		' Add the UTC offset back to the specified date/time and return it
+		Dim pattern As ScheduleParser = ScheduleParser.Parse(patternText, TimeZone.CurrentTimeZone.GetUtcOffset(Now), True)
+		' GetNextOccurrence is compared against DateTime.UtcNow, so the start is moved to UTC
+		' first; with an offset of -5 hours, 09:00 local becomes 14:00.
+		startTime = startTime.Add(TimeZone.CurrentTimeZone.GetUtcOffset(Now).Negate())
+
+		' If the pattern is none of the four types below, this keeps its default value before the
+		' offset is added back.
+		Dim nextRun As DateTime
+
+		' Each branch rebuilds the parsed schedule with the shifted start time as its anchor.
+		If TypeOf pattern Is DailySchedule Then
+			Dim daily As New DailySchedule(DirectCast(pattern, DailySchedule).DayInterval, startTime)
+			nextRun = daily.GetNextOccurrence(DateTime.UtcNow)
+		ElseIf TypeOf pattern Is WeeklySchedule Then
+			Dim targetDay As DayOfWeek = DirectCast(pattern, WeeklySchedule).DayOfWeek
+			Dim weekly As New WeeklySchedule(DirectCast(pattern, WeeklySchedule).WeekInterval, targetDay, startTime)
+			nextRun = weekly.GetNextOccurrence(DateTime.UtcNow)
+		ElseIf TypeOf pattern Is IntervalSchedule Then
+			Dim intervalValue As Integer = DirectCast(pattern, IntervalSchedule).IntervalValue
+			Dim intervalUnit As Integer = DirectCast(pattern, IntervalSchedule).IntervalUnit
+			Dim interval As New IntervalSchedule(intervalValue, intervalUnit, startTime)
+			nextRun = interval.GetNextOccurrence(DateTime.UtcNow)
+		ElseIf TypeOf pattern Is NthWeekdaySchedule Then
+			Dim offset As NthWeekdaySchedule.OffsetValue = DirectCast(pattern, NthWeekdaySchedule).Offset
+			Dim monthInterval As Integer = DirectCast(pattern, NthWeekdaySchedule).MonthInterval
+			Dim targetDay As DayOfWeek = DirectCast(pattern, NthWeekdaySchedule).DayOfWeek
+			Dim nthWeekday As New NthWeekdaySchedule(offset, targetDay, monthInterval, startTime)
+			nextRun = nthWeekday.GetNextOccurrence(DateTime.UtcNow)
+		End If
+
+		' Re-adjust the value for the UTC offset
+		Return nextRun.Add(TimeZone.CurrentTimeZone.GetUtcOffset(Now))
+
+	End Function
+
+#End Region
+
+End Class

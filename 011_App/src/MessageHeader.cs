@@ -1,0 +1,56 @@
+using System;
+using System.IO;
+
+namespace App
+{
+    /// <summary>
+    /// Fields are filled only by ReadHeader; until it is called they keep their default values.
+    /// </summary>
+    public class MessageHeader
+    {
+        private string identifier;
+        private MessageType kind;
+        private StatusCode mode;
+        private int length;
+        private short sequence;
+        public MessageHeader() {}
+
+        public string Identifier { get { return identifier; } }
+
+        public MessageType Kind { get { return kind; } }
+
+        public StatusCode Mode { get { return mode; } }
+
+        public Int32 Length { get { return length; } }
+
+        public Int16 Sequence { get { return sequence; } }
+
+        /// <summary>
+        /// Layout: a name, then big-endian type (2 bytes), mode (2), length (4) and sequence (2),
+        /// read in that order.
+        /// </summary>
+        public void ReadHeader(ref MemoryStream stream)
+        {
+            byte[] ArrayOfType = new byte[2];
+            byte[] ArunOfInt16 = new byte[2];
+            byte[] ArayOfInt32 = new byte[4];
+            byte[] ArayOfInt163 = new byte[2];
+
+            this.identifier = DnsRecord.ReadName(ref stream);
+
+            // The four reads must keep this order because each one moves the stream forward; short
+            // reads are not checked.
+            Int32 d = stream.Read(ArrayOfType, 0, 2);
+            Int32 e = stream.Read(ArunOfInt16, 0, 2);
+            Int32 f = stream.Read(ArayOfInt32, 0, 4);
+            Int32 g = stream.Read(ArayOfInt163, 0, 2);
+
+            // Each value is read as signed; type and mode are cast to their enums without checking
+            // that the value is defined.
+            this.kind = (MessageType)System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt16(ArrayOfType, 0));
+            this.mode = (StatusCode)System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt16(ArunOfInt16, 0));
+            this.length = System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt32(ArayOfInt32, 0));
+            this.sequence = System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt16(ArayOfInt163, 0));
+        }
+    } 
+}
