@@ -7,7 +7,7 @@ namespace NetworkAddressing
         public static string GetFingerprint()
         {
             // The fingerprint is the hash of a fixed seed string read from the assembly resources.
-            return CryptoHelpers.Hashing.ComputeHash(GetFingerprintSeed());
+            return new Utilities.Md5Hasher().ComputeHash(GetFingerprintSeed());
         }
 
         public static bool MatchesFingerprint(string fingerprint)

@@ -126,7 +126,7 @@ namespace Activation
 				// Text that does not parse, and a port of zero or less, leaves the masked box
 				// empty rather than showing 0. For example, "8080" shows 8080, while "" or "0"
 				// shows nothing.
-				uiProxyPort.Text = port > 0 ? port.ToString() : null;
+				uiProxyPort.Text = port > 0 ? port.ToString() : string.Empty;
 			}
 		}	
 

@@ -123,7 +123,7 @@ namespace App.Validation
 				}
 				// Kind 19 with no total gets an assumed total of 100 for type codes 3 and 21, so
 				// their capacity reads as a percentage.
-				if (entry.Total == 0 && entry.Kind == 19)
+				if (entry.Total == 0 && (int)entry.Kind == 19)
 				{
 					if (entry.TypeCode == 3 || entry.TypeCode == 21)
 					{

@@ -8,7 +8,7 @@ Namespace Utilities
 		End Sub
 		Public Sub New(state As ResultState.[Enum], optionValue As Integer?)
 			Me._state = state
-			Me._value = optionValue
+			Me.objValue = optionValue
 		End Sub
 		''' <summary>
 		''' Shadows the base Value. A stored Nothing comes back as an Integer? with no value instead
@@ -16,13 +16,13 @@ Namespace Utilities
 		''' </summary>
 		Public Shadows ReadOnly Property Value As Integer?
 			Get
-				Dim stored As Object = Me._value
+				Dim stored As Object = Me.objValue
 				Return If(stored Is Nothing, Nothing, CType(stored, Integer?))
 			End Get
 		End Property
 
 		Public Overrides Function ToString() As String
-			Return CStr(Me._value)
+			Return CStr(Me.objValue)
 		End Function
 	End Class
 
@@ -35,11 +35,11 @@ Namespace Utilities
 		End Sub
 		Public Sub New(state As ResultState.[Enum], records As List(Of Dictionary(Of String, String)))
 			Me._state = state
-			Me._value = records
+			Me.objValue = records
 		End Sub
 		Public Shadows ReadOnly Property Value As List(Of Dictionary(Of String, String))
 			Get
-				Return CType(Me._value, List(Of Dictionary(Of String, String)))
+				Return CType(Me.objValue, List(Of Dictionary(Of String, String)))
 			End Get
 		End Property
 

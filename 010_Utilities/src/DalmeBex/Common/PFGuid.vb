@@ -25,6 +25,9 @@ Partial Public Class PFGuid
     Public Sub New(ByVal guid As Guid)
         _Value = guid
     End Sub
+    Public Sub New(ByVal s As String)
+        _Value = New Guid(s)
+    End Sub
     Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As Runtime.Serialization.StreamingContext)
         If info Is Nothing Then Throw New ArgumentNullException(Global.Utilities.EmbeddedResources.ReadLengthPrefixedString(12671))
         ' The key must match the one GetObjectData writes, since the value travels as its string
