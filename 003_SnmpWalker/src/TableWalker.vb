@@ -12,7 +12,7 @@ Public Class TableWalker
     ''' <param name="stryOid">Optional array of OIDs you want to populate</param>
     ''' <param name="iTimeout">Agent Timeout</param>
     ''' <param name="iConnAttempt">Connection retry attempts</param>
-    Public Sub New(ByVal ip_Address As IPAddress, _
+    Public Sub New(ByVal ip_Address As System.Net.IPAddress, _
                    ByVal bIsOverV1 As Boolean, ByVal sIdent As String, _
                    ByVal bPublicV2bulkSupport As Boolean, ByVal sReadComPublicV2 As String, _
                    ByVal bPublicV1trapSupport As Boolean, ByVal sReadComPublicV1 As String, _

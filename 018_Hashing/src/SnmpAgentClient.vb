@@ -21,7 +21,8 @@ Partial Public Class SnmpAgentClient
     Private privSecret As String = ""
 
     Private Shared ReadOnly snmpLog As New Logger(My.Resources.loggerSourceName, My.Resources.loggerEndDoWork)
-    Private Const SnmpPort As Integer = 161
+    ''' <summary>The agents' UDP port; a test points it at a stand-in agent.</summary>
+    Public Shared SnmpPort As Integer = 161
 
 
     Private target As UdpTarget
