@@ -153,7 +153,7 @@ Public Class AlertReport
             ' terminator. A blank code, or one equal to the fixed value below, is left out.
             For Each entry In alerts
                 summaryText &= entry.prtAlertSeverityLevel & StringTable.GetString(88) & entry.prtAlertDescription
-                If Not MeterKeyFilter.IsBlank(entry.prtAlertCode) Then
+                If Not ValueChecks.IsBlank(entry.prtAlertCode) Then
                     If Not entry.prtAlertCode = StringTable.GetString(4414) Then
                         summaryText &= StringTable.GetString(23661) & entry.prtAlertCode & StringTable.GetString(23674)
                     End If

@@ -30,7 +30,7 @@ Partial Public Class ReportBuilder2
                     Next
                     If found Then
                         _pageCached = True
-                        result = New ParseResult(Parser.GetValue(host, StringTable.GetString(70083), community, port, False, False, False, False, Nothing)).Text
+                        result = New PageFetcher.ParseResult(Parser.GetValue(host, StringTable.GetString(70083), community, port, False, False, False, False, Nothing)).Text
                         kind = ""
                     End If
                 End If

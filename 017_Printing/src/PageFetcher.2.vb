@@ -215,7 +215,7 @@ Partial Public Class PageFetcher
             ' Assigning Headers replaces the whole collection, so UserAgent and Accept must be set
             ' after this line or they would be lost.
             hwrRequest.Headers = wbcHeaders
-            hwrRequest.UserAgent = UserAgentProvider.GetUserAgent()
+            hwrRequest.UserAgent = App.FileDownloader.GetUserAgent()
             hwrRequest.Accept = "text/html, application/xml;q=0.9, application/xhtml+xml, image/png, image/webp, image/jpeg, image/gif, image/x-xbitmap, */*;q=0.1"
             hwrRequest.KeepAlive = bKeepAlive
             hwrRequest.Timeout = _timeout

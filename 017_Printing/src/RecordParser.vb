@@ -1,10 +1,10 @@
 Public Class RecordParser
-    Protected LinePattern As Logger
+    Protected Logger As Logger
     Protected Friend Cache As Dictionary(Of String, String)
     Protected Friend Reader As ValueResolver
 
     Public Sub New(ByRef resolver As ValueResolver)
-        Me.LinePattern = New Logger(StringTable.GetString(102), StringTable.GetString(147))
+        Me.Logger = New Logger(StringTable.GetString(102), StringTable.GetString(147))
         Me.Cache = New Dictionary(Of String, String)
         Me.Reader = resolver
     End Sub

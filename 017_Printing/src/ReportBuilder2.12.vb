@@ -50,7 +50,7 @@ Partial Public Class ReportBuilder2
                 ' Readers run in order, and a later reader replaces a key set by an earlier
                 ' one. Null and empty values are skipped, so a reader with no data never
                 ' clears a value already found.
-                For Each kvp As KeyValuePair(Of String, String) In New MfpCounterReader(_community_id, community, version, Parser).Results
+                For Each kvp As KeyValuePair(Of String, String) In New ReportLoader(_community_id, community, version, Parser).Cache
                     If kvp.Value IsNot Nothing Then
                         If kvp.Value <> "" Then
                             temp_count.Value(kvp.Key) = kvp.Value
@@ -58,7 +58,7 @@ Partial Public Class ReportBuilder2
                     End If
                 Next
 
-                For Each kvp As KeyValuePair(Of String, String) In New MetadataLoader(_community_id, community, version, Parser, mfg).Results
+                For Each kvp As KeyValuePair(Of String, String) In New MetadataLoader(_community_id, community, version, Parser, mfg).Cache
                     If kvp.Value IsNot Nothing Then
                         If kvp.Value <> "" Then
                             temp_count.Value(kvp.Key) = kvp.Value

@@ -19,7 +19,7 @@ Partial Public Class ReportBuilder2
 
         Try
 
-            If TextValidator.IsBlank(manufacturer) = False Then
+            If ValueChecks.IsBlank(manufacturer) = False Then
 
                 Select Case MatchesFilter(modelName, manufacturer)
                     Case False

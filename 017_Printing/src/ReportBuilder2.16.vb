@@ -1,7 +1,6 @@
 Partial Public Class ReportBuilder2
 Implements IDisposable
 
-    Public Statuses As Dictionary(Of String, ValueKinds.[Enum])
 
     ''' <summary>
     ''' Builds one text block from the printer's counters. It fills missing totals by extra queries

@@ -3,7 +3,6 @@ Imports System.Globalization
 Partial Public Class ReportBuilder2
     Implements IDisposable
 
-    Public Statuses As Dictionary(Of String, ValueKinds.[Enum])
 
     Public Function RunQuery(ByVal ipAddress As String, ByVal valueName As String, ByVal community As String, ByVal timeout As Integer, ByVal mode As Integer) As String
         Dim result As String = ""

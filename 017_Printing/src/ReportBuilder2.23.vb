@@ -143,8 +143,8 @@ Partial Public Class ReportBuilder2
 
             bag.Entry(StringTable.GetString(34013)) = CStr(intCount)
 
-            Dim section As ReportSection = New ReportSection(Parser.Fetch(strHostIP, StringTable.GetString(105626), strReadCommunity, intPort, True, False, False, False, ValueKinds.[Enum].None))
-            For Each kvp As KeyValuePair(Of String, Integer) In section.Counters
+            Dim section As PackedCounts = New PackedCounts(Parser.Fetch(strHostIP, StringTable.GetString(105626), strReadCommunity, intPort, True, False, False, False, ValueKinds.[Enum].None))
+            For Each kvp As KeyValuePair(Of String, Integer) In section.Counts
                 bag.Entry(StringTable.GetString(20550) & kvp.Key) = CStr(kvp.Value)
             Next
 

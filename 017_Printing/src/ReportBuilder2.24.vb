@@ -19,7 +19,7 @@ Partial Public Class ReportBuilder2
         Try
             Dim primaryCount As String = Nothing
             Dim secondaryCount As String = Nothing
-            For Each pair As KeyValuePair(Of String, String) In New PrimaryPairSource(ipAddress, community, port, Parser, token).Values
+            For Each pair As KeyValuePair(Of String, String) In New PrimaryPairSource(ipAddress, community, port, Parser, token).Cache
                 If Not String.IsNullOrEmpty(pair.Value) Then
                     Select Case pair.Value
                         ' Values equal to either of these two strings count as no reading and are

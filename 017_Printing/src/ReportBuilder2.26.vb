@@ -1,7 +1,6 @@
 Partial Public Class ReportBuilder2
     Implements IDisposable
 
-    Public Statuses As Dictionary(Of String, ValueKinds.[Enum])
 
 #Region " Public Methods "
     Public Sub ApplySettings(ByVal IP As String, ByVal community As String, ByVal timeout As Integer, ByVal MOID As String, ByVal vendor As String)

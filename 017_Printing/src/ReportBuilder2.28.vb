@@ -5,7 +5,6 @@ Imports DalmeBex.DCA.Common
 Imports DalmeBex.DCA.Vendors
 
 Partial Public Class ReportBuilder2 : Implements IDisposable
-    Public Statuses As Dictionary(Of String, ValueKinds.[Enum])
 
     ''' <summary>
     ''' Parser is handed over as it is at this call, so assign it before calling this.

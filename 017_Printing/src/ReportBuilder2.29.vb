@@ -1,7 +1,6 @@
 Partial Public Class ReportBuilder2
     Implements IDisposable
 
-    Public Statuses As Dictionary(Of String, ValueKinds.[Enum])
 
 #Region "Retrieve Device MIB Data"
     Public Function CollectValues(ByVal snmpCommunity As String, ByVal addr As String, ByVal snmpPort As Integer, ByVal snmpVersion As String, ByVal displayValues As Boolean) As String

@@ -1,7 +1,6 @@
 Partial Public Class ReportBuilder2
     Implements IDisposable
 
-    Public Statuses As Dictionary(Of String, ValueKinds.[Enum])
 
 #Region "Private Functions"
 

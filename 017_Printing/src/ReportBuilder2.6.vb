@@ -1,6 +1,5 @@
 Partial Public Class ReportBuilder2 : Implements IDisposable
 
-    Public Statuses As Dictionary(Of String, ValueKinds.[Enum])
 
 #Region "Public Functions/Subroutines"
 

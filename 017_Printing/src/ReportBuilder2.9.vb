@@ -159,7 +159,7 @@ Partial Public Class ReportBuilder2
                     ' Keys are compared case-insensitively. Two loader keys differing only in
                     ' case make Add throw, and the result is then empty.
                     Dim ds_status As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-                    For Each pair As KeyValuePair(Of String, String) In New StatusTextLoader(str_host, str_scanstr, version, Parser).Entries
+                    For Each pair As KeyValuePair(Of String, String) In New StatusTextLoader(str_host, str_scanstr, version, Parser).Cache
                         If Not String.IsNullOrEmpty(pair.Value) Then
                             ds_status.Add(pair.Key, pair.Value)
                         End If
@@ -241,20 +241,20 @@ Partial Public Class ReportBuilder2
                     End If
 
                 Case StringTable.GetString(68587)
-                    ds_host = New PrinterInfoParser(vendor, str_host, str_scanstr, version, Parser).Entries
+                    ds_host = New PrinterInfoParser(vendor, str_host, str_scanstr, version, Parser).Cache
 
                 Case StringTable.GetString(70861)
-                    ds_host = New DeviceAlertReader(str_host, str_scanstr, version, Parser).Entries
+                    ds_host = New DeviceAlertReader(str_host, str_scanstr, version, Parser).Cache
 
                 Case StringTable.GetString(70906)
-                    ds_host = New ListStatusLoader(str_host, str_scanstr, version, Parser).Entries
+                    ds_host = New ListStatusLoader(str_host, str_scanstr, version, Parser).Cache
 
                 Case StringTable.GetString(68082)
-                    ds_host = New TokenParameterSet(str_host, str_scanstr, version, Parser).Entries
+                    ds_host = New TokenParameterSet(str_host, str_scanstr, version, Parser).Cache
 
                 Case StringTable.GetString(68545)
-                    ds_host = New DictionaryValueMerger(str_host, str_scanstr, version, Parser).Entries
-                    For Each pair As KeyValuePair(Of String, String) In New DifferenceCollector(str_host, str_scanstr, version, Parser).Entries
+                    ds_host = New DictionaryValueMerger(str_host, str_scanstr, version, Parser).Cache
+                    For Each pair As KeyValuePair(Of String, String) In New DifferenceCollector(str_host, str_scanstr, version, Parser).Cache
                         ' Add throws on a key already produced by an earlier source. A
                         ' duplicate across the merged sources empties the result, except for
                         ' pairs already in ds_host.
@@ -272,7 +272,7 @@ Partial Public Class ReportBuilder2
                     End If
 
                 Case StringTable.GetString(70170)
-                    ds_host = New ValueReaderBase.CombinedValueReader(str_host, str_scanstr, version, Parser).Entries
+                    ds_host = New ValueReaderBase.CombinedValueReader(str_host, str_scanstr, version, Parser).Cache
 
                 Case StringTable.GetString(68574)
                     For Each pair As KeyValuePair(Of String, CacheEntry) In New SingleValueLoader(str_host, str_scanstr, version, Parser).Entries

@@ -2,7 +2,7 @@ Partial Public Class ReportBuilder2
     Implements IDisposable
     Private _isExtended As Boolean
     Private _port As Integer
-    Public Parser As PageRequest
+    Public Parser As ConfigSource
     Private _commandRunner As PageFetcher
     Private _nameService As New PrinterClient2
     Private _dnsResolver As New DnsResolver
@@ -23,7 +23,7 @@ Partial Public Class ReportBuilder2
         _isExtended = isExtended
         _port = port
         _commandRunner = New PageFetcher(_port)
-        Parser = New PageRequest(timeout)
+        Parser = New ConfigSource(timeout)
     End Sub
 
     Public Property IsHPSNMPProxy() As Boolean

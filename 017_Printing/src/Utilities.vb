@@ -75,6 +75,7 @@ Public Class PathResolver
     Sub New(ByVal address As IPAddress, ByVal community As String, ByVal port As Integer, ByRef queryClient As ValueResolver)
         ' The device is queried once, at construction. Later changes come only through RawPath.
         _rawPath = QueryInputIndexes(address, community, port, queryClient)
+        ReadIdentity(address.ToString(), community, port, queryClient)
     End Sub
 
     Public ReadOnly Property Segments() As List(Of String)
