@@ -20,6 +20,9 @@ Public Class ErrorLog
     ''' <summary>The folder of the daily files; by default Logs beside the program.</summary>
     Public Shared Property Folder As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Logs")
 
+    ''' <summary>The errors a scan recorded in this log, one dictionary each.</summary>
+    Public ReadOnly Property ErrorList As New List(Of Dictionary(Of String, String))
+
     Public Shared ReadOnly Property FilePath As String
         Get
             Return Path.Combine(Folder, DateTime.Now.ToString("yyyyMMdd") & ".log")

@@ -68,6 +68,30 @@ Public Class Logger
         Write(LogLevel.Info, message)
     End Sub
 
+    Public Sub Log(ByVal format As String, ByVal args As Object())
+        Write(LogLevel.Info, format, args)
+    End Sub
+
+    Public Sub WriteFormat(ByVal format As String, ByVal args As Object())
+        Write(LogLevel.Info, format, args)
+    End Sub
+
+    Public Sub LogException(ByVal format As String, ByVal args As Object())
+        Write(LogLevel.Error, format, args)
+    End Sub
+
+    Public Sub LogStackTrace(ByVal stackTrace As String)
+        Write(LogLevel.Debug, stackTrace)
+    End Sub
+
+    Public Sub WriteTrace(ByVal message As String)
+        Write(LogLevel.Trace, message)
+    End Sub
+
+    Public Sub TraceHelper(ByVal message As String, ByVal ParamArray args As Object())
+        Write(LogLevel.Trace, message, args)
+    End Sub
+
     Public Sub Trace(ByVal message As String, ByVal ParamArray args As Object())
         Write(LogLevel.Trace, message, args)
     End Sub
