@@ -247,7 +247,8 @@ Public Class HostChecker
         result.Source = CheckSource.Socket
         result.Mode = ProbeMode.None
         ' Ports are tried one at a time, and each closed port waits for the socket's connect
-        ' timeout. OrElse tries 139 only when 445 fails.
+        ' timeout. OrElse tries 139 only when 445 fails. An open port marks the host reachable.
+        result.IsReachable = True
         If IsPortOpen(host, 135UI) Then
             'rpc service ( for wmi )
             result.Outcome = ProbeOutcome.Success

@@ -196,7 +196,7 @@ Partial Public Class AgentScanner
 
     Public Delegate Sub ReadyHandler()
     Public Delegate Sub PrinterDataHandler(ByVal printerData As List(Of Dictionary(Of String, String)))
-    Public Delegate Sub OsInfoHandler(ByVal IP As String, ByVal OSInfo As Probes.DeviceRecord)
+    Public Delegate Sub OsInfoHandler(ByVal IP As String, ByVal OSInfo As HostChecker.CheckResult)
     Public Delegate Sub AgentLogHandler(ByVal IP As String, ByVal logs As LocalTransmission.AgentLogInformation)
     Public Delegate Sub CompletedHandler()
     Public Delegate Sub HostNameHandler(ByVal IP As String, ByVal HostName As String)
@@ -205,10 +205,10 @@ Partial Public Class AgentScanner
     Public Delegate Sub LocateHandler(ByVal sendResponse As AgentInfo)
     Public Delegate Sub ErrorHandler()
     Public Delegate Sub CancelHandler()
-    Public Delegate Sub DisableHandler(ByVal IP As String, ByVal FrameworkInfo As Frameworks.FrameworkInfo)
+    Public Delegate Sub DisableHandler(ByVal IP As String, ByVal FrameworkInfo As NetFrameworkDetector.DetectionResult)
 
-    Private Delegate Function FrameworkInfoProvider(ByVal IP As String, ByVal user As String, ByVal pass As String, ByVal domain As String, ByVal timeout As Integer) As Frameworks.FrameworkInfo
-    Private Delegate Function LocalScanDelegate(ByVal IP As String, ByVal timeout As Integer, ByVal user As String, ByVal pass As String, ByVal domain As String) As Probes.DeviceRecord
+    Private Delegate Function FrameworkInfoProvider(ByVal IP As String, ByVal user As String, ByVal pass As String, ByVal domain As String, ByVal timeout As Integer) As NetFrameworkDetector.DetectionResult
+    Private Delegate Function LocalScanDelegate(ByVal IP As String, ByVal timeout As Integer, ByVal user As String, ByVal pass As String, ByVal domain As String) As HostChecker.CheckResult
     Private Delegate Function IpResolver(ByVal ip As String, ByVal timeout As Integer) As String
 
 End Class

@@ -53,7 +53,7 @@ Partial Public Class AgentScanner
             Dim localAgentInfo As AgentHostInfo = agentHost
             ' The ID combines host and printer name, so the same printer on another host gets
             ' a different value.
-            formattedDeviceResponse.Add(StringTable.GetString(9486), HashUtility.Provider.ComputeHash(localAgentInfo.WindowsID & device.PrinterName))
+            formattedDeviceResponse.Add(StringTable.GetString(9486), New Md5Hasher().ComputeHash(localAgentInfo.WindowsID & device.PrinterName))
             formattedDeviceResponse.Add(StringTable.GetString(9503), scanPrefix)
             formattedDeviceResponse.Add(StringTable.GetString(9544), device.PrinterName)
             formattedDeviceResponse.Add(StringTable.GetString(9593), device.DeviceHandle)

@@ -72,8 +72,8 @@ End Class
     Private Sub InvokeScanWithTimeout(ByRef info As AgentInfo, ByVal hostName As String, ByVal userName As String, ByVal password As String, ByVal domain As String, ByVal timeout As Integer)
 
         Try
-            Dim frameworkSource As New Frameworks
-            Dim provider As New FrameworkInfoProvider(AddressOf frameworkSource.GetFrameworkInfo)
+            Dim frameworkSource As New NetFrameworkDetector
+            Dim provider As New FrameworkInfoProvider(AddressOf frameworkSource.DetectRemoteFramework)
             If _cancelled Then Exit Sub
 
             ' The timeout is passed to the callee and also bounds the wait. On timeout EndInvoke
@@ -92,7 +92,7 @@ End Class
 
     Private Sub InvokeLocalWithTimeout(ByRef info As AgentInfo, ByVal timeout As Integer, ByVal accountInfo As RequestOptions.Credentials)
         Try
-            Dim scanDelegate As New LocalScanDelegate(AddressOf ScanResources.ScanDevice)
+            Dim scanDelegate As New LocalScanDelegate(AddressOf HostChecker.CheckHost)
             If _cancelled Then Exit Sub
 
             Dim asyncResult As IAsyncResult = scanDelegate.BeginInvoke(info.RequestText, timeout, accountInfo.UserName, accountInfo.Password, accountInfo.Domain, Nothing, Nothing)
@@ -315,8 +315,8 @@ End Class
         Public Commands As AgentCommands
         Public Payload As List(Of Byte)
         Public Label As String
-        Public Device As Probes.DeviceRecord
-        Public Result As Frameworks.FrameworkInfo
+        Public Device As HostChecker.CheckResult
+        Public Result As NetFrameworkDetector.DetectionResult
         Public Hostname2 As String
         Public RequestText As String
         Public Status As Support.RingBuffer.ScanStatus

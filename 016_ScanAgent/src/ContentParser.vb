@@ -528,7 +528,7 @@ Public Class ContentParser
                 moment = moment.AddMinutes(offsetHours * 60 + offsetMinutes)
             End If
             Dim stamp As New TimeStamp(moment)
-            If Not stamp Is Nothing Then Return stamp.Formatted
+            If Not stamp Is Nothing Then Return stamp.Display
             Return ""
         End Function
 

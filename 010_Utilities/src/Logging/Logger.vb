@@ -211,6 +211,22 @@ Public Class DiagnosticLog
         Write(LogLevel.Warn, message, args)
     End Sub
 
+    Public Sub LogAgentError(ByVal message As String, ByVal ParamArray args As Object())
+        Write(LogLevel.Error, message, args)
+    End Sub
+
+    Public Sub LogAgentDiagnostics(ByVal message As String)
+        Write(LogLevel.Debug, message)
+    End Sub
+
+    Public Sub LogText(ByVal message As String)
+        Write(LogLevel.Debug, message)
+    End Sub
+
+    Public Sub LogFormat(ByVal format As String, ByVal args As Object())
+        Write(LogLevel.Warn, format, args)
+    End Sub
+
     Public Sub c8463df0a09b977b47b415e8bf98547a8(ByVal format As String, ByVal ParamArray args As Object())
         Write(LogLevel.Warn, format, args)
     End Sub

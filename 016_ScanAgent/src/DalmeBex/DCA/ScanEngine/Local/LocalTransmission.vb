@@ -250,7 +250,7 @@ Public Class LocalTransmission
         End Property
         Public Overrides Function GetHashCode() As Integer
             Dim hash As String = ""
-            For Each config In Me
+            For Each config As Configuration In Me
                 For Each item As KeyValuePair(Of String, String) In CType(config.ConfigurationDetails, Dictionary(Of String, String))
                     hash += item.Key + item.Value
                 Next
@@ -259,7 +259,7 @@ Public Class LocalTransmission
         End Function
 
         Public Overloads Function Contains(ByVal other As Configuration) As Boolean
-            For Each config In Me
+            For Each config As Configuration In Me
                 If other.PrinterName = config.PrinterName _
                 AndAlso other.Manufacturer = config.Manufacturer _
                 AndAlso other.DriverInfo = config.DriverInfo _

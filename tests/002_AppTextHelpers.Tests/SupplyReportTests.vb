@@ -1,0 +1,38 @@
+Imports System.Text
+Imports App.TextHelpers
+
+Public Class SupplyReportTests
+
+    ''' <summary>
+    ''' A report as the printer sends it: a busy frame holding the report header (command 0x5C,
+    ''' report 0x83, version), then a ready frame whose bytes after the flags are the report text.
+    ''' </summary>
+    Private Shared Function Report(ByVal text As String) As String
+        Dim header As Byte() = {&HA5, 0, 5, &H20, 0, &H5C, &H83, 1, &HA5, 0, 1, &H4, 0}
+        Return Encoding.GetEncoding(1252).GetString(header) & text
+    End Function
+
+    <Fact>
+    Public Sub ReportTextBecomesSupplyCounts()
+        Dim parser As New ReportCommandParser(Encoding.GetEncoding(1252).GetBytes(Report("<lexmarkLifetimePageCount>1200</lexmarkLifetimePageCount>")))
+        Assert.False(parser.HasError)
+        Assert.True(parser.IsAvailable)
+        Assert.Equal(ReportCommandParser.ReportedFlag.Ready, Assert.Single(parser.ReportedFlags))
+
+        Dim values = New SupplyStatusReader().ParseSupplyText(Report("<lexmarkLifetimePageCount>1200</lexmarkLifetimePageCount>"))
+        Assert.Equal("1200", values(".1.10")(0))
+        Assert.Equal("1200", values("CYAN")(0))
+        ' Yellow is the cyan and magenta totals combined; there is no magenta here.
+        Assert.Equal("1200", values("YELLOW")(0))
+        Assert.False(values.ContainsKey("MAGENTA"))
+    End Sub
+
+    ''' <summary>Text that is no XML, or a count that is no number, gives no values at all.</summary>
+    <Fact>
+    Public Sub BadReportsGiveNoValues()
+        Assert.Empty(New SupplyStatusReader().ParseSupplyText(Report("<lexmarkLifetimePageCount>1200")))
+        Assert.Empty(New SupplyStatusReader().ParseSupplyText(Report("<lexmarkLifetimePageCount>many</lexmarkLifetimePageCount>")))
+        Assert.Throws(Of ArgumentNullException)(Function() New SupplyStatusReader().ParseSupplyText(Nothing))
+    End Sub
+
+End Class
