@@ -54,7 +54,7 @@ Public Class API
     Private _autoCommit As Boolean = False
     Private _eulaHash As String = ""
 
-    Dim Log As New ApplicationLogging.Log("DalmeBex.DCA.Configuration.API", "_Default")
+    Dim Log As New Logger("DalmeBex.DCA.Configuration.API", "_Default")
 
     ''' <summary>
     ''' With autoCommit False, setters only change the in-memory settings and nothing is
@@ -74,9 +74,9 @@ Public Class API
 
     ReadOnly Property InstanceID() As String
         Get
-            ' A new APIBase is created on every read, so the value is not cached by this
+            ' A new DCAInstance is created on every read, so the value is not cached by this
             ' class.
-            Return (New APIBase).DCAInstanceId
+            Return (New DCAInstance).ID
         End Get
     End Property
 
@@ -570,22 +570,22 @@ Public Class API
         Dim communication As New CheckWebServiceConnectivity(_settings.WebServiceURL, 20000, DCASettings.GetInstance.ProxySettings)
 
         If communication.CheckServer Then
-            activationResults = (New DCAActivationWebService(New DCAActivation.DCAActivation, communication.ActivationServerList, _settings.WebServiceTimeout, _settings.ProxySettings)).Activate(PIN, DCAInstanceId())
+            activationResults = (New ActivationWebServiceProxyHelper(New DCAActivation.DCAActivation, communication.ActivationServerList, _settings.WebServiceTimeout, _settings.ProxySettings)).Activate(PIN, InstanceID)
 
             Select Case activationResults.Result
                 Case WebServiceResultCodeEnum.Success
                     result.Message = "Success"
-                Case WebServiceResultCodeEnum.InstanceAlreadyActivated
+                Case WebServiceResultCodeEnum.AlreadyActivated
                     result.Message = "Activation failed: This PIN has been used to activate another Printer DCA."
-                Case WebServiceResultCodeEnum.PINExpired
+                Case WebServiceResultCodeEnum.ExpiredPIN
                     result.Message = "Activation failed: the PIN entered has expired. Obtain a different PIN and try again."
-                Case WebServiceResultCodeEnum.InstanceHasNotBeenActivated
+                Case WebServiceResultCodeEnum.NotYetActivated
                     result.Message = "Activation failed: the Printer DCA has not been activated yet."
-                Case WebServiceResultCodeEnum.ServerError
+                Case WebServiceResultCodeEnum.ProgrammaticError
                     result.Message = "Activation failed: An error has occurred on the PFE server."
-                Case WebServiceResultCodeEnum.InvalidPinFormatting
+                Case WebServiceResultCodeEnum.WrongPIN
                     result.Message = "Activation failed: The PIN is not in the correct format. Check the PIN code and try again."
-                Case WebServiceResultCodeEnum.InvalidPin
+                Case WebServiceResultCodeEnum.UnDefinedPIN
                     result.Message = "Activation failed: The PIN you entered does not exist on the PFE server. Check the PIN code and try again."
                 Case Else
                     result.Message = "Activation failed: An undefined error has occurred during activation, please try again. Obtaining a new PIN may solve this issue."
@@ -656,7 +656,7 @@ Public Class API
                 ' is Running. Otherwise the commit still counts as success and the service
                 ' picks up the change by other means or not at all.
                 If _settings.StartMessageServer Then
-                    If ServiceHelper.GetStatus(ServiceHelper.ServiceName) = ServiceControllerStatus.Running Then
+                    If WindowHelper.ServiceHelper.GetServiceStatus(WindowHelper.PrinterNames.ServiceDisplayName) = ServiceControllerStatus.Running Then
                         Try
                             ' Activator.GetObject only builds a remoting proxy, so a missing
                             ' or mismatched server fails on the GetSettings call, not here.

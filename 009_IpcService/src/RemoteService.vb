@@ -80,9 +80,9 @@ Public Class RemoteService
             ChannelServices.RegisterChannel(serverChannel, False)
             ' Register well known service type
             System.Runtime.Remoting.RemotingConfiguration.RegisterWellKnownServiceType(GetType(RemoteService), Resources.GetString(196), System.Runtime.Remoting.WellKnownObjectMode.Singleton)
-            DebugLog.Write(Resources.GetString(209), True, 0)
+            Logger.Write2(Resources.GetString(209), True, 0)
         Catch ex As Exception
-            DebugLog.Write(ex.Message.ToString, True, 0)
+            Logger.Write2(ex.Message.ToString, True, 0)
         End Try
     End Sub
 
@@ -99,7 +99,7 @@ Public Class RemoteService
     Public Delegate Sub ShutdownHandler()
     Public Shared Event ShutdownRequested As ShutdownHandler
 
-    Public Sub RequestShutdown() Implements IRemoteService.Stop
+    Public Sub RequestShutdown() Implements IRemoteService.Stop, IRemoteService.GetSettings
         instance = Me
 
         RaiseEvent ShutdownRequested()

@@ -58,7 +58,7 @@ Public Class TrapReceiver
     Private Sub bgWorker_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs) Handles bgWorker.DoWork
         Dim worker As BackgroundWorker = CType(sender, BackgroundWorker)
         trapSocket = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
-        remoteEndPoint = New IPEndPoint(IPAddress.Any, TrapPort)
+        remoteEndPoint = New IPEndPoint(Net.IPAddress.Any, TrapPort)
         trapSocket.Bind(remoteEndPoint)
 
         ' DoWork returns as soon as the first read is queued, so the worker completes at once.
@@ -98,7 +98,7 @@ Public Class TrapReceiver
 
         ' Placeholder of the right address family for the receive call; the sender's address
         ' replaces it when a datagram arrives.
-        remoteEndPoint = New IPEndPoint(IPAddress.Any, 0)
+        remoteEndPoint = New IPEndPoint(Net.IPAddress.Any, 0)
         ' Upper bound &H10000 gives 65537 bytes, more than the largest UDP payload (65507 bytes
         ' over IPv4), so a trap datagram is never cut short.
         buffer = New Byte(&H10000) {}
@@ -115,7 +115,7 @@ Public Class TrapReceiver
         Dim receivingSocket As Socket
         receivingSocket = CType(asyncResult.AsyncState, Socket)
         Dim received As Integer
-        remoteEndPoint = New IPEndPoint(IPAddress.Any, 0)
+        remoteEndPoint = New IPEndPoint(Net.IPAddress.Any, 0)
         Try
             received = receivingSocket.EndReceiveFrom(asyncResult, remoteEndPoint)
         Catch ex As Exception

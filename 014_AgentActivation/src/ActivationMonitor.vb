@@ -169,7 +169,7 @@ Public Class ActivationMonitor
         Private Shared _LastContact As DateTime? = Nothing
 
         Private Shared ReadOnly _LockObject As New Object
-        Private Shared ReadOnly TimeStampFilePath As String = AppDirectories.GetDirectory() + "\dca.dat"
+        Private Shared ReadOnly TimeStampFilePath As String = AppPaths.GetDataDirectory() + "\dca.dat"
 
         Friend Shared ReadOnly Property ActivatedAt() As DateTime?
             Get

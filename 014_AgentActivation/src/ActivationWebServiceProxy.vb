@@ -69,7 +69,7 @@ Public Class ActivationWebServiceProxy
             Dim tempResult As String = Me.Process(tempRequest)
 
             ' Validate and decrypt response
-            If Not (Package.ValidateAndDecryptSerializedPackage(tempResult, operationIsValidated)) Then
+            If Not (Package.TryDeserializeFromXml(tempResult, operationIsValidated)) Then
                 ' The raw service result is kept in the message to help diagnose corrupted
                 ' responses.
                 Throw New SemaphoreProcessingException("The host authorization code could not be validated. Response Package validation failed. This could be caused by a corrupted response. Web Service Result=" & tempResult)
@@ -91,7 +91,7 @@ Public Class ActivationWebServiceProxy
             ' Any failure in host activation comes back as a Failed response rather than an
             ' exception. SaveActivationStatus is skipped on this path, so the stored status is
             ' left as it was.
-            tempResponse.Result = DalmeBex.Common.Communication.WebService.WebServiceResultCodeEnum.Failed
+            tempResponse.Result = DalmeBex.Common.Communication.WebService.WebServiceResultCodeEnum.ProgrammaticError
             tempResponse.ResultComment = String.Join(vbCrLf, Logger.GetExceptionChainArray("Error in Host Activation", ex).ToArray())
             Logger.Write2("Error in Host Activation" & ex.ToString, True, 0)
         End Try

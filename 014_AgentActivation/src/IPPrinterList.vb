@@ -97,9 +97,9 @@ Public Class RuleFileParser
                         Dim rangeEnd As PFIPAddress = Nothing
                         ' The range pattern allows exactly one hyphen, so the split always yields
                         ' two parts.
-                        If PFIPAddress.TryParse(entry.Value.Split("-"c)(0), rangeStart) AndAlso InputChecks.IsValid(rangeStart.ToString, True) AndAlso PFIPAddress.TryParse(entry.Value.Split("-"c)(1), rangeEnd) AndAlso InputChecks.IsValid(rangeEnd.ToString, True) Then
+                        If PFIPAddress.TryParseAddress(entry.Value.Split("-"c)(0), rangeStart) AndAlso InputChecks.IsValid(rangeStart.ToString, True) AndAlso PFIPAddress.TryParseAddress(entry.Value.Split("-"c)(1), rangeEnd) AndAlso InputChecks.IsValid(rangeEnd.ToString, True) Then
                             ' A range whose start equals its end is accepted.
-                            If PFIPAddress.IsGreater(rangeStart, rangeEnd) Then
+                            If rangeStart > rangeEnd Then
                                 invalidPrinters.Add(text)
                             Else
                                 validPrinters.Add(entry)

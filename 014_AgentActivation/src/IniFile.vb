@@ -316,9 +316,9 @@ Public Class IniFile
                 Dim section As New IniSection()
 
                 Dim content As String = text
-                ' Splitting on CR alone leaves the LF of a CRLF pair at the start of the next
-                ' line, and the check below treats such a line as blank.
-                Dim lines As String() = content.Split(ControlChars.Cr)
+                ' Lines end in CR, LF or both: a CRLF pair leaves an empty line between them,
+                ' which the check below skips.
+                Dim lines As String() = content.Split(ControlChars.Cr, ControlChars.Lf)
                 For Each line As String In lines
 
                     If line.Replace(Environment.NewLine, "").Replace(vbLf, "") <> _
@@ -523,8 +523,7 @@ Public Class IniFile
 
         Friend Sub AddLine(ByVal line As String)
             _rawLines.Add(line)
-            ' Parse splits on CR only, so lines after the first arrive with a leading LF. Trimming
-            ' it lets the patterns match, while _rawLines keeps the untrimmed text.
+            ' Trimming CR and LF lets the patterns match, while _rawLines keeps the untrimmed text.
             line = line.Trim(ControlChars.Cr).Trim(ControlChars.Lf)
             If _headerRegex.Match(line).Success Then
                 ' Headers that reach here are stored as raw lines flagged as headers, which Lines
@@ -533,7 +532,7 @@ Public Class IniFile
             Else
                 Dim keyValueMatch As Match = _keyValueRegex.Match(line)
                 If keyValueMatch.Success Then
-                    Add(New IniKeyValue(keyValueMatch.Groups(1).Value, keyValueMatch.Groups(2).Value))
+                    Add(New IniKeyValue(keyValueMatch.Groups(1).Value.TrimEnd(), keyValueMatch.Groups(2).Value))
                 Else
                     Add(New IniRawLine(line, False))
                 End If

@@ -169,15 +169,15 @@ Partial Public Class PrinterFirmwareUpdater
         For Each entry As KeyValuePair(Of String, String) In vendorUrls
             If Not String.IsNullOrEmpty(entry.Key.Trim) Then
                 Try
-                    Dim localPath As String = AppDirectories.GetDataPath() + "\" + IO.Path.GetFileName(entry.Value.Trim())
+                    Dim localPath As String = AppPaths.GetDataDirectory() + "\" + IO.Path.GetFileName(entry.Value.Trim())
                     downloadedFiles.Add(entry.Key.Trim(), localPath)
                     If Not IO.File.Exists(localPath) Then
-                        If Not IO.Directory.Exists(AppDirectories.GetDataPath() + "\") Then
-                            System.IO.Directory.CreateDirectory(AppDirectories.GetDataPath() + "\")
+                        If Not IO.Directory.Exists(AppPaths.GetDataDirectory() + "\") Then
+                            System.IO.Directory.CreateDirectory(AppPaths.GetDataDirectory() + "\")
                         End If
 
                         Dim web As New System.Net.WebClient()
-                        web.Proxy = ProxyFactory.CreateProxy(entry.Value.Trim(), proxySettings)
+                        web.Proxy = ProxyFactory.GetWebProxy(entry.Value.Trim(), proxySettings)
                         web.DownloadFile(entry.Value.Trim(), localPath)
                     End If
 

@@ -232,8 +232,8 @@ Public Class PulseUpgrader
 
                 ' Get the pulse msi and save it to a temporary directory.
                 ' Return the path of the download and perform the migration.
-                Dim proxy As System.Net.WebProxy = ProxyFactory.CreateProxy(settings.ServerURL, settings.ProxySettings())
-                Dim msiPath As String = FileDownloader.Download(downloadUrl, proxy, tempDir)
+                Dim proxy As System.Net.WebProxy = ProxyFactory.GetWebProxy(settings.ServerURL, settings.ProxySettings())
+                Dim msiPath As String = FileDownloader.DownloadToDirectory(downloadUrl, proxy, tempDir)
                 If TextHelper.IsNullOrEmpty(msiPath) Then
                     Return Nothing
                 End If

@@ -110,7 +110,7 @@ Public Class SemaphoreCommandHandler
                                         CommandStore.AddSucceeded(oSemaphoreCommand)
 
                                         'Report the status
-                                        ReportStatus(oSemaphoreCommand, SemaphoreCommandStatusEnum.Successful,
+                                        ReportStatus(oSemaphoreCommand, SemaphoreCommandStatusEnum.ExecutionSucceeded,
                                                      "Old: " & aUpdateCommand.AssemblyVersionOld & ", New: " & My.Application.Info.Version.ToString & ".")
 
                                     Else
@@ -119,21 +119,21 @@ Public Class SemaphoreCommandHandler
                                         CommandStore.AddFailed(oSemaphoreCommand)
 
                                         'Report the status
-                                        ReportStatus(oSemaphoreCommand, SemaphoreCommandStatusEnum.Failed,
+                                        ReportStatus(oSemaphoreCommand, SemaphoreCommandStatusEnum.ExecutionFailed,
                                                      "Remains Unupdated. Old: " & aUpdateCommand.AssemblyVersionOld & ".")
                                     End If
                                 Else
                                     CommandStore.RemoveBeingProcessed(oSemaphoreCommand)
                                     CommandStore.AddFailed(oSemaphoreCommand)
                                     'report status as unsuccessful since the command could not be cast
-                                    ReportStatus(oSemaphoreCommand, SemaphoreCommandStatusEnum.Failed, "Could not cast update command")
+                                    ReportStatus(oSemaphoreCommand, SemaphoreCommandStatusEnum.ExecutionFailed, "Could not cast update command")
                                 End If
 
                             Case Else
                                 CommandStore.RemoveBeingProcessed(oSemaphoreCommand)
                                 CommandStore.AddFailed(oSemaphoreCommand)
                                 'report status as unsucessful
-                                ReportStatus(oSemaphoreCommand, SemaphoreCommandStatusEnum.Failed, "Could not execute received")
+                                ReportStatus(oSemaphoreCommand, SemaphoreCommandStatusEnum.ExecutionFailed, "Could not execute received")
 
                         End Select
 
@@ -181,13 +181,13 @@ Public Class SemaphoreCommandHandler
                             ReportStatus(oSemaphoreCommand, SemaphoreCommandStatusEnum.Received, "")
                         Else
                             'SemaphoreCommandData command already exists
-                            ReportStatus(oSemaphoreCommand, SemaphoreCommandStatusEnum.Unsuccessful,
+                            ReportStatus(oSemaphoreCommand, SemaphoreCommandStatusEnum.Cancelled,
                                          "SemaphoreCommandData command " & oSemaphoreCommand.Id.ToString & " already exists in the DCA command storage. It will not be executed.")
                         End If
 
                     Catch ex As Exception
 
-                        ReportStatus(oSemaphoreCommand, SemaphoreCommandStatusEnum.Unsuccessful,
+                        ReportStatus(oSemaphoreCommand, SemaphoreCommandStatusEnum.Cancelled,
                                      String.Join(ELEMENT_SEPARATOR, Logger.FormatExceptionMessage("Error adding Semaphore command " & oSemaphoreCommand.Id.ToString & " to the storage.", ex).ToArray))
                     End Try
 
@@ -309,7 +309,7 @@ Public Class SemaphoreCommandHandler
 
                         If oCommand IsNot Nothing Then
 
-                            Dim oReportCommandStatus As SemaphoreCommandData = ReportStatus(oCommand, SemaphoreCommandStatusEnum.Processed, "Command processing ...")
+                            Dim oReportCommandStatus As SemaphoreCommandData = ReportStatus(oCommand, SemaphoreCommandStatusEnum.ExecutionStarted, "Command processing ...")
 
                             'Does the command belong to the work queue structure
                             If CommandStore.Received.ContainsKey(oCommand.Id) Then
@@ -338,14 +338,14 @@ Public Class SemaphoreCommandHandler
 
                                 Select Case oCommand.StatusID
 
-                                    Case SemaphoreCommandStatusEnum.Failed
+                                    Case SemaphoreCommandStatusEnum.ExecutionFailed
 
                                         CommandStore.AddFailed(oCommand)
                                         aSucceeded = False
 
                                         Logger.Write2("Failed " & oCommand.Id.ToString & ".", True, 0)
 
-                                    Case SemaphoreCommandStatusEnum.NotApplicable, SemaphoreCommandStatusEnum.Successful
+                                    Case SemaphoreCommandStatusEnum.NotSupportedCommandType, SemaphoreCommandStatusEnum.ExecutionSucceeded
 
                                         'Move to Successful
                                         CommandStore.AddSucceeded(oCommand)
@@ -440,7 +440,7 @@ Public Class SemaphoreCommandHandler
                     aCommandExecuted = True 'So that it is removed from the command storage.
 
                     'Report the command as not applicable
-                    ReportStatus(command, SemaphoreCommandStatusEnum.NotApplicable,
+                    ReportStatus(command, SemaphoreCommandStatusEnum.NotSupportedCommandType,
                                  "Command type is not fit for the current process or agent, and will be removed from the semaphore: " & command.GetType.Name & ".")
 
             End Select
@@ -448,7 +448,7 @@ Public Class SemaphoreCommandHandler
         Catch ex As Exception
 
             Try
-                ReportStatus(command, SemaphoreCommandStatusEnum.NotApplicable,
+                ReportStatus(command, SemaphoreCommandStatusEnum.NotSupportedCommandType,
                              String.Join(ELEMENT_SEPARATOR, Logger.FormatExceptionMessage("Agent failed with error", ex).ToArray))
             Catch exReport As Exception
             End Try
@@ -483,13 +483,13 @@ Public Class SemaphoreCommandHandler
                 Case True
 
                     'Succeeded
-                    ReportStatus(command, SemaphoreCommandStatusEnum.Successful, "Deactivation successful.")
+                    ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionSucceeded, "Deactivation successful.")
 
                     aCommandSucceeded = True
 
                 Case Else
 
-                    ReportStatus(command, SemaphoreCommandStatusEnum.Failed, "De-activation has failed. " & oResponse.ResultComment)
+                    ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionFailed, "De-activation has failed. " & oResponse.ResultComment)
 
                     aCommandSucceeded = False
 
@@ -498,7 +498,7 @@ Public Class SemaphoreCommandHandler
         Catch ex As Exception
 
             Try
-                ReportStatus(command, SemaphoreCommandStatusEnum.NotApplicable,
+                ReportStatus(command, SemaphoreCommandStatusEnum.NotSupportedCommandType,
                              String.Join(ELEMENT_SEPARATOR, Logger.FormatExceptionMessage("Agent failed with error", ex).ToArray))
             Catch exReport As Exception
             End Try
@@ -555,7 +555,7 @@ Public Class SemaphoreCommandHandler
                 End If
 
                 'check if uploaded successfuly
-                ReportStatus(command, CType(IIf(aSuccess, SemaphoreCommandStatusEnum.Successful, SemaphoreCommandStatusEnum.Failed), SemaphoreCommandStatusEnum),
+                ReportStatus(command, CType(IIf(aSuccess, SemaphoreCommandStatusEnum.ExecutionSucceeded, SemaphoreCommandStatusEnum.ExecutionFailed), SemaphoreCommandStatusEnum),
                              CStr(IIf(aSuccess, "Success.", "Could not conduct SNMP Walk.")))
 
                 aCommandSucceeded = True
@@ -572,7 +572,7 @@ Public Class SemaphoreCommandHandler
         Catch ex As Exception
 
             Try
-                ReportStatus(command, SemaphoreCommandStatusEnum.NotApplicable,
+                ReportStatus(command, SemaphoreCommandStatusEnum.NotSupportedCommandType,
                              String.Join(ELEMENT_SEPARATOR, Logger.FormatExceptionMessage("Agent failed with error", ex).ToArray))
             Catch exReport As Exception
             End Try
@@ -594,7 +594,7 @@ Public Class SemaphoreCommandHandler
 
                 walkLine = currentLine.Value
 
-                DebugLogWriter.Write(currentLine.Key & WALKSEPARATOR & walkLine.WalkEntryType & WALKSEPARATOR & walkLine.WalkEntryValue & ELEMENT_SEPARATOR)
+                DebugLogWriter.Write(currentLine.Key & WALKSEPARATOR & walkLine.DataType & WALKSEPARATOR & walkLine.ReturnedValue & ELEMENT_SEPARATOR)
 
             Next
 
@@ -630,7 +630,7 @@ Public Class SemaphoreCommandHandler
             Dim avalue As String = command.Value
 
             Dim oSNMPDefaults As ScanSettings = GetCommonSnmpSettings()
-            Dim SNMP As SnmpClient = New SnmpClient(oSNMPDefaults.Retries)
+            Dim SNMP As SnmpAgentClient = New SnmpAgentClient(oSNMPDefaults.Retries)
 
             Dim aParams As Object
             Dim aSNMPValue As String
@@ -638,7 +638,7 @@ Public Class SemaphoreCommandHandler
             'Trying to get a parameter object
             Dim oProfile As DCASettings.Profile = DCASettings.GetInstance.Profiles(DCAConstStrings.CONST_AUTHENTICATION_ENTRY)
 
-            aParams = SNMP.GetSnmpV3Parameters(aip, oSNMPDefaults.Timeout, oProfile.SNMP3Enabled, oProfile.SNMP3Context,
+            aParams = SNMP.CreateAgentParameters(aip, oSNMPDefaults.Timeout, oProfile.SNMP3Enabled, oProfile.SNMP3Context,
                                                oProfile.SNMP3Authentication, oProfile.SNMP3Hash, oProfile.SNMP3Privacy,
                                                oProfile.SNMP3Encryption,
                                                oProfile.SNMP3User, oProfile.SNMP3UserPassword,
@@ -649,9 +649,9 @@ Public Class SemaphoreCommandHandler
             oProfile = Nothing
 
             'Write to the device
-            Dim bSucceeded As Boolean = SNMP.WriteMib(aParams, aoid, aWriteCommunity, oSNMPDefaults.Timeout, SnmpClient.SnmpDataType.OCTET_STRING)
+            Dim bSucceeded As Boolean = SNMP.SetOidValue(aParams, aoid, aWriteCommunity, oSNMPDefaults.Timeout, SnmpAgentClient.SmiType.OctetString)
 
-            aSNMPValue = SNMP.GetMIBValue(aip, aoid, avalue, oSNMPDefaults.Timeout, False, False, False, False, SnmpDataTypes.[Enum].None)
+            aSNMPValue = SNMP.GetRawValue(aip, aoid, avalue, oSNMPDefaults.Timeout, False, False, False, False, MibStatus.ValueState.Unknown)
             SNMP.Dispose()
 
             'Check value set
@@ -660,16 +660,16 @@ Public Class SemaphoreCommandHandler
 
             If aCommandSucceeded Then
                 'Report result of semaphore
-                ReportStatus(command, SemaphoreCommandStatusEnum.Successful, "Success.")
+                ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionSucceeded, "Success.")
             Else
                 'Report result of semaphore
-                ReportStatus(command, SemaphoreCommandStatusEnum.Failed, "Could not write to the device. Check the logs.")
+                ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionFailed, "Could not write to the device. Check the logs.")
             End If
 
         Catch ex As Exception
 
             Try
-                ReportStatus(command, SemaphoreCommandStatusEnum.NotApplicable,
+                ReportStatus(command, SemaphoreCommandStatusEnum.NotSupportedCommandType,
                              String.Join(ELEMENT_SEPARATOR, Logger.FormatExceptionMessage("Agent failed with error", ex).ToArray))
             Catch exReport As Exception
             End Try
@@ -698,10 +698,10 @@ Public Class SemaphoreCommandHandler
                     Dim bSaved As Boolean = DCASettings.Commit()
 
                     'Report result of semaphore
-                    ReportStatus(command, SemaphoreCommandStatusEnum.Successful, "Successfully assigned new DCA url to the settings file.")
+                    ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionSucceeded, "Successfully assigned new DCA url to the settings file.")
 
                 Catch ex As Exception
-                    ReportStatus(command, SemaphoreCommandStatusEnum.Failed,
+                    ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionFailed,
                                  String.Join(ELEMENT_SEPARATOR, Logger.FormatExceptionMessage("Redirect failed and threw an exception.", ex).ToArray))
 
                     aSucceeded = False
@@ -712,7 +712,7 @@ Public Class SemaphoreCommandHandler
         Catch ex As Exception
 
             Try
-                ReportStatus(command, SemaphoreCommandStatusEnum.NotApplicable,
+                ReportStatus(command, SemaphoreCommandStatusEnum.NotSupportedCommandType,
                              String.Join(ELEMENT_SEPARATOR, Logger.FormatExceptionMessage("Agent failed with error", ex).ToArray))
             Catch exReport As Exception
             End Try
@@ -742,7 +742,7 @@ Public Class SemaphoreCommandHandler
                 oDCASettings.WebServiceTimeout,
                 oDCASettings.ProxySettings)
 
-            ReportStatus(command, SemaphoreCommandStatusEnum.Successful, "DCA is set for de-activation.")
+            ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionSucceeded, "DCA is set for de-activation.")
 
             Dim oActivationResponse As ActivationResponse = mActvationServiceCaller.DeActivate()
 
@@ -767,13 +767,13 @@ Public Class SemaphoreCommandHandler
                         aCommandSucceeded = True
 
                     Catch
-                        ReportStatus(command, SemaphoreCommandStatusEnum.Failed,
+                        ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionFailed,
                                      "De-activation has failed. " & oActivationResponse.ResultComment)
                     End Try
 
                 Case Else
 
-                    ReportStatus(command, SemaphoreCommandStatusEnum.Failed,
+                    ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionFailed,
                                  "De-activation has failed. " & oActivationResponse.ResultComment)
 
 
@@ -782,7 +782,7 @@ Public Class SemaphoreCommandHandler
         Catch ex As Exception
 
             Try
-                ReportStatus(command, SemaphoreCommandStatusEnum.NotApplicable,
+                ReportStatus(command, SemaphoreCommandStatusEnum.NotSupportedCommandType,
                              String.Join(ELEMENT_SEPARATOR, Logger.FormatExceptionMessage("Agent failed with error", ex).ToArray))
             Catch exReport As Exception
             End Try
@@ -804,25 +804,25 @@ Public Class SemaphoreCommandHandler
 
             'Get the current settings and save them
             'If the file exists then
-            If File.Exists(AppDirectories.AssemblyDirectory() & DCA_SETTINGSFILENAME) Then
-                File.Copy(AppDirectories.AssemblyDirectory() & DCA_SETTINGSFILENAME, AppDirectories.AssemblyDirectory() & CONST_TEMPSETTINGS_FILE_NAME, True)
+            If File.Exists(AppPaths.GetDataDirectory() & DCA_SETTINGSFILENAME) Then
+                File.Copy(AppPaths.GetDataDirectory() & DCA_SETTINGSFILENAME, AppPaths.GetDataDirectory() & CONST_TEMPSETTINGS_FILE_NAME, True)
             End If
 
             'Get the revised settings
-            If DownloadFileFromInternet(command.FileUrl.ToString, AppDirectories.AssemblyDirectory() & DCA_SETTINGSFILENAME) Then
+            If DownloadFileFromInternet(command.FileUrl.ToString, AppPaths.GetDataDirectory() & DCA_SETTINGSFILENAME) Then
 
                 'Assign settings values
                 DCASettings.ClearSettings()
-                DCASettings.GetInstance.ReadSettings(AppDirectories.AssemblyDirectory() & CONST_UPDATES_FILE)
+                DCASettings.GetInstance.ReadSettings(AppPaths.GetDataDirectory() & CONST_UPDATES_FILE)
                 Dim SaveConfigSucceeded As Boolean = DCASettings.Commit()
 
                 'Report success of update settings command status
-                ReportStatus(command, SemaphoreCommandStatusEnum.Successful, "Success.")
+                ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionSucceeded, "Success.")
 
                 aCommandSucceeded = True
 
             Else
-                ReportStatus(command, SemaphoreCommandStatusEnum.Failed,
+                ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionFailed,
                              "Could not download the config file from the internet location.")
                 aCommandSucceeded = True
             End If
@@ -830,7 +830,7 @@ Public Class SemaphoreCommandHandler
         Catch ex As Exception
 
             Try
-                ReportStatus(command, SemaphoreCommandStatusEnum.NotApplicable,
+                ReportStatus(command, SemaphoreCommandStatusEnum.NotSupportedCommandType,
                              String.Join(ELEMENT_SEPARATOR, Logger.FormatExceptionMessage("Agent failed with error", ex).ToArray))
             Catch exReport As Exception
             End Try
@@ -842,10 +842,10 @@ Public Class SemaphoreCommandHandler
         Try
             'If the update failed then restore the backed up settings file
             If aCommandSucceeded = False Then
-                File.Copy(AppDirectories.AssemblyDirectory() & CONST_TEMPSETTINGS_FILE_NAME, AppDirectories.AssemblyDirectory() & DCA_SETTINGSFILENAME, True)
-                File.Delete(AppDirectories.AssemblyDirectory() & CONST_TEMPSETTINGS_FILE_NAME)
+                File.Copy(AppPaths.GetDataDirectory() & CONST_TEMPSETTINGS_FILE_NAME, AppPaths.GetDataDirectory() & DCA_SETTINGSFILENAME, True)
+                File.Delete(AppPaths.GetDataDirectory() & CONST_TEMPSETTINGS_FILE_NAME)
                 DCASettings.ClearSettings()
-                DCASettings.GetInstance.ReadSettings(AppDirectories.AssemblyDirectory() & CONST_UPDATES_FILE)
+                DCASettings.GetInstance.ReadSettings(AppPaths.GetDataDirectory() & CONST_UPDATES_FILE)
                 Dim SaveConfigSucceeded As Boolean = DCASettings.Commit()
             End If
         Catch ex As Exception
@@ -921,41 +921,41 @@ Public Class SemaphoreCommandHandler
                     End If
 
                     'Report progress
-                    Dim oReportCommandStatus As SemaphoreCommandData = ReportStatus(command, SemaphoreCommandStatusEnum.Processed, "Downloaded successfully. Applying update.")
+                    Dim oReportCommandStatus As SemaphoreCommandData = ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionStarted, "Downloaded successfully. Applying update.")
 
                     If mDCAUpdater.RunInstaller(False) Then
                         'Report success of update command status
-                        ReportStatus(command, SemaphoreCommandStatusEnum.Successful, "Success.")
+                        ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionSucceeded, "Success.")
                         aCommandSucceeded = True
                     Else
                         'Report failure of update command status
-                        ReportStatus(command, SemaphoreCommandStatusEnum.Failed, "Updates could not be applied.")
+                        ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionFailed, "Updates could not be applied.")
                         aCommandSucceeded = False
                     End If
 
 
                 Else
                     'report failure of update command status
-                    ReportStatus(command, SemaphoreCommandStatusEnum.Failed, "Could not download updates.")
+                    ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionFailed, "Could not download updates.")
                     aCommandSucceeded = False
                 End If
 
                 'Not available
-            ElseIf mDCAUpdater.Status = UpdateChecker.VersionStatus.NotAvailable Then
+            ElseIf mDCAUpdater.Status = UpdateChecker.VersionStatus.Current Then
                 'Report success of update command status
-                ReportStatus(command, SemaphoreCommandStatusEnum.Successful, "Updated succesfully.")
+                ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionSucceeded, "Updated succesfully.")
                 aCommandSucceeded = True
 
             Else
                 'Report failure of update command status
-                ReportStatus(command, SemaphoreCommandStatusEnum.Failed, "Could not download updates.")
+                ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionFailed, "Could not download updates.")
                 aCommandSucceeded = False
             End If
 
         Catch ex As Exception
 
             Try
-                ReportStatus(command, SemaphoreCommandStatusEnum.NotApplicable,
+                ReportStatus(command, SemaphoreCommandStatusEnum.NotSupportedCommandType,
                              String.Join(ELEMENT_SEPARATOR, Logger.FormatExceptionMessage("Agent failed with error", ex).ToArray))
             Catch exReport As Exception
             End Try
@@ -1017,7 +1017,7 @@ Public Class SemaphoreCommandHandler
                             'If it is a vender detail add to XML file
 
                             If kvpVal.Key.Trim.ToUpper.StartsWith(CONST_GET_VENDOR_DETAILS) Then
-                                DictVendorDetails.Add(kvpVal.Key, CStr(kvpVal.Value.m_value))
+                                DictVendorDetails.Add(kvpVal.Key, CStr(kvpVal.Value.Value))
                             End If
 
                         Next kvpVal
@@ -1026,7 +1026,7 @@ Public Class SemaphoreCommandHandler
                         dictClassFiles.Add(command.FirmwareType, command.FileLocation.ToString)
 
                         'Call MIB update
-                        Dim dcaMibUpdates As New PrinterFirmwareUpdater(CStr(dictVal(DCAConstStrings.CONST_MODEL).m_value), CStr(dictVal(DCAConstStrings.CONST_KEY_SERIAL_NO).m_value),
+                        Dim dcaMibUpdates As New PrinterFirmwareUpdater(CStr(dictVal(DCAConstStrings.CONST_MODEL).Value), CStr(dictVal(DCAConstStrings.CONST_KEY_SERIAL_NO).Value),
                                            ipAddress, DictVendorDetails, dictClassFiles, command.User, command.Password, DCASettings.GetInstance.ProxySettings)
 
                         Dim aMibUpdateResult() As PrinterFirmwareUpdater.UpdateResult = dcaMibUpdates.GetResults()
@@ -1036,7 +1036,7 @@ Public Class SemaphoreCommandHandler
                         Dim bMessage As String = String.Empty
 
                         For Each mibResult In aMibUpdateResult
-                            If mibResult <> PrinterFirmwareUpdater.UpdateResult.Successful Then
+                            If mibResult <> PrinterFirmwareUpdater.UpdateResult.Success Then
                                 aCommandSucceeded = False
 
                                 Exit For
@@ -1046,25 +1046,25 @@ Public Class SemaphoreCommandHandler
                         If aCommandSucceeded Then
 
                             'Report success of update command status
-                            ReportStatus(command, SemaphoreCommandStatusEnum.Successful, "Success.")
+                            ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionSucceeded, "Success.")
                         Else
                             'Report failure of update command status
-                            ReportStatus(command, SemaphoreCommandStatusEnum.Failed, "Firmware update failed.")
+                            ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionFailed, "Firmware update failed.")
                         End If
 
                     Else
                         'report failure of update command status
-                        ReportStatus(command, SemaphoreCommandStatusEnum.Failed, "Could not read the required values from the device.")
+                        ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionFailed, "Could not read the required values from the device.")
                     End If
 
                 Else
                     'report failure of update command status
-                    ReportStatus(command, SemaphoreCommandStatusEnum.Failed, "Could not read the required values from the device.")
+                    ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionFailed, "Could not read the required values from the device.")
                 End If
 
             Else
                 'report failure of update command status
-                ReportStatus(command, SemaphoreCommandStatusEnum.Failed, "Could not read the required values from the device.")
+                ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionFailed, "Could not read the required values from the device.")
             End If
 
             oProfile = Nothing
@@ -1072,7 +1072,7 @@ Public Class SemaphoreCommandHandler
         Catch ex As Exception
 
             Try
-                ReportStatus(command, SemaphoreCommandStatusEnum.NotApplicable,
+                ReportStatus(command, SemaphoreCommandStatusEnum.NotSupportedCommandType,
                              String.Join(ELEMENT_SEPARATOR, Logger.FormatExceptionMessage("Agent failed with error", ex).ToArray))
             Catch exReport As Exception
             End Try
@@ -1100,14 +1100,14 @@ Public Class SemaphoreCommandHandler
             updateSettingCommand = Nothing
 
             'report success
-            ReportStatus(command, SemaphoreCommandStatusEnum.Successful, "Success.")
+            ReportStatus(command, SemaphoreCommandStatusEnum.ExecutionSucceeded, "Success.")
 
             aCommandSucceeded = True
 
         Catch ex As Exception
 
             Try
-                ReportStatus(command, SemaphoreCommandStatusEnum.NotApplicable,
+                ReportStatus(command, SemaphoreCommandStatusEnum.NotSupportedCommandType,
                              String.Join(ELEMENT_SEPARATOR, Logger.FormatExceptionMessage("Agent failed with error", ex).ToArray))
             Catch exReport As Exception
             End Try
@@ -1135,7 +1135,7 @@ Public Class SemaphoreCommandHandler
 
         Catch ex As Exception
 
-            oCommandReport.CommandStatusId = SemaphoreCommandStatusEnum.None
+            oCommandReport.CommandStatusId = SemaphoreCommandStatusEnum.NotDefined
             oCommandReport.Message = String.Join(ELEMENT_SEPARATOR, Logger.FormatExceptionMessage("The web service was not accepting status updates at this time. " &
                                                                                                   "The update was of status type: " & status.ToString &
                                                                                                   " for the command id: " & command.Id.ToString & ".", ex).ToArray)

@@ -66,7 +66,7 @@ Public Class UpdateChecker
     Private Sub GetUpdateInfo()
         Try
             updateStatus = VersionStatus.ServerError
-            Dim fileVersion As IO.FileVersionInfo = IO.FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location)
+            Dim fileVersion As FileVersionInfo = FileVersionInfo.GetVersionInfo(System.Reflection.Assembly.GetExecutingAssembly.Location)
             verCurrent = New System.Version(fileVersion.FileMajorPart, fileVersion.FileMinorPart, fileVersion.FileBuildPart, fileVersion.FilePrivatePart)
             Dim objUpdateService As New UpdateService(strBaseURL, objProxySettings)
             Dim objResults As New DalmeBex.DCA.PFE_WS.WebResultOfUpdateInformationCollection
@@ -122,7 +122,7 @@ Public Class UpdateChecker
             End If
 
             Dim objClient As New Net.WebClient
-            objClient.Proxy = ProxyFactory.CreateProxy(strUpdatesURL + ResourceStrings.GetResourceString(35291) + strApp + ResourceStrings.GetResourceString(35310) + verLatest.ToString, objProxySettings)
+            objClient.Proxy = ProxyFactory.GetWebProxy(strUpdatesURL + ResourceStrings.GetResourceString(35291) + strApp + ResourceStrings.GetResourceString(35310) + verLatest.ToString, objProxySettings)
             objClient.DownloadFile(strUpdatesURL + ResourceStrings.GetResourceString(35291) + strApp + ResourceStrings.GetResourceString(35310) + verLatest.ToString, strInstaller)
             objClient.DownloadFile(strUpdatesURL + ResourceStrings.GetResourceString(35329), strUpdater)
             objClient = Nothing
@@ -158,7 +158,7 @@ Public Class UpdateChecker
             End If
 
             Dim objClient As New Net.WebClient
-            objClient.Proxy = ProxyFactory.CreateProxy(strUpdatesURL + ResourceStrings.GetResourceString(35291) + strApp + ResourceStrings.GetResourceString(35310) + verLatest.ToString, objProxySettings)
+            objClient.Proxy = ProxyFactory.GetWebProxy(strUpdatesURL + ResourceStrings.GetResourceString(35291) + strApp + ResourceStrings.GetResourceString(35310) + verLatest.ToString, objProxySettings)
             objClient.DownloadFile(strUpdatesURL + ResourceStrings.GetResourceString(35291) + strApp + ResourceStrings.GetResourceString(35310) + verLatest.ToString, strInstaller)
             objClient = Nothing
 

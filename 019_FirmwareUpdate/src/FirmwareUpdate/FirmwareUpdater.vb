@@ -137,7 +137,7 @@ Public Class FirmwareUpdater
                             Dim di As IO.DirectoryInfo = IO.Directory.CreateDirectory(AppPaths.DCADirectory() & ResourceStrings.GetResourceString(195))
                         End If
                         Dim wc As New WebClient
-                        wc.Proxy = ProxyBuilder.CreateWebProxy(kvpFile.Value.Trim, m_settingsProxy)
+                        wc.Proxy = ProxyBuilder.GetWebProxy(kvpFile.Value.Trim, m_settingsProxy)
                         wc.DownloadFile(kvpFile.Value.Trim, sFirmwareFileName)
                     End If
                 Catch ex As Exception
@@ -178,9 +178,9 @@ Public Class FirmwareUpdater
                             End If
 
                             Dim reader As New ConfigReader(sConfig.ToCharArray)
-                            sFirmwareURI = reader.Section(sFirmwareFileBeginning).Value(ResourceStrings.GetResourceString(616), "")
-                            sFirmwareFile = reader.Section(sFirmwareFileBeginning).Value(ResourceStrings.GetResourceString(625), "")
-                            sFirmwareVersion = CStr(IIf(kvpEntry.Key.ToUpper.Trim = ResourceStrings.GetResourceString(268), reader.Section(sFirmwareFileBeginning).Value(ResourceStrings.GetResourceString(634), ""), reader.Section(sFirmwareFileBeginning).Value(ResourceStrings.GetResourceString(643), "")))
+                            sFirmwareURI = reader.Item(sFirmwareFileBeginning).Item(ResourceStrings.GetResourceString(616), "")
+                            sFirmwareFile = reader.Item(sFirmwareFileBeginning).Item(ResourceStrings.GetResourceString(625), "")
+                            sFirmwareVersion = CStr(IIf(kvpEntry.Key.ToUpper.Trim = ResourceStrings.GetResourceString(268), reader.Item(sFirmwareFileBeginning).Item(ResourceStrings.GetResourceString(634), ""), reader.Item(sFirmwareFileBeginning).Item(ResourceStrings.GetResourceString(643), "")))
 
                             If kvpEntry.Value.Trim <> "" AndAlso sFirmwareVersion.Trim <> "" AndAlso sFirmwareFile.Trim <> "" Then
                                 If Not (sFirmwareVersion > kvpEntry.Value.Trim) Then
@@ -199,7 +199,7 @@ Public Class FirmwareUpdater
                                     Dim di As IO.DirectoryInfo = IO.Directory.CreateDirectory(AppPaths.DCADirectory() & ResourceStrings.GetResourceString(195))
                                 End If
                                 Dim wc As New WebClient
-                                wc.Proxy = ProxyBuilder.CreateWebProxy(sFirmwareURI, m_settingsProxy)
+                                wc.Proxy = ProxyBuilder.GetWebProxy(sFirmwareURI, m_settingsProxy)
                                 wc.DownloadFile(sFirmwareURI, sFirmwareFileName)
                             End If
 

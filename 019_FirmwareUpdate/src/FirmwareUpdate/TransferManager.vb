@@ -19,11 +19,11 @@ Public Class TransferManager
     Private ReadOnly canUploadDetailed As Boolean
     Private Const detailedUploadUnsupported As String = "The PFE server doesn't appear to support remote scan configuration. PFE 3.6.0 or higher is required. This message will not be logged again."
     Private Shared ReadOnly log As Logger = New Logger(ResourceStrings.GetResourceString(923), ResourceStrings.GetResourceString(978))
-    Private Shared ReadOnly UserAgent As String = AgentNameProvider.GetUserAgentString()
+    Private Shared ReadOnly UserAgent As String = FileDownloader.GetUserAgent()
     Private Shared unsupportedLogged As Object = False
 
     Public Sub New(ByRef settings As DCASettings)
-        Me.cookieContainer = New MachineIdentity().MachineId
+        Me.cookieContainer = New Utilities.HardwareFingerprint().SerialHash
 
         Try
             Dim files As New Generic.List(Of String)

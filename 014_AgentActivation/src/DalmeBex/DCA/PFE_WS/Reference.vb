@@ -573,6 +573,45 @@ Namespace Global.DalmeBex.DCA.PFE_WS
         End Property
     End Class
 
+    ''' <summary>
+    ''' SOAP client of the server's Main.asmx, with the operations the agent calls. UpdateService
+    ''' sets its URL from the settings.
+    ''' </summary>
+    <System.Web.Services.WebServiceBindingAttribute(Name:="PFE_WSSoap", [Namespace]:="http://tempuri.org/PFE_WS/Main")>  _
+    Public Class PFE_WS
+        Inherits System.Web.Services.Protocols.SoapHttpClientProtocol
+
+        <SoapDocumentMethod("http://tempuri.org/PFE_WS/Main/DetailedUpload", RequestNamespace:="http://tempuri.org/PFE_WS/Main", ResponseNamespace:="http://tempuri.org/PFE_WS/Main")>  _
+        Public Function DetailedUpload(ByVal transmission As String) As String
+            Return CType(Me.Invoke("DetailedUpload", New Object() {transmission})(0), String)
+        End Function
+
+        <SoapDocumentMethod("http://tempuri.org/PFE_WS/Main/UploadByteStreamDCA4", RequestNamespace:="http://tempuri.org/PFE_WS/Main", ResponseNamespace:="http://tempuri.org/PFE_WS/Main")>  _
+        Public Function UploadByteStreamDCA4(ByVal fileName As String, <XmlElement(DataType:="base64Binary")> ByVal fileData() As Byte, ByVal version As String) As Boolean
+            Return CType(Me.Invoke("UploadByteStreamDCA4", New Object() {fileName, fileData, version})(0), Boolean)
+        End Function
+
+        <SoapDocumentMethod("http://tempuri.org/PFE_WS/Main/GetConfig", RequestNamespace:="http://tempuri.org/PFE_WS/Main", ResponseNamespace:="http://tempuri.org/PFE_WS/Main")>  _
+        Public Function GetConfig(ByVal instanceId As String, ByVal config As String) As WebResultOfString
+            Return CType(Me.Invoke("GetConfig", New Object() {instanceId, config})(0), WebResultOfString)
+        End Function
+
+        <SoapDocumentMethod("http://tempuri.org/PFE_WS/Main/SaveConfig", RequestNamespace:="http://tempuri.org/PFE_WS/Main", ResponseNamespace:="http://tempuri.org/PFE_WS/Main")>  _
+        Public Function SaveConfig(ByVal instanceId As String, ByVal config As String) As WebResultOfBoolean
+            Return CType(Me.Invoke("SaveConfig", New Object() {instanceId, config})(0), WebResultOfBoolean)
+        End Function
+
+        <SoapDocumentMethod("http://tempuri.org/PFE_WS/Main/FindUpdates", RequestNamespace:="http://tempuri.org/PFE_WS/Main", ResponseNamespace:="http://tempuri.org/PFE_WS/Main")>  _
+        Public Function FindUpdates(ByVal application As String, ByVal version As String) As WebResultOfUpdateInformationCollection
+            Return CType(Me.Invoke("FindUpdates", New Object() {application, version})(0), WebResultOfUpdateInformationCollection)
+        End Function
+
+        <SoapDocumentMethod("http://tempuri.org/PFE_WS/Main/UpgradeToPulse", RequestNamespace:="http://tempuri.org/PFE_WS/Main", ResponseNamespace:="http://tempuri.org/PFE_WS/Main")>  _
+        Public Function UpgradeToPulse(ByVal info As Dca4MigrationInfo, ByVal install As PulseInstallResponse) As WebResultOfDca4ToPulseResponse
+            Return CType(Me.Invoke("UpgradeToPulse", New Object() {info, install})(0), WebResultOfDca4ToPulseResponse)
+        End Function
+    End Class
+
 End Namespace
 ''' <summary>
 ''' This is handed to the completion event of one background call. Result is only readable when
@@ -858,4 +897,21 @@ Public Class TestResultCompletedEventArgs
             Return CType(Me.results(0),DalmeBex.DCA.PFE_WS.TestResult)
         End Get
     End Property
+End Class
+
+''' <summary>Event data of the handlers ChangeNotifiedHandler and ErrorRaisedHandler take.</summary>
+Public Class ChangeEventArgs
+    Inherits System.ComponentModel.AsyncCompletedEventArgs
+
+    Friend Sub New(ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        MyBase.New(exception, cancelled, userState)
+    End Sub
+End Class
+
+Public Class ErrorEventArgs
+    Inherits System.ComponentModel.AsyncCompletedEventArgs
+
+    Friend Sub New(ByVal exception As System.Exception, ByVal cancelled As Boolean, ByVal userState As Object)
+        MyBase.New(exception, cancelled, userState)
+    End Sub
 End Class

@@ -18,7 +18,7 @@ Public Class DeltaFile
     Private _DCABaseVersion As String
     Private _DCAEngineVersion As String
 
-    Private Shared log As New FirmwareUpdate.Logger("DalmeBex.DCA.Transmission", "_Default")
+    Private Shared log As New Logger("DalmeBex.DCA.Transmission", "_Default")
 
     ''' <summary>Class New method. The class is initialized.</summary>
     ''' <remarks>Nothing special.</remarks>

@@ -1,0 +1,129 @@
+Imports System.ServiceProcess
+Imports System.Threading
+Imports DalmeBex.Common
+Imports DalmeBex.DCA.ScanEngine.Network
+Imports DalmeBex.DCA.Transmission
+Imports FirmwareUpdate
+
+''' <summary>
+''' The agent's Windows service, "Printer DCA" (PrinterDCA.Service.exe): it reads the settings,
+''' starts the parts they switch on and runs each profile's scan when the scheduler calls it.
+''' </summary>
+Public Class DCAService
+    Inherits ServiceBase
+
+    Private Const SemaphoreIntervalMs As Integer = 300000
+
+    Private _settings As DCASettings
+    Private WithEvents _scheduler As SyncScheduler
+    Private _semaphoreTimer As Timer
+    Private ReadOnly _log As New Logger(My.Resources.LogSourceName, My.Resources.LogFileName)
+
+    Public Sub New()
+        ServiceName = "Printer DCA"
+    End Sub
+
+    Public Shared Sub Main()
+        ServiceBase.Run(New DCAService)
+    End Sub
+
+    Protected Overrides Sub OnStart(ByVal args() As String)
+        _settings = DCASettings.GetInstance()
+        _settings.ReadSettings(ServiceStatus.GetInstance().GetSettingsSource())
+        If _settings.StartMessageServer Then RemoteService.GetInstance().StartService()
+        If _settings.SNMPTrap Then TrapReceiver.GetInstance().Start()
+        _scheduler = SyncScheduler.GetInstance(_settings)
+        ActivationMonitor.GetInstance()
+        If _settings.EnableSemaphore Then _semaphoreTimer = New Timer(AddressOf RunSemaphoreCommands, Nothing, 0, SemaphoreIntervalMs)
+    End Sub
+
+    Protected Overrides Sub OnStop()
+        If _semaphoreTimer IsNot Nothing Then _semaphoreTimer.Dispose()
+        If _scheduler IsNot Nothing Then _scheduler.StopMonitor()
+        TrapReceiver.GetInstance().Stop()
+        RemoteService.GetInstance().StopChannel()
+    End Sub
+
+    ''' <summary>The URL of a service beside the configured web service (same folder).</summary>
+    Private Function ServiceUrl(ByVal page As String) As String
+        Return _settings.WebServiceURL.Substring(0, _settings.WebServiceURL.LastIndexOf("/"c) + 1) & page
+    End Function
+
+    Private Sub RunSemaphoreCommands(ByVal state As Object)
+        Try
+            Dim handler As New SemaphoreCommandHandler(ServiceUrl("DCASemaphore.asmx"), ServiceName, _settings.EncryptionKey, ServiceUrl(""), _settings.EnableSemaphore)
+            handler.ExecutePendingCommands()
+        Catch ex As Exception
+            _log.LogError("Remote commands failed: {0}", ex)
+        End Try
+    End Sub
+
+    Private Sub OnScanStarted(ByVal profileName As String) Handles _scheduler.ScanStarted
+        Dim worker As New Thread(Sub() ScanProfile(profileName))
+        worker.IsBackground = True
+        worker.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Scans the profile's targets, writes the scan file into the transmit folder and sends the
+    ''' queued files.
+    ''' </summary>
+    Public Sub ScanProfile(ByVal profileName As String)
+        Dim client As DeltaTransmitter = _scheduler.GetProfileClient(profileName)
+        Dim state As StateClass = RemoteService.GetInstance().State
+        Try
+            Dim profile As DCASettings.Profile = _settings.Profiles(profileName)
+            state.Profile = profileName
+            Dim scanner As New cls_ScanController(TargetList(profile), profile.SNMPTimeout, profile.MaxThreads, profile.CommunityStrings, profile.EnablePJL, profile.SNMPRetries, profile.MaskPhoneNumber, profile.WebPageTimeout, profile.SNMP3Enabled, profile.SNMP3Context, profile.SNMP3Authentication, profile.SNMP3Hash, profile.SNMP3Privacy, profile.SNMP3Encryption, profile.SNMP3User, profile.SNMP3UserPassword, profile.SNMP3EncryptionPassword)
+            Dim done As New ManualResetEvent(False)
+            AddHandler scanner.Scan_AddItem_Dict, Sub(item) client.Outgoing.AddScanItem(New DeviceMetricCollection(item))
+            AddHandler scanner.ScanComplete, Sub() done.Set()
+            scanner.StartScan()
+            done.WaitOne()
+            state.ScanState = SyncState.Completed
+            client.RemoteState.ScanState = SyncState.Completed
+
+            Dim queue As String = AppPaths.GetExecutablePath() & My.Resources.DirMarker
+            IO.Directory.CreateDirectory(queue)
+            IO.File.WriteAllText(queue & "\" & profileName & Now.ToString("yyyyMMddHHmmssfff") & ".pfd", client.Outgoing.FileContents(True, _settings.EncryptionKey, False))
+            client.Outgoing.NewScan(_settings.WebServiceURL, profile.MaskHostPrivateInfo)
+
+            state.TransmissionState = SyncState.Active
+            Dim ok As Boolean = New TransferManager(_settings).UploadPendingFiles().Values.All(Function(r) r IsNot Nothing AndAlso r.Status = DCAResponse.TransferResultStatus.OK)
+            state.TransmissionState = If(ok, SyncState.Completed, SyncState.Failed)
+            If ok Then client.LastSuccess = Now
+        Catch ex As Exception
+            _log.LogError("Scan of profile {0} failed: {1}", profileName, ex)
+            state.ScanState = SyncState.Failed
+            client.RemoteState.ScanState = SyncState.Failed
+        Finally
+            client.LastAttempt = Now
+            client.IsPaused = False
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The profile's scan list as addresses: single addresses and host names as they are, ranges
+    ''' (a-b) and wildcards (a.b.c.*) spelled out, entries in parentheses left out; then the
+    ''' addresses that sent traps.
+    ''' </summary>
+    Private Shared Function TargetList(ByVal profile As DCASettings.Profile) As String()
+        Dim targets As New List(Of String), excluded As New List(Of String)
+        For Each rule As AddressRule In AddressRule.ParseAll(profile.MainIPList)
+            Dim addresses As New List(Of String)
+            Select Case rule.Kind
+                Case AddressRule.AddressRuleKind.Range
+                    addresses.AddRange(New IPAddressRange(rule.Value.Split("-"c)(0), rule.Value.Split("-"c)(1)).Select(Function(a) a.ToString))
+                Case AddressRule.AddressRuleKind.Wildcard
+                    Dim net As String = rule.Value.Substring(0, rule.Value.LastIndexOf("."c) + 1)
+                    addresses.AddRange(New IPAddressRange(net & "0", net & "255").Select(Function(a) a.ToString))
+                Case Else
+                    addresses.Add(rule.Value)
+            End Select
+            If rule.IsParenthesized Then excluded.AddRange(addresses) Else targets.AddRange(addresses)
+        Next
+        targets.AddRange(AddressCollector.TakeAddresses().Select(Function(a) a.ToString))
+        Return targets.Except(excluded).Distinct().ToArray()
+    End Function
+
+End Class
