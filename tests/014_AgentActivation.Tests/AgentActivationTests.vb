@@ -43,7 +43,10 @@ Public Class AgentActivationTests
         Public Sub New(ByVal enabled As Boolean)
             CommandsEnabled = enabled
         End Sub
-        Public Function RunStoredCommands() As Boolean
+        Public Function RunStored(ByVal ParamArray commands As SemaphoreCommandData()) As Boolean
+            For Each command As SemaphoreCommandData In commands
+                CommandStore.AddReceived(command)
+            Next
             Return ExecuteCommands(CollectReadyCommands())
         End Function
     End Class
@@ -57,22 +60,18 @@ Public Class AgentActivationTests
     Public Sub StoredCommandsAreDispatchedAndMoved()
         UseNewStores()
         Try
+            Dim disabled As New SemaphoreCommandUpdateSettingData() With {.Id = Guid.NewGuid(), .TypeID = SemaphoreCommandTypeEnum.UpdateSetting, .Key = "WebServiceTimeout", .Value = "99"}
+            Call New StoredCommandRunner(False).RunStored(disabled)
+            Assert.NotEqual(99, DCASettings.GetInstance().WebServiceTimeout)
+            Assert.True(New SemaphoreDataStorage().Failed.ContainsKey(disabled.Id))
+
             Dim setting As New SemaphoreCommandUpdateSettingData() With {.Id = Guid.NewGuid(), .TypeID = SemaphoreCommandTypeEnum.UpdateSetting, .Key = "WebServiceTimeout", .Value = "4321"}
             Dim other As New SemaphoreCommandGuardianData() With {.Id = Guid.NewGuid()}
-            Dim store As New SemaphoreDataStorage()
-            store.AddReceived(setting)
-            store.AddReceived(other)
-            Assert.True(New StoredCommandRunner(True).RunStoredCommands())
+            Assert.True(New StoredCommandRunner(True).RunStored(setting, other))
             Assert.Equal(4321, DCASettings.GetInstance().WebServiceTimeout)
             Dim after As New SemaphoreDataStorage()
             Assert.Empty(after.Received)
             Assert.True(after.Succeeded.ContainsKey(setting.Id) AndAlso after.Succeeded.ContainsKey(other.Id))
-
-            Dim disabled As New SemaphoreCommandUpdateSettingData() With {.Id = Guid.NewGuid(), .TypeID = SemaphoreCommandTypeEnum.UpdateSetting, .Key = "WebServiceTimeout", .Value = "99"}
-            after.AddReceived(disabled)
-            Call New StoredCommandRunner(False).RunStoredCommands()
-            Assert.Equal(4321, DCASettings.GetInstance().WebServiceTimeout)
-            Assert.True(New SemaphoreDataStorage().Failed.ContainsKey(disabled.Id))
         Finally
             File.Delete(SemaphoreDataStorage.FullFileName.Replace("\", "/"))
         End Try

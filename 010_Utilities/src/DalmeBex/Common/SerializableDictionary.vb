@@ -41,7 +41,7 @@ Namespace DalmeBex.Common
             Return Nothing
         End Function
 
-        Public Sub ReadXml(ByVal reader As XmlReader) Implements IXmlSerializable.ReadXml
+        Public Overridable Sub ReadXml(ByVal reader As XmlReader) Implements IXmlSerializable.ReadXml
             Dim keySerializer As New XmlSerializer(GetType(TKey))
             Dim valueSerializer As New XmlSerializer(GetType(TValue))
             Dim isEmpty As Boolean = reader.IsEmptyElement
@@ -64,7 +64,7 @@ Namespace DalmeBex.Common
             reader.ReadEndElement()
         End Sub
 
-        Public Sub WriteXml(ByVal writer As XmlWriter) Implements IXmlSerializable.WriteXml
+        Public Overridable Sub WriteXml(ByVal writer As XmlWriter) Implements IXmlSerializable.WriteXml
             Dim keySerializer As New XmlSerializer(GetType(TKey))
             Dim valueSerializer As New XmlSerializer(GetType(TValue))
 

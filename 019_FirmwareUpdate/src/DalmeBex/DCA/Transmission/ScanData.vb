@@ -351,9 +351,9 @@ Namespace DalmeBex.DCA.Transmission
                     'ReadXml is called be sure to repsect it's contract
                     'And clean up the reader as you're supposed to.
                 End If
-                ' The subtree reader leaves the outer reader on Data's end tag. This call consumes
-                ' it so the serializer goes on at the next sibling.
-                reader.ReadEndElement()
+                ' The subtree reader leaves the outer reader on Data's end tag, and an empty Data
+                ' has none; either is consumed so the serializer goes on at the next sibling.
+                If reader.IsEmptyElement Then reader.Read() Else reader.ReadEndElement()
             Catch ex As Exception
                 Throw ex
             End Try
