@@ -1,3 +1,4 @@
+' Stand-in for the server's SOAP web services (activation, PFE_WS, semaphore): a small HTTP listener on 127.0.0.1 for the tests.
 Imports System.IO
 Imports System.Net
 Imports System.Net.Sockets
