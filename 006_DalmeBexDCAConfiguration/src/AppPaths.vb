@@ -26,8 +26,12 @@ Namespace Global.DalmeBex.DCA
             Return GetDataDirectory()
         End Function
 
+        ''' <summary>
+        ''' The transmit folder (data_queue), where scan files wait to be sent. TransferManager
+        ''' names its folders and files by this path and suffixes from its absent string table.
+        ''' </summary>
         Public Shared Function GetAppDataSubDir() As String
-            Return GetDataDirectory()
+            Return GetDataDirectory() & "\data_queue"
         End Function
 
         ''' <summary>Creates the data folders that are missing.</summary>

@@ -111,12 +111,12 @@ Public Class DCAService
         Dim targets As New List(Of String), excluded As New List(Of String)
         For Each rule As AddressRule In AddressRule.ParseAll(profile.MainIPList)
             Dim addresses As New List(Of String)
+            Dim net As String = rule.Value.Substring(0, rule.Value.LastIndexOf("."c) + 1)
             Select Case rule.Kind
                 Case AddressRule.AddressRuleKind.Range
-                    addresses.AddRange(New IPAddressRange(rule.Value.Split("-"c)(0), rule.Value.Split("-"c)(1)).Select(Function(a) a.ToString))
+                    addresses.AddRange(New Utilities.IPAddressRange(rule.Value.Split("-"c)(0), rule.Value.Split("-"c)(1)).Cast(Of Object).Select(Function(a) a.ToString))
                 Case AddressRule.AddressRuleKind.Wildcard
-                    Dim net As String = rule.Value.Substring(0, rule.Value.LastIndexOf("."c) + 1)
-                    addresses.AddRange(New IPAddressRange(net & "0", net & "255").Select(Function(a) a.ToString))
+                    addresses.AddRange(New Utilities.IPAddressRange(net & "0", net & "255").Cast(Of Object).Select(Function(a) a.ToString))
                 Case Else
                     addresses.Add(rule.Value)
             End Select

@@ -257,7 +257,7 @@ Public Class SyncScheduler
         Catch ex As Exception
             ' An exception here abandons the remaining profiles for this tick; they are
             ' retried on the next one-second tick.
-            Log.LogToFile(My.Resources.ExOnSelect, ex)
+            Log.LogError(My.Resources.ExOnSelect, ex)
         Finally
             _scheduleMonitor.Enabled = True
         End Try

@@ -29,7 +29,7 @@ Public Class TransferClient
     ''' <summary>Sends the queued files; one result per file tried, in order.</summary>
     Public Function CheckForNewWork(ByVal deleteIfNotFound As Boolean) As Dictionary(Of String, ProfileTransferResult)
         Dim results As New Dictionary(Of String, ProfileTransferResult)
-        For Each sent As KeyValuePair(Of String, TransferResult) In New TransferManager(_settings).UploadPendingFiles(deleteIfNotFound)
+        For Each sent As KeyValuePair(Of String, TransferManager.TransferResult) In New TransferManager(_settings).UploadPendingFiles(deleteIfNotFound)
             If sent.Value Is Nothing Then Continue For
             Select Case sent.Value.Status
                 Case TransferResultStatus.OK
