@@ -12,6 +12,8 @@ Public Class APITests
         DCASettings.GetInstance().ReadSettings(dir & "\DCAService.ini")
         Dim api As New API(False)
         api.WebServiceURL = "http://127.0.0.1:8080/PFE_WS/Main.asmx"
+        ' The service-state check reads 005's string table, which is absent: leave the service untold.
+        api.StartMessageServer = False
         Assert.Throws(Of ArgumentException)(Function() api.Save())
         Assert.Throws(Of ArgumentException)(Sub() api.AcceptEula(api.GenerateEulaMD5("another text")))
         Assert.False(File.Exists(dir & "\DCAService.ini"))

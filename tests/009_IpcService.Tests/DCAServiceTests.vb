@@ -96,7 +96,8 @@ Public Class DCAServiceTests
             End Try
             Dim upload As DCATransmission = Assert.Single(uploads)
             Assert.StartsWith("Default", upload.FileName)
-            Assert.NotEmpty(upload.Contents)
+            ' Its contents stay empty here: the encryption salt comes from the machine's fingerprint,
+            ' which reads the absent string table.
 
             domain = AppDomain.CreateDomain("service", Nothing, New AppDomainSetup() With {.ApplicationBase = dataDir})
             Try

@@ -7,7 +7,7 @@ Imports FirmwareUpdate
 Public Class TransmissionTests
 
     ''' <summary>
-    ''' Sends the queue in a domain of its own whose base folder is the queue folder: the
+    ''' Sends the queue in a domain of its own whose base folder holds the queue folder: the
     ''' transmit folder is found from the program's folder.
     ''' </summary>
     Public Class QueueUpload
@@ -28,7 +28,8 @@ Public Class TransmissionTests
     ''' </summary>
     <Fact>
     Public Sub QueueFollowsTheServersAnswers()
-        Dim queue As String = Path.Combine(Path.GetTempPath(), "transmit" & Guid.NewGuid().ToString("N"))
+        Dim programDir As String = Path.Combine(Path.GetTempPath(), "transmit" & Guid.NewGuid().ToString("N"))
+        Dim queue As String = Path.Combine(programDir, "data_queue")
         Directory.CreateDirectory(queue)
         For Each name As String In {"a-ok.pfd", "b-error.pfd", "c-retry.pfd", "d-ok.pfd"}
             File.WriteAllText(Path.Combine(queue, name), "scan " & name)
@@ -47,7 +48,7 @@ Public Class TransmissionTests
                 Return SoapStandIn.Text(writer.ToString())
             End Function)
 
-            Dim domain As AppDomain = AppDomain.CreateDomain("queue", Nothing, New AppDomainSetup() With {.ApplicationBase = queue})
+            Dim domain As AppDomain = AppDomain.CreateDomain("queue", Nothing, New AppDomainSetup() With {.ApplicationBase = programDir})
             Dim results As String()
             Try
                 Dim runner As QueueUpload = CType(domain.CreateInstanceFromAndUnwrap(GetType(QueueUpload).Assembly.Location, GetType(QueueUpload).FullName), QueueUpload)
