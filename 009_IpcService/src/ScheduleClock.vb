@@ -16,7 +16,7 @@ Public Class ScheduleClock
 		' Calculate the next date that has passed using the RecurrencePattern
 		' Add the UTC offset back to the specified date/time and return it
 		Dim pattern As ScheduleParser = ScheduleParser.Parse(patternText, TimeZone.CurrentTimeZone.GetUtcOffset(Now), True)
-		' GetNextOccurrence is compared against DateTime.UtcNow, so the start is moved to UTC
+		' NextOccurrence is compared against DateTime.UtcNow, so the start is moved to UTC
 		' first; with an offset of -5 hours, 09:00 local becomes 14:00.
 		startTime = startTime.Add(TimeZone.CurrentTimeZone.GetUtcOffset(Now).Negate())
 
@@ -27,22 +27,22 @@ Public Class ScheduleClock
 		' Each branch rebuilds the parsed schedule with the shifted start time as its anchor.
 		If TypeOf pattern Is DailySchedule Then
 			Dim daily As New DailySchedule(DirectCast(pattern, DailySchedule).DayInterval, startTime)
-			nextRun = daily.GetNextOccurrence(DateTime.UtcNow)
+			nextRun = daily.NextOccurrence(DateTime.UtcNow)
 		ElseIf TypeOf pattern Is WeeklySchedule Then
-			Dim targetDay As DayOfWeek = DirectCast(pattern, WeeklySchedule).DayOfWeek
+			Dim targetDay As DayOfWeek = DirectCast(pattern, WeeklySchedule).Weekday
 			Dim weekly As New WeeklySchedule(DirectCast(pattern, WeeklySchedule).WeekInterval, targetDay, startTime)
-			nextRun = weekly.GetNextOccurrence(DateTime.UtcNow)
+			nextRun = weekly.NextOccurrence(DateTime.UtcNow)
 		ElseIf TypeOf pattern Is IntervalSchedule Then
 			Dim intervalValue As Integer = DirectCast(pattern, IntervalSchedule).IntervalValue
 			Dim intervalUnit As Integer = DirectCast(pattern, IntervalSchedule).IntervalUnit
 			Dim interval As New IntervalSchedule(intervalValue, intervalUnit, startTime)
-			nextRun = interval.GetNextOccurrence(DateTime.UtcNow)
+			nextRun = interval.NextOccurrence(DateTime.UtcNow)
 		ElseIf TypeOf pattern Is NthWeekdaySchedule Then
-			Dim offset As NthWeekdaySchedule.OffsetValue = DirectCast(pattern, NthWeekdaySchedule).Offset
-			Dim monthInterval As Integer = DirectCast(pattern, NthWeekdaySchedule).MonthInterval
-			Dim targetDay As DayOfWeek = DirectCast(pattern, NthWeekdaySchedule).DayOfWeek
+			Dim offset As NthWeekdaySchedule.OffsetValue = DirectCast(pattern, NthWeekdaySchedule).Ordinal
+			Dim monthInterval As Integer = DirectCast(pattern, NthWeekdaySchedule).Interval
+			Dim targetDay As DayOfWeek = DirectCast(pattern, NthWeekdaySchedule).Weekday
 			Dim nthWeekday As New NthWeekdaySchedule(offset, targetDay, monthInterval, startTime)
-			nextRun = nthWeekday.GetNextOccurrence(DateTime.UtcNow)
+			nextRun = nthWeekday.NextOccurrence(DateTime.UtcNow)
 		End If
 
 		' Re-adjust the value for the UTC offset
