@@ -134,13 +134,13 @@ Public Class ActivationControl : Implements IMainView
 
         Dim activationResponse As ActivationResponse = Nothing
         Dim settings As DCASettings = DCASettings.GetInstance
-        activationResponse = New ActivationClient(New DCAActivation(), nActivationProxy, settings.WebServiceTimeout, _
+        activationResponse = New ActivationWebServiceProxyHelper(New DCAActivation(), nActivationProxy, settings.WebServiceTimeout, _
             settings.ProxySettings).Activate(Me.txtPIN.Text, _
-                ClientInfoProvider.CreateDCAIdentification)
+                New Helpers.DCAInstance().ID)
 
         Dim errorMessage As String = ""
         Select Case activationResponse.Result
-            Case WebServiceResultCodeEnum.Successful
+            Case WebServiceResultCodeEnum.Success
                 WriteOutput(lang.T("Activation Succeeded. Attempting to write configuration file..."), lblStatus)
                 settings.EncryptionKey = activationResponse.SharedSecret
                 settings.WebServiceURL = nServerURL
@@ -154,13 +154,13 @@ Public Class ActivationControl : Implements IMainView
                 If CollectionHelper.isListEmpty(settings.Profiles("Default").MainIPList) Then settings.Profiles("Default").MainIPList = settings.DiscoveredEndpoints
 
                 Dim configCreated As Boolean = DCASettings.Commit()
-                Dim xmlCreated As Boolean = ServiceRestarter.CreateXML
+                Dim xmlCreated As Boolean = ServiceRestarter.SyncRemoteConfig
 
                 ' Notification is attempted only when the message server is enabled in settings.
                 If settings.StartMessageServer Then
                     Try
                         Dim messageClient As IDcaService = Activator.GetObject(GetType(IDcaService), "ipc://dcaserver/remote")
-                        messageClient.NotifyConfigChange()
+                        messageClient.GetSettings()
                     Catch
                         ' A notification failure is only logged, so the activation still ends as
                         ' successful.
@@ -173,24 +173,24 @@ Public Class ActivationControl : Implements IMainView
                 ' This flag is set only here, and RunWorkerCompleted reports it through
                 ' ActivationSucceeded.
                 _cancel = True
-            Case WebServiceResultCodeEnum.errPINInUse
+            Case WebServiceResultCodeEnum.AlreadyActivated
                 errorMessage = lang.T("Activation failed: This PIN has been used to activate another {0}.", DCABranding.GetInstance.DCAName)
-            Case WebServiceResultCodeEnum.errPINExpired
+            Case WebServiceResultCodeEnum.ExpiredPIN
                 errorMessage = lang.T("Activation failed: the PIN entered has expired. Obtain a different PIN and try again.")
-            Case WebServiceResultCodeEnum.errNotActivated
+            Case WebServiceResultCodeEnum.NotYetActivated
                 errorMessage = lang.T("Activation failed: the {0} has not been activated yet.", DCABranding.GetInstance.DCAName)
-            Case WebServiceResultCodeEnum.errServer
+            Case WebServiceResultCodeEnum.ProgrammaticError
                 errorMessage = lang.T("Activation failed: An error has occurred on the PFE server.")
-            Case WebServiceResultCodeEnum.errPINInvalidFormat
+            Case WebServiceResultCodeEnum.WrongPIN
                 errorMessage = lang.T("Activation failed: The PIN is not in the correct format. Check the PIN code and try again.")
-            Case WebServiceResultCodeEnum.errPINDoesNotExist
+            Case WebServiceResultCodeEnum.UnDefinedPIN
                 errorMessage = lang.T("Activation failed: The PIN you entered does not exist on the PFE server. Check the PIN code and try again.")
             Case Else
                 errorMessage = lang.T("Activation failed: An undefined error has occurred during activation, please try again. Obtaining a new PIN may solve this issue.")
         End Select
         ' Every non-successful result, including unknown codes, shows a dialog and logs the code
         ' with the server's comment.
-        If Not activationResponse.Result = WebServiceResultCodeEnum.Successful Then
+        If Not activationResponse.Result = WebServiceResultCodeEnum.Success Then
             Dim tmpRes As System.Windows.Forms.DialogResult = (New MessageDialog(exclamation_icon, _
                                                     lang.T("Activation"), exclamation_icon_large, errorMessage, _
                                                     MessageDialog.DialogButtons.OkOnly2)).ShowDialog()
@@ -237,7 +237,7 @@ Public Class ActivationControl : Implements IMainView
         Return controls
     End Function
 
-    Public Function GetLocalizableComponents() As System.Collections.Generic.List(Of Object) Implements IMainView.GetLocalizableComponents
+    Public Function GetLocalizableComponents() As System.Collections.Generic.List(Of Object) Implements IMainView.GetExtraLocalizable
         Return Nothing
     End Function
 

@@ -21,7 +21,7 @@ Public Partial Class AgentManagementForm
     Private Delegate Sub AgentConfigHandler(ByVal IP As String, ByVal configs As AgentConfiguration)
     Private Delegate Sub CompletionHandler(ByVal success As Boolean)
     Private Delegate Sub RefreshHandler()
-    Private Delegate Sub LocateInvoker(ByVal locateStructures As AgentEngine.AgentTarget)
+    Private Delegate Sub LocateInvoker(ByVal locateStructures As AgentScanner.AgentInfo)
     Private Delegate Sub ShutdownHandler()
 
     ''' <summary>

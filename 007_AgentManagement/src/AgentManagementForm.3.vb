@@ -68,7 +68,7 @@ Partial Public Class AgentManagementForm
             ' HandleItemChecked.
             RemoveHandler lvData.ItemChecked, AddressOf HandleItemChecked
             ' The timeout comes from the current profile's LocalAgentTimeout.
-            Dim LpaFound As List(Of AgentScanModels.AgentScanResult) = engine.SendMultiRequest(AgentScanModels.AgentCommands.GetInfo, ipList, scanSettings, DCASettings.Profiles.Item(DCASettings.CurrentProfile).LocalAgentTimeout, _sortOrder, True)
+            Dim LpaFound As List(Of AgentScanner.AgentInfo) = engine.SendMultiRequest(AgentScanner.AgentCommands.Locate, ipList, scanSettings, DCASettings.Profiles.Item(DCASettings.CurrentProfile).LocalAgentTimeout, _sortOrder, True)
             SetBottomToolbarEnabled(False)
             _cancelRequested = False
             ' Menu items are found by their translated caption, so these strings must match the
@@ -164,7 +164,7 @@ Partial Public Class AgentManagementForm
             If resultsList.Count > 0 Then  'If Results List contains items
                 ' IPs that returned errors are first pushed through the engine with a fixed 500
                 ' timeout and default scan options.
-                Dim LpaFound As List(Of AgentScanModels.AgentScanResult) = engine.SendMultiRequest(AgentScanModels.AgentCommands.PushInstall, resultsList, New AgentScanModels.ScanOptions, 500, _sortOrder, True) 'push agent install to ip's with errors
+                Dim LpaFound As List(Of AgentScanner.AgentInfo) = engine.SendMultiRequest(AgentScanner.AgentCommands.Locate, resultsList, New AgentScanModels.ScanOptions, 500, _sortOrder, True) 'push agent install to ip's with errors
                 ' This adds to the caller's list. Those IPs also get a thread below, and an IP in
                 ' both lists gets two.
                 ipList.AddRange(resultsList)
@@ -370,8 +370,8 @@ Partial Public Class AgentManagementForm
                             tsBottomGetData.Enabled = True
                             ' The version gates use only that first installed item: Configure
                             ' needs 4.1.2 or later and Get Log Files needs 4.0.5 or later.
-                            scriptManagerMenuItem.Enabled = lvLine.Entry.LPAData.AgentVersion >= New Version(4, 1, 2)
-                            getLogsMenuItem.Enabled = lvLine.Entry.LPAData.AgentVersion >= New Version(4, 0, 5)
+                            scriptManagerMenuItem.Enabled = lvLine.Entry.HostInfo.AgentVersion >= New Version(4, 1, 2)
+                            getLogsMenuItem.Enabled = lvLine.Entry.HostInfo.AgentVersion >= New Version(4, 0, 5)
                             Exit For
                         End If
                     Next

@@ -185,7 +185,7 @@ Partial Public Class AgentManagementForm
         StartConfigurationSet(ipAddress, data)
     End Sub
 
-    Private Sub UpdateLocatedHost(ByVal printDevice As AgentEngine.AgentTarget) Handles _
+    Private Sub UpdateLocatedHost(ByVal printDevice As AgentScanner.AgentInfo) Handles _
         engine.FoundPrintDevice
         If Me.lvData.InvokeRequired Then
             If Not Me.IsDisposed Then
@@ -206,13 +206,13 @@ Partial Public Class AgentManagementForm
                 With Localizer.GetTranslator()
                     Try
                         Dim details As New AgentListItem(printDevice)
-                        If Not printDevice.Agent Is Nothing AndAlso Not printDevice.Configuration.AgentVersion Is Nothing Then
-                            details.SecondaryText = .Translate("Installed ") + (printDevice.Configuration.AgentVersion.ToString)
+                        If Not printDevice.HostInfo Is Nothing AndAlso Not printDevice.HostInfo.AgentVersion Is Nothing Then
+                            details.SecondaryText = .Translate("Installed ") + (printDevice.HostInfo.AgentVersion.ToString)
                             lvData.AddFailedItem(details)
                         Else
                             details.SecondaryText = .Translate("Not Installed")
                         End If
-                        Log.Information(String.Format(details.SecondaryText & ", IP: {0}", printDevice.IPAddress))
+                        Log.Information(String.Format(details.SecondaryText & ", IP: {0}", printDevice.RequestText))
 
                         If Not Me.lvData.Items.ContainsKey(details.Text) Then
                             Dim newItem As ListViewItem = Me.lvData.Items.Add(details)
@@ -268,7 +268,7 @@ Partial Public Class AgentManagementForm
         End If
     End Sub
 
-    Private Sub UpdateDeviceDetails(ByVal ipAddress As String, ByVal d As FindPrinter.DeviceDetails) Handles _
+    Private Sub UpdateDeviceDetails(ByVal ipAddress As String, ByVal d As DeviceDetails) Handles _
         engine.GoingToGetSnmpDescription
         If Me.lvData.InvokeRequired Then
             If Not Me.IsDisposed Then
@@ -278,18 +278,18 @@ Partial Public Class AgentManagementForm
 
                     With d
                         If d IsNot Nothing Then
-                            If Not String.IsNullOrEmpty(.Description) Then
-                                If .Description = "Unknown" Then
-                                    d.Description = Localizer.GetTranslator().Translate("Unknown")
+                            If Not String.IsNullOrEmpty(.StatusText) Then
+                                If .StatusText = "Unknown" Then
+                                    d.StatusText = Localizer.GetTranslator().Translate("Unknown")
                                 End If
-                                If .Description = "Timed out" Then
-                                    d.Description = Localizer.GetTranslator().Translate("Timed out")
+                                If .StatusText = "Timed out" Then
+                                    d.StatusText = Localizer.GetTranslator().Translate("Timed out")
                                 End If
-                                If .Description.StartsWith("Printer, Name:") Then
-                                    .Description = .Description.Replace("Printer, Name:", Localizer.GetTranslator().Translate("Printer, Name:"))
+                                If .StatusText.StartsWith("Printer, Name:") Then
+                                    .StatusText = .StatusText.Replace("Printer, Name:", Localizer.GetTranslator().Translate("Printer, Name:"))
                                 End If
-                                If .Description.StartsWith("SNMP device (printer, router, etc.), Name:") Then
-                                    .Description = .Description.Replace("SNMP device (printer, router, etc.), Name:", Localizer.GetTranslator().Translate("SNMP device (printer, router, etc.), Name:"))
+                                If .StatusText.StartsWith("SNMP device (printer, router, etc.), Name:") Then
+                                    .StatusText = .StatusText.Replace("SNMP device (printer, router, etc.), Name:", Localizer.GetTranslator().Translate("SNMP device (printer, router, etc.), Name:"))
                                 End If
                             End If
                         End If

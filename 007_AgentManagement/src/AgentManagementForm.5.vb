@@ -19,7 +19,7 @@ Partial Public Class AgentManagementForm
     ''' <summary>
     ''' Called from a worker thread when resolving the framework of an address.
     ''' </summary>
-    Private Sub ReportProgress(ByVal address As String, ByVal frameworkInfo As FrameworkModels.FrameworkInfo) Handles engine.FrameworkResolved
+    Private Sub ReportProgress(ByVal address As String, ByVal frameworkInfo As FrameworkInfo) Handles engine.FrameworkResolved
         ' Workers raise this event, so the work is marshalled onto the UI thread, and the counter
         ' is bumped once per resolved address.
         If lvData.InvokeRequired Then
@@ -129,17 +129,17 @@ Partial Public Class AgentManagementForm
         End If
     End Sub
 
-    Private Sub HandleScanFailure(ByVal scanResult As AgentScanModels.AgentScanResult) Handles engine.IPScanFailed
+    Private Sub HandleScanFailure(ByVal scanResult As AgentScanner.AgentInfo) Handles engine.IPScanFailed
         Dim textTranslator As Translator = Translator.GetTranslator()
         Dim message As String = textTranslator.Translate("The scan has failed.")
         ' Precedence: timeout first, then data with zero devices, meaning no printers and not an
         ' error, then data that could not be read; anything else keeps the generic text.
-        If scanResult.FailureReason = LocalScanner.ScanOutcome.ErrorCode.TimedOut Then
+        If scanResult.Status = Support.RingBuffer.ScanStatus.TimedOut Then
             message = textTranslator.Translate("Local scan has timed out. Try increasing your Local Agent timeout in the {0} configuration form.", DCABranding.GetInstance().DCAName)
             Log.Warn(message)
         Else
-            If Not IsNothing(scanResult.Data) Then
-                If scanResult.Data.DeviceCount <= 0 Then
+            If Not IsNothing(scanResult.Locate2) Then
+                If scanResult.Locate2.DeviceCount <= 0 Then
                     'No error
                     message = textTranslator.Translate("There are no printers at this IP")
                     Log.Debug(message)
@@ -152,7 +152,7 @@ Partial Public Class AgentManagementForm
             End If
         End If
         ' Running is the case that writes the message to the row's TertiaryText.
-        Me.UpdateListItem(AgentStatus.Running, scanResult.Address, message)
+        Me.UpdateListItem(AgentStatus.Running, scanResult.RequestText, message)
         textTranslator = Nothing
     End Sub
 
@@ -195,7 +195,7 @@ Partial Public Class AgentManagementForm
                 Dim toolbarState As Boolean = UpdateToolbarState(False)
                 SetBottomToolbarEnabled(True)
 
-                DeviceScanner.IsScanning = False
+                AgentEngine.IsScanning = False
                 tsTopScanAll.Enabled = True
                 tsTopCancel.Enabled = False
                 tsProgressBar.Value = 0
@@ -292,14 +292,14 @@ Partial Public Class AgentManagementForm
                                 ' dropped.
                                 DirectCast(lvData.Items(address), AgentListItem).Version = CType(value, String)
                             Case AgentStatus.Failed
-                                DirectCast(lvData.Items(address), AgentListItem).Product = CType(value, DeviceScanner.DeviceDetails)
+                                DirectCast(lvData.Items(address), AgentListItem).Product = CType(value, DeviceDetails)
                                 If value IsNot Nothing Then
                                     ' Success and isSNMP_Device are resolved at run time on the
                                     ' Object value; both can hold, adding the row to both lists.
-                                    If value.Success Then
+                                    If value.IsReachable Then
                                         lvData.AddRunningItem(CType(lvData.Items(address), AgentListItem))
                                     End If
-                                    If value.isSNMP_Device Then
+                                    If value.IsFlagged Then
                                         lvData.AddCompletedItem(CType(lvData.Items(address), AgentListItem))
                                     End If
                                 End If
@@ -308,12 +308,12 @@ Partial Public Class AgentManagementForm
                             Case AgentStatus.Running
                                 DirectCast(lvData.Items(address), AgentListItem).TertiaryText = CType(value, String)
                             Case AgentStatus.Cancelled
-                                DirectCast(lvData.Items(address), AgentListItem).FrameworkInfo = CType(value, FrameworkModels.FrameworkInfo)
-                                If (value IsNot Nothing AndAlso value.Success) Then
+                                DirectCast(lvData.Items(address), AgentListItem).FrameworkInfo = CType(value, FrameworkInfo)
+                                If (value IsNot Nothing AndAlso value.Succeeded) Then
                                     ' Rows are added only when the first framework entry reports a
                                     ' version above zero; an empty entry list throws and is
                                     ' swallowed.
-                                    If value.FrameEntries.Entries(0).Version > 0 Then
+                                    If value.Versions._entries(0).Version > 0 Then
                                         lvData.AddItem(CType(lvData.Items(address), AgentListItem))
                                     End If
                                 End If

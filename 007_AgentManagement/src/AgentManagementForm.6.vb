@@ -47,8 +47,8 @@ Partial Public Class AgentManagementForm
             ' runs do not reach it.
             RemoveHandler lvData.ItemChecked, AddressOf HandleItemChecked
 
-            Dim devList As List(Of AgentEngine.AgentTarget) = _
-                    engine.getDeviceList(AgentEngine.AgentCommands.configure, _
+            Dim devList As List(Of AgentScanner.AgentInfo) = _
+                    engine.getDeviceList(AgentScanner.AgentCommands.Locate, _
                     iplist, configData, _
                     CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile).LocalAgentTimeout, _
                     _sortOrder, True)
@@ -57,7 +57,7 @@ Partial Public Class AgentManagementForm
 
     Private Sub StartLocalScan(ByVal listItems As ICollection)
 
-        Dim devList As New List(Of AgentEngine.AgentTarget)
+        Dim devList As New List(Of AgentScanner.AgentInfo)
 
         _pendingHosts = New List(Of String)
 
@@ -65,9 +65,9 @@ Partial Public Class AgentManagementForm
         ' Located hosts with no devices get a warning in the list. Entries without DeviceInfo, or
         ' not located, are skipped with no message.
         For Each item As AgentListItem In listItems
-            If item.Entry.DeviceInfo IsNot Nothing Then
-                If item.Entry.DeviceInfo.isLocated Then
-                    If item.Entry.DeviceInfo.DeviceCount >= 1 Then
+            If item.Entry.Locate2 IsNot Nothing Then
+                If item.Entry.Locate2.isLocated Then
+                    If item.Entry.Locate2.DeviceCount >= 1 Then
                         devList.Add(item.Entry)
                         item.TertiaryText = _
                             Localizer.GetTranslator().getTranslation("Performing Local Device Scan", New String() {})
@@ -84,7 +84,7 @@ Partial Public Class AgentManagementForm
         Next
 
         Dim CurrentProfile As DCASettings.Profile = CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile)
-        Dim devResult As List(Of AgentEngine.AgentTarget) = _
+        Dim devResult As List(Of AgentScanner.AgentInfo) = _
                         engine.locateDevices(devList, _
                         CurrentProfile.LocalAgentTimeout, _
                         CurrentProfile.MaxThreads, True)
@@ -111,8 +111,8 @@ Partial Public Class AgentManagementForm
             tsTopScanAll.Enabled = False
             tsTopCancel.Enabled = True
             RemoveHandler lvData.ItemChecked, AddressOf HandleItemChecked
-            Dim devicelist As List(Of AgentEngine.AgentTarget) = _
-                    engine.getDeviceList(AgentEngine.AgentCommands.getConfiguration, _
+            Dim devicelist As List(Of AgentScanner.AgentInfo) = _
+                    engine.getDeviceList(AgentScanner.AgentCommands.GetConfigure, _
                     iplist, New AgentEngine.ScanOptions(), _
                     CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile).LocalAgentTimeout, _
                     _sortOrder, True)
@@ -125,7 +125,7 @@ Partial Public Class AgentManagementForm
     ''' </summary>
     Private Sub StartConfigurationSet(ByVal Text As String, ByVal config As LocalTransmission.AgentConfiguration)
 
-        Dim listItems As New List(Of AgentEngine.AgentTarget)
+        Dim listItems As New List(Of AgentScanner.AgentInfo)
 
         If lvData.Items.ContainsKey(Text) Then
             Dim configItem As AgentListItem = CType(lvData.Items(Text), AgentListItem)
@@ -148,7 +148,7 @@ Partial Public Class AgentManagementForm
             tsTopScanAll.Enabled = False
             tsTopCancel.Enabled = True
             RemoveHandler lvData.ItemChecked, AddressOf HandleItemChecked
-            Dim devicelist As List(Of AgentEngine.AgentTarget) = _
+            Dim devicelist As List(Of AgentScanner.AgentInfo) = _
                     engine.setDeviceList(listItems, _
                     CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile).LocalAgentTimeout, _
                     _sortOrder)
@@ -182,11 +182,11 @@ Partial Public Class AgentManagementForm
         ' this assembly's version is strictly higher, for example 5.2 over 5.1. Equal or newer
         ' agents are left alone.
         For Each item As AgentListItem In listItems
-            If item.Entry.DeviceInfo Is Nothing Then
+            If item.Entry.Locate2 Is Nothing Then
                 ipstoinstall.Add(item.Text)
             Else
                 If mycurrentversion > _
-                item.Entry.localAgentInfo.AgentVersion Then
+                item.Entry.HostInfo.AgentVersion Then
                     ipstoupgrade.Add(item.Text)
                 End If
             End If
@@ -198,11 +198,11 @@ Partial Public Class AgentManagementForm
 
     Private Sub StartGetLog(ByVal agentItem As AgentListItem, ByVal date1 As Date)
 
-        Dim devList As New List(Of AgentEngine.AgentTarget)
+        Dim devList As New List(Of AgentScanner.AgentInfo)
         Dim myLog As New LocalTransmission.AgentLogInformation
         ' The log request object is attached to the entry before dispatch, so it carries the
         ' requested date to the agent.
-        agentItem.Entry.agentLog = myLog
+        agentItem.Entry.LogInformation = myLog
         myLog.LogDate = date1
         devList.Add(agentItem.Entry)
         Dim updateGUI As Boolean = UpdateToolbarState(False)
@@ -217,8 +217,8 @@ Partial Public Class AgentManagementForm
             tsTopScanAll.Enabled = False
             tsTopCancel.Enabled = True
             RemoveHandler lvData.ItemChecked, AddressOf HandleItemChecked
-            Dim devListing As List(Of AgentEngine.AgentTarget) = _
-                engine.getDeviceList(AgentEngine.AgentCommands.getLog, devList, _
+            Dim devListing As List(Of AgentScanner.AgentInfo) = _
+                engine.getDeviceList(AgentScanner.AgentCommands.GetLog, devList, _
                 New AgentEngine.ScanOptions(), _
                 CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile).LocalAgentTimeout, _
                 _sortOrder, True)
@@ -273,8 +273,8 @@ Partial Public Class AgentManagementForm
         Next
 
         If ips IsNot Nothing Then
-            Dim objResults As List(Of AgentEngine.AgentTarget) = _
-            engine.getDeviceList(AgentEngine.AgentCommands.uninstall, ips, New AgentEngine.ScanOptions(), 500, _sortOrder, True)
+            Dim objResults As List(Of AgentScanner.AgentInfo) = _
+            engine.getDeviceList(AgentScanner.AgentCommands.Uninstall, ips, New AgentEngine.ScanOptions(), 500, _sortOrder, True)
 
             ' Two seconds after starting the uninstall, the cached rows are sent to StartRelocate
             ' once.
@@ -360,7 +360,7 @@ Partial Public Class AgentManagementForm
 #Region " Public Methods "
 
     Public Function GetTopToolItems() As List(Of Object) _
-        Implements IMainView.GetTopToolItems
+        Implements IMainView.GetLocalizableControls
         ' The list is filled on the first call. Later calls return the same list instance
         ' unchanged.
         Static _cachedItems As New List(Of Object)
@@ -383,7 +383,7 @@ Partial Public Class AgentManagementForm
         Return _cachedItems
     End Function
 
-    Public Function GetListColumns() As List(Of Object) Implements IMainView.GetListColumns
+    Public Function GetListColumns() As List(Of Object) Implements IMainView.GetExtraLocalizable
         Static _cachedEntries As New List(Of Object)
 
         If _cachedEntries IsNot Nothing Then
@@ -415,7 +415,7 @@ Partial Public Class AgentManagementForm
         Return _cachedEntries
     End Function
 
-    Public Sub SaveLayout() Implements IMainView.SaveLayout
+    Public Sub SaveLayout() Implements IMainView.ApplyLocalization
         ' Any exception from collecting or updating translations is discarded, so this method
         ' never throws.
         Try 'Attempt to update translations
@@ -431,7 +431,7 @@ Partial Public Class AgentManagementForm
         End Try
     End Sub
 
-    Public Sub ApplyResourceText(ByVal caller As Object, ByVal text As String, Optional ByVal suppressLogging As Boolean = True) Implements IMainView.ApplyResourceText
+    Public Sub ApplyResourceText(ByVal caller As Object, ByVal text As String, Optional ByVal suppressLogging As Boolean = True) Implements IMainView.SetLocalizedText
 
     End Sub
 

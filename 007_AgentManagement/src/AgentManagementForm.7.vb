@@ -210,7 +210,7 @@ Partial Public Class AgentManagementForm
     Public Class AgentListItem
         Inherits ListViewItem
 
-        Private _componentEntry As AgentScanModels.AgentScanResult = New AgentScanModels.AgentScanResult()
+        Private _componentEntry As AgentScanner.AgentInfo = New AgentScanner.AgentInfo()
 
         Public Sub New()
 
@@ -220,9 +220,9 @@ Partial Public Class AgentManagementForm
         ''' Six cells are created up front because RefreshItem writes cells 3 to 5 by index; the
         ''' address is also the item key.
         ''' </summary>
-        Public Sub New(ByVal device As AgentScanModels.AgentScanResult)
-            MyBase.New(New String() {device.IPAddress, "", "", "", "", ""})
-            Name = device.IPAddress
+        Public Sub New(ByVal device As AgentScanner.AgentInfo)
+            MyBase.New(New String() {device.RequestText, "", "", "", "", ""})
+            Name = device.RequestText
             Me._componentEntry = device
             RefreshItem()
         End Sub
@@ -237,11 +237,11 @@ Partial Public Class AgentManagementForm
 
         End Sub
 
-        Public Property Entry() As AgentScanModels.AgentScanResult
+        Public Property Entry() As AgentScanner.AgentInfo
             Get
                 Return _componentEntry
             End Get
-            Set(ByVal value As AgentScanModels.AgentScanResult)
+            Set(ByVal value As AgentScanner.AgentInfo)
                 ' Exceptions from RefreshItem are swallowed, so the new value is still stored even
                 ' if the row is not redrawn.
                 Try
@@ -254,11 +254,11 @@ Partial Public Class AgentManagementForm
 
         Public Property Version() As String
             Get
-                Return _componentEntry.Hostname
+                Return _componentEntry.Hostname2
             End Get
             Set(ByVal value As String)
                 Try
-                    _componentEntry.Hostname = value
+                    _componentEntry.Hostname2 = value
                     RefreshItem()
                 Catch
                 End Try
@@ -312,11 +312,11 @@ Partial Public Class AgentManagementForm
 
         Public Property Product() As DeviceDetails
             Get
-                Return _componentEntry.CurrentScanner
+                Return _componentEntry.Device
             End Get
             Set(ByVal value As DeviceDetails)
                 Try
-                    _componentEntry.CurrentScanner = value
+                    _componentEntry.Device = value
                     RefreshItem()
                 Catch
                 End Try
@@ -325,7 +325,7 @@ Partial Public Class AgentManagementForm
 
         Public ReadOnly Property ProductDisplay() As String
             Get
-                Return GetProductName(_componentEntry.CurrentScanner)
+                Return GetProductName(_componentEntry.Device)
             End Get
         End Property
 
@@ -341,18 +341,18 @@ Partial Public Class AgentManagementForm
                         Return sResult
                 End Select
                 With scannerInfo
-                    If Not String.IsNullOrEmpty(.OSName) Then
-                        If String.IsNullOrEmpty(.OSVersion) Then
-                            sResult = .OSName
+                    If Not String.IsNullOrEmpty(.ComputerName) Then
+                        If String.IsNullOrEmpty(.Details) Then
+                            sResult = .ComputerName
                         Else
-                            sResult = Translator.GetTranslator().Translate("{0} version {1}", .OSName, .OSVersion)
+                            sResult = Translator.GetTranslator().Translate("{0} version {1}", .ComputerName, .Details)
                         End If
-                    ElseIf Not .CanUpdateScanner Then
-                        sResult = CStr(IIf(String.IsNullOrEmpty(.FirmwareVersion), "", .FirmwareVersion))
+                    ElseIf Not .IsReachable Then
+                        sResult = CStr(IIf(String.IsNullOrEmpty(.Details), "", .Details))
                     Else
                         sResult = CStr(IIf(String.IsNullOrEmpty(
-                                           .SystemDescription.ToString), "",
-                                           .SystemDescription.ToString))
+                                           .StatusText), "",
+                                           .StatusText))
                         ' The comparison ignores case, so "windows" or "Windows" also map to the
                         ' translated label.
                         If sResult.ToUpper.Equals("WINDOWS") Then
@@ -368,11 +368,11 @@ Partial Public Class AgentManagementForm
 
         Public Property FrameworkInfo() As FrameworkInfo
             Get
-                Return _componentEntry.CurrentDotNetDevice
+                Return _componentEntry.Result
             End Get
             Set(ByVal value As FrameworkInfo)
                 Try
-                    _componentEntry.CurrentDotNetDevice = value
+                    _componentEntry.Result = value
                     RefreshItem()
                 Catch
                 End Try
@@ -388,15 +388,15 @@ Partial Public Class AgentManagementForm
                 Dim oTranslator As Translator = Translator.GetTranslator()
                 Dim sResult As String = oTranslator.Translate("Unknown")
                 If FrameworkInfo IsNot Nothing Then
-                    Dim dn = FrameworkInfo.DotNetFramework.GetHighestInstalledVersion()
+                    Dim dn = FrameworkInfo.Versions.GetLatest()
                     Try
                         If dn Is Nothing OrElse dn Is Nothing Then
                             Return sResult
-                        ElseIf dn.MajorVersion <> -1 Then
-                            If dn.MajorVersion = 0 Then
+                        ElseIf dn.Version <> -1 Then
+                            If dn.Version = 0 Then
                                 sResult = oTranslator.Translate("Not Installed")
                             Else
-                                sResult = ".NET " & CStr(dn.MajorVersion) & IIf(dn.ServicePack > 0, " SP " & CStr(dn.ServicePack), "")
+                                sResult = ".NET " & CStr(dn.Version) & IIf(dn.ServicePack > 0, " SP " & CStr(dn.ServicePack), "")
                             End If
                         End If
                     Catch
@@ -412,8 +412,8 @@ Partial Public Class AgentManagementForm
         ''' </summary>
         Private Sub RefreshItem()
             With _componentEntry
-                Text = .IPAddress
-                Me.SubItems(3).Text = .Hostname
+                Text = .RequestText
+                Me.SubItems(3).Text = .Hostname2
                 Me.SubItems(4).Text = ProductDisplay
                 Me.SubItems(5).Text = FrameworkDisplay
 
@@ -422,15 +422,15 @@ Partial Public Class AgentManagementForm
                 Me.UseItemStyleForSubItems = False
                 ' Readiness colour: no version data is yellow, major 2 or above is green, 0 or 1
                 ' is red, and a negative major such as -1 is yellow.
-                If FrameworkInfo Is Nothing OrElse FrameworkInfo.DotNetFramework.GetHighestInstalledVersion() Is Nothing Then
+                If FrameworkInfo Is Nothing OrElse FrameworkInfo.Versions.GetLatest() Is Nothing Then
                     Me.SubItems(5).BackColor = Color.Yellow
                 Else
-                    Select Case FrameworkInfo.DotNetFramework.GetHighestInstalledVersion.MajorVersion >= 2
+                    Select Case FrameworkInfo.Versions.GetLatest.Version >= 2
                         Case True
                             Me.SubItems(5).BackColor = Color.LightGreen
                         Case Else
-                            Select Case FrameworkInfo.DotNetFramework.GetHighestInstalledVersion.MajorVersion < 2 AndAlso _
-                            FrameworkInfo.DotNetFramework.GetHighestInstalledVersion.MajorVersion >= 0
+                            Select Case FrameworkInfo.Versions.GetLatest.Version < 2 AndAlso _
+                            FrameworkInfo.Versions.GetLatest.Version >= 0
                                 Case True
                                     Me.SubItems(5).BackColor = Color.Red
                                 Case Else

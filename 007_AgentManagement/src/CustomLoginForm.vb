@@ -121,7 +121,7 @@ Partial Public Class CustomLoginForm
 
 #Region "Language Localization Handler"
 
-    Public Function GetInstances() As List(Of Object) Implements IMainView.GetInstances
+    Public Function GetInstances() As List(Of Object) Implements IMainView.GetLocalizableControls
         ' Static keeps this list across calls on the same instance, so Me is added once and later
         ' calls return the same list.
         Static lstControls As New List(Of Object)
@@ -132,12 +132,12 @@ Partial Public Class CustomLoginForm
         Return lstControls
     End Function
 
-    Public Function GetParentList() As System.Collections.Generic.List(Of Object) Implements IMainView.GetParentList
+    Public Function GetParentList() As System.Collections.Generic.List(Of Object) Implements IMainView.GetExtraLocalizable
         ' SaveLayout passes this Nothing on as the parent list.
         Return Nothing
     End Function
 
-    Public Sub SaveLayout() Implements IMainView.SaveLayout
+    Public Sub SaveLayout() Implements IMainView.ApplyLocalization
         Dim myLang As Localizer = Localizer.GetTranslator()
         Dim myData As Object = myLang.GetControlData(Me)
         myLang.SaveControlLayout(myData, Me.Name, GetInstances(), GetParentList())
@@ -149,7 +149,7 @@ Partial Public Class CustomLoginForm
         Me.SaveLayout()
     End Sub
 
-    Public Sub HandleMessage(ByVal sender As Object, ByVal e As String, Optional ByVal showMsg As Boolean = True) Implements IMainView.HandleMessage
+    Public Sub HandleMessage(ByVal sender As Object, ByVal e As String, Optional ByVal showMsg As Boolean = True) Implements IMainView.SetLocalizedText
     End Sub
 
 #End Region

@@ -235,7 +235,7 @@ Partial Public Class DateRepeatControl
     ''' convertTimeZone applies only to reading. It is passed on to ToScheduleString, and the setter
     ''' ignores it.
     ''' </summary>
-    Public Property RecurrenceText(Optional ByVal convertTimeZone As Boolean = True) As String
+    Public Default Property RecurrenceText(ByVal convertTimeZone As Boolean) As String
         Get
             Return BuildRecurrenceText(convertTimeZone)
         End Get
@@ -296,26 +296,26 @@ Partial Public Class DateRepeatControl
                 ' happens for any exception while building the rule.
                 Select Case selectedRecurrence.Index
                     Case recurChoices.Daily.Index 'DAILY
-                        Return New DailyRule(CInt(nudDaily.Value), startDate).ToScheduleString(convertTimeZone)
+                        Return New DailyRule(CInt(nudDaily.Value), startDate).Format(False)
                     Case recurChoices.Weekly.Index 'WEEKLY 
-                        Return New WeeklyRule(CInt(WeeklyWeeksNumeric.Value), WeekdayOptions.ConvertDay(cboWeeklyDays.SelectedIndex), startDate).ToScheduleString(convertTimeZone)
+                        Return New WeeklyRule(CInt(WeeklyWeeksNumeric.Value), WeekdayOptions.ConvertDay(cboWeeklyDays.SelectedIndex), startDate).Format(False)
                     Case recurChoices.Monthly.Index 'MONTHLY 
-                        Return New MonthlyRule(CInt(nudMonthlyDay.Value), CInt(nudMonthlyMonth.Value), startDate).ToScheduleString(convertTimeZone)
+                        Return New MonthlyRule(CInt(nudMonthlyDay.Value), CInt(nudMonthlyMonth.Value), startDate).Format(False)
                     Case recurChoices.Advanced.Index 'ADVANCED
                         ' Combo index 0 ("First") becomes offset 1 and index 4 ("Last") becomes 5.
                         ' The item order in OrdinalOptions must follow OffsetValue.
-                        Return New AdvancedRule(CType(cboAdvancedWeekNum.SelectedIndex + 1, AdvancedRule.OffsetValue), WeekdayOptions.ConvertDay(cboAdvancedWeekday.SelectedIndex), CInt(nudAdvancedMonths.Value), startDate).ToScheduleString(convertTimeZone)
+                        Return New AdvancedRule(CType(cboAdvancedWeekNum.SelectedIndex + 1, AdvancedRule.OffsetValue), WeekdayOptions.ConvertDay(cboAdvancedWeekday.SelectedIndex), CInt(nudAdvancedMonths.Value), startDate).Format(False)
                 End Select
             Else
                 Select Case selectedRecurrence.Index
                     Case recurChoices.Daily.Index 'DAILY
-                        Return New DailyRule(CInt(nudDaily.Value), Date.UtcNow).ToScheduleString(convertTimeZone)
+                        Return New DailyRule(CInt(nudDaily.Value), Date.UtcNow).Format(False)
                     Case recurChoices.Weekly.Index 'WEEKLY 
-                        Return New WeeklyRule(CInt(WeeklyWeeksNumeric.Value), WeekdayOptions.ConvertDay(cboWeeklyDays.SelectedIndex), Date.UtcNow).ToScheduleString(convertTimeZone)
+                        Return New WeeklyRule(CInt(WeeklyWeeksNumeric.Value), WeekdayOptions.ConvertDay(cboWeeklyDays.SelectedIndex), Date.UtcNow).Format(False)
                     Case recurChoices.Monthly.Index 'MONTHLY 
-                        Return New MonthlyRule(CInt(nudMonthlyDay.Value), CInt(nudMonthlyMonth.Value), Date.UtcNow).ToScheduleString(convertTimeZone)
+                        Return New MonthlyRule(CInt(nudMonthlyDay.Value), CInt(nudMonthlyMonth.Value), Date.UtcNow).Format(False)
                     Case recurChoices.Advanced.Index 'ADVANCED
-                        Return New AdvancedRule(CType(cboAdvancedWeekNum.SelectedIndex + 1, AdvancedRule.OffsetValue), WeekdayOptions.ConvertDay(cboAdvancedWeekday.SelectedIndex), CInt(nudAdvancedMonths.Value), Date.UtcNow).ToScheduleString(convertTimeZone)
+                        Return New AdvancedRule(CType(cboAdvancedWeekNum.SelectedIndex + 1, AdvancedRule.OffsetValue), WeekdayOptions.ConvertDay(cboAdvancedWeekday.SelectedIndex), CInt(nudAdvancedMonths.Value), Date.UtcNow).Format(False)
                 End Select
             End If
         Catch ex As Exception
@@ -361,10 +361,10 @@ Partial Public Class DateRepeatControl
                     ' weekday below must be assigned after this line.
                     cboRecur.SelectedIndex = recurChoices.Advanced.Index
                     With CType(schedule, AdvancedRule)
-                        nudAdvancedMonths.Value = .MonthInterval
+                        nudAdvancedMonths.Value = .Interval
                         ' This is the reverse of the +1 in BuildRecurrenceText: an Offset of 1
                         ' selects "First" (index 0) and 5 selects "Last" (index 4).
-                        cboAdvancedWeekNum.SelectedIndex = CInt(.Offset) - 1
+                        cboAdvancedWeekNum.SelectedIndex = CInt(.Ordinal) - 1
                         cboAdvancedWeekday.SelectedIndex = WeekdayOptions.ToIndex(.Weekday)
                         pnlAdvanced.Visible = True
                     End With
@@ -448,7 +448,7 @@ Partial Public Class DateRepeatControl
 
 #Region " cControl Methods "
 
-    Public Function GetPersistedControls() As List(Of Object) Implements IConfigView.GetPersistedControls
+    Public Function GetPersistedControls() As List(Of Object) Implements IConfigView.GetLocalizableControls
         ' A Static local in an instance method is kept per control instance. The list is filled on
         ' the first call, and later calls return that same list.
         Static persistedControls As New List(Of Object)
@@ -465,7 +465,7 @@ Partial Public Class DateRepeatControl
         Return persistedControls
     End Function
 
-    Public Function GetTranslatableControls() As List(Of Object) Implements IConfigView.GetTranslatableControls
+    Public Function GetTranslatableControls() As List(Of Object) Implements IConfigView.GetExtraLocalizable
         Static translatableControls As New List(Of Object)
         If translatableControls Is Nothing OrElse translatableControls.Count <= 0 Then
             With translatableControls
@@ -485,7 +485,7 @@ Partial Public Class DateRepeatControl
         Return translatableControls
     End Function
 
-    Public Sub LocalizeControls() Implements IConfigView.LocalizeControls
+    Public Sub LocalizeControls() Implements IConfigView.ApplyLocalization
         ' Any failure stops localization part way and is swallowed, which can leave some combos
         ' rebuilt and others not.
         Try
@@ -538,7 +538,7 @@ Partial Public Class DateRepeatControl
         End Try
     End Sub
 
-    Public Sub OnPropertyChanged(ByVal sender As Object, ByVal propertyName As String, Optional ByVal save As Boolean = True) Implements IConfigView.OnPropertyChanged
+    Public Sub OnPropertyChanged(ByVal sender As Object, ByVal propertyName As String, Optional ByVal save As Boolean = True) Implements IConfigView.SetLocalizedText
         'Nothing to save here
     End Sub
 

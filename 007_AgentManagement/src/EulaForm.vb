@@ -33,7 +33,7 @@ Public Class EulaForm
 
     Private Sub frmDCAEula_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         '********* LOAD EULA
-        Me.txtEULA.Text = EULA.GetText()
+        Me.txtEULA.Text = Helpers.Copyright.GetEulaText()
         Me.cmdAccept.Image = ResourceLoader.getImage("accept.png")
         Me.cmdDecline.Image = ResourceLoader.getImage("cancel.png")
         Me.cmdPrint.Image = ResourceLoader.getImage("printer.png")
@@ -51,12 +51,12 @@ Public Class EulaForm
     Public Event Accepted As AcceptedHandler
     Private Sub cmdAccept_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAccept.Click
         ' Stores the MD5 of the exact agreement text shown, then commits the settings.
-        DCASettings.GetInstance.MD5Eula = EULA.GetMD5()
+        DCASettings.GetInstance.MD5Eula = Helpers.StringFunctions.GetInstance.MD5(Helpers.Copyright.GetEulaText())
         Dim bCommit As Boolean = DCASettings.Commit()
-        ' Set before Dispose so the closing handler treats this as an accepted close rather than a
+        ' Set before Close so the closing handler treats this as an accepted close rather than a
         ' decline.
         Me.appClosedByUs = True
-        Me.Dispose()
+        Me.Close()
     End Sub
 
     Private Sub cmdClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClose.Click
@@ -73,7 +73,7 @@ Public Class EulaForm
         Dim PrintDialog As New PrintDialog
         PrintDialog.UseEXDialog = True
         If PrintDialog.ShowDialog() = DialogResult.OK Then
-            Dim pd As New PrintMe(EULA.GetText)
+            Dim pd As New PrintMe(Helpers.Copyright.GetEulaText())
             pd.pf = New Font("Arial", 12)
             pd.PrinterSettings = PrintDialog.PrinterSettings
             pd.Print()
@@ -86,7 +86,7 @@ Public Class EulaForm
     End Sub
 
 #Region " Printing "
-    Public Function GetPrintableControls() As List(Of Object) Implements IConfigView.GetPrintableControls
+    Public Function GetPrintableControls() As List(Of Object) Implements IConfigView.GetLocalizableControls
         ' Static keeps the list for this form instance, so txtEULA is added only on the first call
         ' and later calls return the same list.
         Static _list As List(Of Object) = New List(Of Object)
@@ -99,17 +99,17 @@ Public Class EulaForm
         End If
         Return _list
     End Function
-    Public Function GetIgnoredControls() As List(Of Object) Implements IConfigView.GetIgnoredControls
+    Public Function GetIgnoredControls() As List(Of Object) Implements IConfigView.GetExtraLocalizable
         Return Nothing
     End Function
-    Public Sub LocalizeControls() Implements IConfigView.LocalizeControls
+    Public Sub LocalizeControls() Implements IConfigView.ApplyLocalization
         Dim currentTranslator As Translator = Translator.GetTranslator()
         Dim controls As New List(Of Object)
         controls.AddRange(CType(Translator.GetControls(Me), List(Of Object)))
         controls.AddRange(CType(Translator.GetControls(Me.tsEULA), List(Of Object)))
         currentTranslator.TranslateControls(controls, Me.Name, GetPrintableControls(), GetIgnoredControls())
     End Sub
-    Public Sub Notify(ByVal target As Object, ByVal message As String, Optional ByVal show As Boolean = True) Implements IConfigView.Notify
+    Public Sub Notify(ByVal target As Object, ByVal message As String, Optional ByVal show As Boolean = True) Implements IConfigView.SetLocalizedText
 
     End Sub
 #End Region

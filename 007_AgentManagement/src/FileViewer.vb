@@ -202,7 +202,7 @@ Public Class FileViewer
             End If
         End If
     End Sub
-    Public Function GetControlCache() As List(Of Object) Implements IMainView.GetControlCache
+    Public Function GetControlCache() As List(Of Object) Implements IMainView.GetLocalizableControls
         ' A Static local in an instance method is kept per instance. It is filled on the first
         ' call and returned as is afterwards, unless the first fill left it empty.
         Static controlCache As New List(Of Object)
@@ -219,7 +219,7 @@ Public Class FileViewer
         If controlCache Is Nothing Then controlCache = New List(Of Object)
         Return controlCache
     End Function
-    Public Function GetTabPageCache() As List(Of Object) Implements IMainView.GetTabPageCache
+    Public Function GetTabPageCache() As List(Of Object) Implements IMainView.GetExtraLocalizable
         Static tabPageCache As New List(Of Object)
         If tabPageCache IsNot Nothing Then
             If tabPageCache.Count > 0 Then
@@ -234,14 +234,14 @@ Public Class FileViewer
         If tabPageCache Is Nothing Then tabPageCache = New List(Of Object)
         Return tabPageCache
     End Function
-    Public Sub PersistState() Implements IMainView.PersistState
+    Public Sub PersistState() Implements IMainView.ApplyLocalization
         Dim tr As Translator = Translator.GetTranslator()
         Dim controls As List(Of Object) = Translator.GetTextControls(Me)
         ' Me.Name is "PFFileViewer", set by the designer code, so translations are keyed by that
         ' name and not by the class name.
         tr.ApplyTranslations(controls, Me.Name, Me.GetControlCache(), Me.GetTabPageCache())
     End Sub
-    Public Sub ApplyState(ByVal TI As Object, ByVal Ver As String, Optional add2DictOfZero As Boolean = True) Implements IMainView.ApplyState
+    Public Sub ApplyState(ByVal TI As Object, ByVal Ver As String, Optional add2DictOfZero As Boolean = True) Implements IMainView.SetLocalizedText
 
     End Sub
 

@@ -12,7 +12,7 @@ Public Partial Class FileViewerForm
         fvExpanded.SetWindowMode(FileViewer.WindowMode.Expanded)
     End Sub
 
-    Public ReadOnly Property IsClosing() As Boolean Implements IMainView.IsClosing
+    Public ReadOnly Property IsClosing() As Boolean
         Get
             Return m_isClosing
         End Get
@@ -48,15 +48,15 @@ Public Partial Class FileViewerForm
         Me.Close()
     End Sub
 
-    Public Sub ShowFile(ByVal filePath As String, ByVal kind As FileViewer.ContentKind2) Implements IMainView.ShowFile
+    Public Sub ShowFile(ByVal filePath As String, ByVal kind As FileViewer.ContentKind2)
         fvExpanded.ShowContent(filePath, kind)
     End Sub
 
-    Public Sub LoadFile(ByVal filePath As String, ByVal kind As FileViewer.ContentKind2) Implements IMainView.LoadFile
+    Public Sub LoadFile(ByVal filePath As String, ByVal kind As FileViewer.ContentKind2)
         fvExpanded.DisplayContent(filePath, kind, False)
     End Sub
 
-    Public Function GetControls() As System.Collections.Generic.List(Of Object) Implements IMainView.GetControls
+    Public Function GetControls() As System.Collections.Generic.List(Of Object) Implements IMainView.GetLocalizableControls
         ' A Static local in an instance method is kept per form. It is filled on the first call,
         ' and later calls return the same list, so a caller that edits it changes the cache.
         Static cachedControls As New System.Collections.Generic.List(Of Object)
@@ -67,11 +67,11 @@ Public Partial Class FileViewerForm
 
         Return cachedControls
     End Function
-    Public Function CreateEmptyList() As System.Collections.Generic.List(Of Object) Implements IMainView.CreateEmptyList
+    Public Function CreateEmptyList() As System.Collections.Generic.List(Of Object) Implements IMainView.GetExtraLocalizable
         Return New System.Collections.Generic.List(Of Object)
     End Function
 
-    Public Sub ExportFileView() Implements IMainView.ExportFileView
+    Public Sub ExportFileView() Implements IMainView.ApplyLocalization
         ' Every exception is swallowed, so a failed export is never reported to the caller.
         Try
             Dim lang As Localizer = Localizer.GetTranslator()
@@ -81,7 +81,7 @@ Public Partial Class FileViewerForm
         End Try
     End Sub
 
-    Public Sub ShowNotice(ByVal sender As Object, ByVal message As String, Optional ByVal showDialog As Boolean = True) Implements IMainView.ShowNotice
+    Public Sub ShowNotice(ByVal sender As Object, ByVal message As String, Optional ByVal showDialog As Boolean = True) Implements IMainView.SetLocalizedText
 
     End Sub
 

@@ -24,7 +24,7 @@ Public Class LocalAgentConfigForm
     Public Delegate Sub ConfigurationsSavedHandler(ByVal ip As String, ByVal configurations As DalmeBex.DCA.ScanEngine.Local.LocalTransmission.AgentConfiguration)
     Public Event ConfigurationsSaved As ConfigurationsSavedHandler
 
-    Public ReadOnly Property HasSavedChanges() As Boolean Implements IMainView.HasSavedChanges
+    Public ReadOnly Property HasSavedChanges() As Boolean
         Get
             Return savedChanges
         End Get
@@ -52,7 +52,7 @@ Public Class LocalAgentConfigForm
     ''' <summary>
     ''' This view ignores notices.
     ''' </summary>
-    Public Sub ShowNotice(ByVal source As Object, ByVal message As String, Optional ByVal showDialog As Boolean = True) Implements IMainView.ShowNotice
+    Public Sub ShowNotice(ByVal source As Object, ByVal message As String, Optional ByVal showDialog As Boolean = True) Implements IMainView.SetLocalizedText
     End Sub
     Private Function HasUnsavedChanges() As Boolean
         Try
@@ -118,7 +118,7 @@ Public Class LocalAgentConfigForm
         Me.hostName = host
         Me.lblHostname.Text = host
     End Sub
-    Public Function GetExcludedValues() As List(Of Object)
+    Public Function GetExcludedValues() As List(Of Object) Implements IMainView.GetLocalizableControls
         Static excludedValues As New List(Of Object)
         If excludedValues IsNot Nothing Then
             If excludedValues.Count > 0 Then Return excludedValues
@@ -129,7 +129,7 @@ Public Class LocalAgentConfigForm
         End If
         Return excludedValues
     End Function
-    Public Function GetColumnNames() As List(Of Object)
+    Public Function GetColumnNames() As List(Of Object) Implements IMainView.GetExtraLocalizable
         ' Static in an instance method keeps one list per form, so the names are built only on the
         ' first call.
         Static columnNames As New List(Of Object)
@@ -152,7 +152,7 @@ Public Class LocalAgentConfigForm
         Return columnNames
     End Function
 
-    Public Sub SaveFormLayout()
+    Public Sub SaveFormLayout() Implements IMainView.ApplyLocalization
         Try
             Dim dockableControls As New List(Of Object)
             dockableControls.AddRange(DirectCast(Localizer.GetDockableControls(Me), List(Of Object)))

@@ -35,7 +35,7 @@ Partial Public Class MainForm
                 lstNetworkIPRanges.Items.Clear()
                 ' ListFromString may return Nothing, so AddRange is guarded; UpdatePendingCount
                 ' accepts Nothing.
-                Dim items As List(Of DeviceInfo) = DeviceInfo.ListFromString(.MainIPList)
+                Dim items As List(Of DeviceInfo) = DeviceInfo.ParseAll(.MainIPList)
                 If Not items Is Nothing Then lstNetworkIPRanges.Items.AddRange(items.ToArray)
                 UpdatePendingCount(items)
 
@@ -188,15 +188,15 @@ Partial Public Class MainForm
     ''' Downloads only when the user confirms and CheckInstaller returns True. Any exception is
     ''' swallowed, so the form keeps running and no error is shown.
     ''' </summary>
-    Private Sub ShowUpdatePrompt(ByVal updater As DcaEnums)
+    Private Sub ShowUpdatePrompt(ByVal updater As UpdateChecker)
         Try
             Dim Lang As Localizer = Localizer.GetTranslator()
 
             Dim strMessage As String = Lang.T("There is an update available. Would you like to update?") & ControlChars.NewLine & _
                                        Lang.T("Your Version: {0}", New AppVersion().Version.ToString()) & ControlChars.NewLine & _
-                                       Lang.T("Current Version: {0}", updater.ServerVersion.ToString()) & ControlChars.NewLine & _
+                                       Lang.T("Current Version: {0}", updater.LatestVersion.ToString()) & ControlChars.NewLine & _
                                        Lang.T("Update Changes: ") & ControlChars.NewLine & ControlChars.NewLine & _
-                                       updater.Changes
+                                       updater.Message
 
             Dim frmPopUp As New MessageDialog(_images.HelpImage, Lang.T("Update Available"),
                                              _images.HelpLargeImage, strMessage,
@@ -205,7 +205,7 @@ Partial Public Class MainForm
             Dim result As DialogResult = frmPopUp.ShowDialog
             ' The decision rests on ReturnValue, not on the DialogResult from ShowDialog.
             If frmPopUp.ReturnValue = MessageDialog.ConfirmResult.Confirmed Then
-                If updater.CheckInstaller Then
+                If updater.Status = UpdateChecker.VersionStatus.UpdateAvailable Then
                     Dim blnUpdateStatus = updater.DownloadInstaller(True)
                 End If
             End If
@@ -353,16 +353,16 @@ Partial Public Class MainForm
                 Select Case lstIPRanges.Count
                     Case Is > 0
                         For Each row As DeviceInfo In lstIPRanges
-                            If row.Type = DeviceInfo.IPType.Range Then
+                            If row.Kind = DeviceInfo.AddressRuleKind.Range Then
                                 'Disabled IPs are not counted.
-                                If Not row.Disabled Then
+                                If Not row.IsParenthesized Then
                                     'Range Count
-                                    Dim ipr As New IpRange(row.Range.Split("-"c)(0), row.Range.Split("-"c)(1))
+                                    Dim ipr As New Utilities.IPAddressRange(row.Value.Split("-"c)(0), row.Value.Split("-"c)(1))
                                     ' Only range entries check Disabled; every non-range entry
                                     ' adds 1 whether or not it is disabled. A range string without
                                     ' "-" throws here, the outer Try swallows it, and ScanPeriod
                                     ' gets the count summed before the bad row.
-                                    IPCount += ipr.Count
+                                    IPCount += ipr.AddressCount
                                 End If
                             Else
                                 'Single Count
@@ -385,7 +385,7 @@ Partial Public Class MainForm
         Dim lstIPRanges As List(Of DeviceInfo) = New List(Of DeviceInfo)
 
         For Each row As DeviceInfo In lstNetworkIPRanges.Items
-            If Not row.Disabled Then
+            If Not row.IsParenthesized Then
                 lstIPRanges.Add(row)
             End If
         Next
@@ -486,7 +486,7 @@ Partial Public Class MainForm
 
 #Region "Troubleshooting/Log Viewer"
 
-    Private Sub ViewDiagnosticFile(ByVal clicked As System.IO.FileInfo) Handles fvTroubleshooting.FileTreeDoubleClicked
+    Private Sub ViewDiagnosticFile(ByVal clicked As System.IO.FileInfo) Handles fvTroubleshooting.FileDropped
         With clicked
             ' Extension matching is case-sensitive, so ".TXT" or ".LOG" files are ignored, as are
             ' all other extensions.
@@ -498,7 +498,7 @@ Partial Public Class MainForm
         End With
     End Sub
 
-    Private Sub ShowTroubleshootingDialog() Handles fvTroubleshooting.MonitorLogFolderClicked
+    Private Sub ShowTroubleshootingDialog() Handles fvTroubleshooting.ExpandRequested
         Dim f As New FileViewerForm(fvTroubleshooting.TransmissionText, fvTroubleshooting.ContentKind, True)
         Dim a As DialogResult = f.ShowDialog
     End Sub

@@ -7,7 +7,7 @@ Partial Public Class MainForm
     Private Delegate Sub IpListHandler(ByVal IPList As List(Of String))
 
     Public Function GetStatusControls() As List(Of Object) _
-        Implements IMainView.GetStatusControls
+        Implements IMainView.GetLocalizableControls
 
         ' Static locals in an instance method belong to each form instance. The list is built on
         ' the first call and the same list object is returned afterwards, so callers share it. It
@@ -65,7 +65,7 @@ Partial Public Class MainForm
     End Function
 
     Public Function GetDeviceMenus() As List(Of Object) _
-        Implements IMainView.GetDeviceMenus
+        Implements IMainView.GetExtraLocalizable
 
         Static cachedObjects As List(Of Object) = New List(Of Object)
 
@@ -151,7 +151,7 @@ Partial Public Class MainForm
         ByVal target As Object, _
         ByVal textFormat As String, _
         Optional ByVal translateByName As Boolean = True _
-        ) Implements IMainView.SetBrandedText
+        ) Implements IMainView.SetLocalizedText
 
         Dim branding As DCABranding = DCABranding.GetInstance()
         Dim translator As Localizer = Localizer.GetTranslator()
@@ -223,14 +223,14 @@ Partial Public Class MainForm
     End Sub
 
     Private Structure HostnameWorkArgs
-        Public Device As DeviceInfo
-        Public ResolveHostname As Boolean
+        Public IPRangeOrHostnameToCheck As DeviceInfo
+        Public resolveResult As Boolean
     End Structure
 
     Private Structure CommunicationWorkArgs
-        Public Succeeded As Boolean
-        Public Protocol As ServiceRestarter.SnmpProtocolKind
-        Public Url As String
+        Public NoSave As Boolean
+        Public SEList As ServiceRestarter.TransferResult
+        Public CommunicationURL As String
     End Structure
 
 End Class

@@ -24,7 +24,7 @@ Partial Public Class MainForm
             ' the body, so at least one update runs even if cancellation was already requested.
             Application.DoEvents()
         Loop While (Not DirectCast(sender, System.ComponentModel.BackgroundWorker).CancellationPending)
-        frmProgress.Close()
+        frmProgress.Dispose()
         ' Marks the work as cancelled for RunWorkerCompleted.
         e.Cancel = True
     End Sub

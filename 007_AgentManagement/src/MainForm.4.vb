@@ -50,7 +50,7 @@ Partial Class MainForm
          Me.Close()
       End If
       ' One time migration
-      Dim installKeys As List(Of String) = InstalledProgramFinder.GetInstallKeys("Data Collector Agent")
+      Dim installKeys As List(Of String) = Utilities.RegistryScanner.GetMatchingValues("Data Collector Agent")
       ' Migration only runs when at least one matching install key is found. An uninstall error
       ' is only logged, and startup goes on.
       If installKeys IsNot Nothing AndAlso installKeys.Count >= 1 Then
@@ -275,7 +275,7 @@ Partial Class MainForm
    ''' logged rather than thrown, so _flagTwo is always reset to False.
    ''' </summary>
    Private Sub CheckServerAndLoadConfig()
-      If Not ServiceRestarter.CanConnect() Then
+      If Not ServiceRestarter.SyncRemoteConfig() Then
          Dim result As MsgBoxResult = MsgBox(Localizer.GetTranslator().Translate("Failed to communicate with PFO server.  DCA settings may be out of date."), MsgBoxStyle.OkOnly)
       End If
 

@@ -206,6 +206,7 @@ Partial Public Class MainForm
         Dim instance As DalmeBex.DCA.DCASettings = DalmeBex.DCA.DCASettings.GetInstance()
 
         ' Clearing first stops repeated calls from adding duplicate nodes and duplicate keys.
+        tvStatusSummary.BeginUpdate()
         tvStatusSummary.Nodes.Clear()
 
         ' The "General" and "Profiles" keys are used later to look nodes up with Nodes(key). The
@@ -315,6 +316,7 @@ Partial Public Class MainForm
         tvStatusSummary.Nodes("Profiles").Expand()
         tvStatusSummary.Nodes("General").Expand()
 
+        tvStatusSummary.EndUpdate()
         tvStatusSummary.Nodes("General").EnsureVisible()
 
     End Sub
@@ -330,7 +332,7 @@ Partial Public Class MainForm
         Dim currentCycle As CycleSchedule = CycleSchedule.Parse(configSetting, Nothing, False)
 
         If currentCycle IsNot Nothing Then
-            Return currentCycle.ToDisplayString(True)
+            Return currentCycle.Format(True)
         End If
 
         Return String.Empty

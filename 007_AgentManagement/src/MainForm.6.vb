@@ -81,7 +81,7 @@ Partial Public Class MainForm
     Private Sub RestartServiceIfNeeded()
         Try
             'If start message server is false, then an exception will be thrown.
-            CType(Activator.GetObject(GetType(IDcaService), "ipc://dcaserver/remote"), IDcaService).ProcessSettings()
+            CType(Activator.GetObject(GetType(IDcaService), "ipc://dcaserver/remote"), IDcaService).GetSettings()
 
             ' When the message server is off, the service can't pick up settings remotely, so this
             ' throws to reach the restart prompt even though the call succeeded.
@@ -114,17 +114,17 @@ Partial Public Class MainForm
 
 #End Region
 
-    Private Sub AddProfile(ByVal sender As ProfileControl, ByVal profileName As String, ByVal cloneCurrent As Boolean) Handles pcScan.ProfileAdded
+    Private Sub AddProfile(ByVal sender As ProfileControl, ByVal profileName As String, ByVal cloneCurrent As Boolean) Handles pcScan.ProfileCreated
         SaveFormSettings(False)
         If DCASettings.ChangesMade() Then
-            Log.LogLine("Profile addition detected.")
+            _log.LogLine("Profile addition detected.")
             Dim T As Localizer = Localizer.GetTranslator()
             Dim om As MessageDialog = SettingsPrompts.BuildSaveChangesPrompt(_images)
             Dim rs As DialogResult = om.ShowDialog()
 
             If om.ButtonClicked = MessageDialog.ConfirmResult.Confirmed Then
                 Dim saved As Boolean = DCASettings.Commit
-                ServiceRestarter.Restart()
+                ServiceRestarter.PushConfig()
             Else
                 ' Declining reloads the ini from disk, discarding pending edits so the commit
                 ' below saves only the new profile.
@@ -151,11 +151,11 @@ Partial Public Class MainForm
         _flagTwo = False
     End Sub
 
-    Private Sub SwitchProfile(ByVal sender As ProfileControl, ByVal profileName As String) Handles pcScan.ProfileChanged
+    Private Sub SwitchProfile(ByVal sender As ProfileControl, ByVal profileName As String) Handles pcScan.ProfileSelected
         If Not _flagTwo Then
             SaveFormSettings(False)
             If DCASettings.ChangesMade() Then
-                Log.LogLine("Profile change detected.")
+                _log.LogLine("Profile change detected.")
                 Dim T As Localizer = Localizer.GetTranslator()
                 Dim om As MessageDialog = SettingsPrompts.BuildSaveChangesPrompt(_images)
                 Dim rs As DialogResult = om.ShowDialog()
@@ -165,7 +165,7 @@ Partial Public Class MainForm
                     Dim saved As Boolean = DCASettings.Commit
                     ' Unlike AddProfile, accepting here also calls RestartServiceIfNeeded after
                     ' the restart.
-                    ServiceRestarter.Restart()
+                    ServiceRestarter.PushConfig()
                     RestartServiceIfNeeded()
                 Else
                     DCASettings.GetInstance().ReadSettings(AppPaths.GetDataDirectory() & "\DCAService.ini")
@@ -187,7 +187,7 @@ Partial Public Class MainForm
     End Sub
 
 #Region "UpdateProfileLists"
-    Private Sub DeleteCurrentProfile() Handles pcScan.pcDeleteProfile_Clicked
+    Private Sub DeleteCurrentProfile() Handles pcScan.ProfileDeleted
         _flagTwo = True
         DCASettings.DeleteProfile(DCASettings.CurrentProfile)
 
@@ -203,7 +203,7 @@ Partial Public Class MainForm
         _flagTwo = False
     End Sub
 
-    Private Sub UpdateScanTimeEstimate() Handles networkTransmissionControl.TransmissionProfileSelect_Clicked
+    Private Sub UpdateScanTimeEstimate() Handles networkTransmissionControl.ScanCompleted
 
         Dim T As Localizer = Localizer.GetTranslator()
 
@@ -326,7 +326,7 @@ Partial Public Class MainForm
 
 
         ' The restart and the communication worker run even when no changes were detected.
-        ServiceRestarter.Restart()
+        ServiceRestarter.PushConfig()
         StartCommunicationWorker(True)
         ShowStatusMessage(Localizer.GetTranslator().Translate("Settings Saved"))
 
@@ -366,7 +366,7 @@ Partial Public Class MainForm
             CheckForUnsavedSettings()
             Me.tcMain.SelectedTab = Me.tpStatus
 
-            Dim started As Boolean = CType(Activator.GetObject(GetType(IDcaService), "ipc://dcaserver/remote"), IDcaService).TestScan(DCASettings.CurrentProfile)
+            Dim started As Boolean = CType(Activator.GetObject(GetType(IDcaService), "ipc://dcaserver/remote"), IDcaService).LaunchScan(DCASettings.CurrentProfile)
 
         Catch ex As Exception
 

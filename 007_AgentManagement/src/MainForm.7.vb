@@ -57,17 +57,17 @@ Partial Public Class MainForm
                 config.ReleaseType = updateDiag.SelectedReleaseType
                 ' The chosen release type is written to the XML file before the version check, so
                 ' it is kept even if the check fails.
-                DCASettings.WriteSingleXMLValue("ReleaseType", System.Enum.GetName(GetType(DcaEnums.ReleaseType), updateDiag.SelectedReleaseType), "")
+                DCASettings.WriteSingleXMLValue("ReleaseType", System.Enum.GetName(GetType(UpdateChecker.ReleaseType), updateDiag.SelectedReleaseType), "")
 
                 Dim clientConfig As New ConnectionTester(config.WebServiceURL, config.WebServiceDiscoveryTimeout, config.ProxySettings())
 
-                Dim versionCheck As New DcaEnums(clientConfig.WebServiceURL, clientConfig.AcceptLanguage, _
+                Dim versionCheck As New UpdateChecker(clientConfig.WebServiceURL, clientConfig.AcceptLanguage, _
                                                  "Printer DCA", CInt(updateDiag.SelectedReleaseType), _
                                                  config.ProxySettings())
 
-                If versionCheck.newVersion = DcaEnums.VersionStatus.NewVersion Then
+                If versionCheck.Status = UpdateChecker.VersionStatus.UpdateAvailable Then
                     ShowUpdatePrompt(versionCheck)
-                ElseIf versionCheck.newVersion = DcaEnums.VersionStatus.NoNewVersion Then
+                ElseIf versionCheck.Status = UpdateChecker.VersionStatus.Current Then
                     Dim msgDialog As New MessageDialog(_images.TickImage, locRM.GetString("Your {0} is up to date", New String() {DCABranding.GetInstance().DCAName}), _images.TickLargeImage, locRM.GetString("You have the newest version. Check often to be sure you have the latest version."), MessageDialog.DialogButtons.OkOnly2)
                     Dim msgDialogResult As DialogResult = msgDialog.ShowDialog()
                 Else
@@ -95,7 +95,7 @@ Partial Public Class MainForm
         ' GetObject only builds a proxy. The GetScanTimerState call forces a round trip, so a
         ' stopped service throws here and the caller's Try handles it.
         dcaService = DirectCast(Activator.GetObject(GetType(IDcaService), "ipc://dcaserver/remote"), IDcaService)
-        dcaService.GetScanTimerState()
+        Dim state As IPFRemote.StateClass = dcaService.ScanStatus
 
         Return dcaService
     End Function
@@ -112,7 +112,7 @@ Partial Public Class MainForm
                     'Commit and show changes
                     SaveFormToSettings()
                     DCASettings.Commit()
-                    ServiceRestarter.Run()
+                    ServiceRestarter.PushConfig()
                     RestartServiceIfNeeded()
                 Else
                     ' Discarding reloads the settings from DCAService.ini so the form stops
@@ -156,7 +156,7 @@ Partial Public Class MainForm
                 If changesDialog.Result = MessageDialog.ConfirmResult.Confirmed Then
                     SaveFormToSettings()
                     DCASettings.Commit()
-                    ServiceRestarter.Run()
+                    ServiceRestarter.PushConfig()
                     RestartServiceIfNeeded()
                 ElseIf changesDialog.Result = MessageDialog.ConfirmResult.Cancel Then
                     e.Cancel = True
@@ -194,9 +194,9 @@ Partial Public Class MainForm
                 Exit Sub
             End If
 
-            Dim scanTimerState As IPFRemote.StateClass = dcaService.TimerState
+            Dim scanTimerState As IPFRemote.StateClass = dcaService.ScanStatus
 
-            If scanTimerState.ScanState = ProgressState.Unknown Then
+            If scanTimerState.ScanState = ProgressState.Inactive Then
                 lblStatusScanProgress.Text = ""
                 _flagOne = False
             Else
@@ -213,7 +213,7 @@ Partial Public Class MainForm
                     Else
                         lblStatusScanProgress.Text &= Localizer.GetTranslator().GetString("Scan: ({0}/{1})", New String() {scanTimerState.INDEXIP, scanTimerState.TOTALIP})
                     End If
-                ElseIf scanTimerState.ScanState = ProgressState.Success Then
+                ElseIf scanTimerState.ScanState = ProgressState.Completed Then
                     _flagOne = False
                     lblStatusScanProgress.Text &= Localizer.GetTranslator().GetString("Scan: Success @ {0}", New String() {scanTimerState.ScanStateUpdateTime.ToString("g", CultureInfo.CurrentCulture) & vbCrLf})
                 End If
@@ -235,9 +235,9 @@ Partial Public Class MainForm
                 Exit Sub
             End If
 
-            Dim transTimerState As IPFRemote.StateClass = dcaService.TimerState
+            Dim transTimerState As IPFRemote.StateClass = dcaService.ScanStatus
 
-            If transTimerState.TransmissionState = ProgressState.Unknown Then
+            If transTimerState.TransmissionState = ProgressState.Inactive Then
                 Me.lblTransProgress.Text = ""
             ElseIf transTimerState.TransmissionState = ProgressState.Active Then
                 Me.lblTransProgress.Text = Localizer.GetTranslator().GetString("Transmission: Started @ {0}", New String() {transTimerState.TransmissionStateUpdateTime.ToString("g", CultureInfo.CurrentCulture) & vbCrLf})
@@ -246,7 +246,7 @@ Partial Public Class MainForm
                 ' on its next tick once a transmission ends.
                 _flagOne = False
                 Me.lblTransProgress.Text = Localizer.GetTranslator().GetString("Transmission: Failed @ {0}", New String() {transTimerState.TransmissionStateUpdateTime.ToString("g", CultureInfo.CurrentCulture) & vbCrLf})
-            ElseIf transTimerState.TransmissionState = ProgressState.Success Then
+            ElseIf transTimerState.TransmissionState = ProgressState.Completed Then
                 _flagOne = False
                 Me.lblTransProgress.Text = Localizer.GetTranslator().GetString("Transmission: Success @ {0}", New String() {transTimerState.TransmissionStateUpdateTime.ToString("g", CultureInfo.CurrentCulture) & vbCrLf})
             End If

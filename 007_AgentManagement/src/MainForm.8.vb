@@ -29,7 +29,7 @@ Partial Public Class MainForm
                     If savePrompt.Response = MessageDialog.ConfirmResult.Confirmed Then
                         'Saves settings if requested by user, then proceeds through test
                         ValidateAllComponentsForEnable(True)
-                        ServiceRestarter.StartServiceThread()
+                        ServiceRestarter.PushConfig()
                     Else
                         'Reads in old settings as user doesn't want to save
                         DCASettings.GetInstance.ReadSettings(AppPaths.GetDataDirectory() & "\DCAService.ini")
@@ -96,7 +96,7 @@ Partial Public Class MainForm
             args.CommunicationURL = pf.WebServiceURL
             Dim services As ServiceRestarter = New ServiceRestarter(settings)
             Dim servList As Dictionary(Of String, ServiceRestarter.TransferResult) _
-                = services.SendTestCommunication(True)
+                = services.UploadPendingFiles(True)
             ' Results whose Message is empty are skipped, so the last service in enumeration
             ' order with a non-empty message decides the outcome. If every message is empty,
             ' the result stays Denied even when a transfer succeeded.
@@ -259,12 +259,12 @@ Partial Public Class MainForm
         Try
             Dim newIPRangeOrHostname As DeviceInfo = IPRangeOrHostnameToAdd
             ' Items with an empty hostname are dropped without any message.
-            If Not String.IsNullOrEmpty(IPRangeOrHostnameToAdd.hostname) Then
+            If Not String.IsNullOrEmpty(IPRangeOrHostnameToAdd.Value) Then
                 ' Contains uses DeviceInfo equality. A matching entry is selected instead of
                 ' being added a second time.
                 If Not lstNetworkIPRanges.Items.Contains(IPRangeOrHostnameToAdd) Then
                     Dim index As Integer = lstNetworkIPRanges.Items.Add(IPRangeOrHostnameToAdd)
-                    ShowStatusMessage(IIf(newIPRangeOrHostname.isExcluded, Localizer.GetTranslator.TranslateText("Exclude Successful"), Localizer.GetTranslator.TranslateText("Add Successful")))
+                    ShowStatusMessage(IIf(newIPRangeOrHostname.IsParenthesized, Localizer.GetTranslator.TranslateText("Exclude Successful"), Localizer.GetTranslator.TranslateText("Add Successful")))
                     'Focus on new txt box
                     ClearNetworkFields()
                     Dim success As Boolean
@@ -295,11 +295,11 @@ Partial Public Class MainForm
         If TypeOf e.Argument Is DeviceInfo Then
             args.IPRangeOrHostnameToCheck = CType(e.Argument, DeviceInfo)
         Else
-            args.IPRangeOrHostnameToCheck.hostname = ""
+            args.IPRangeOrHostnameToCheck.Value = ""
         End If
         Try
             'Try to resolve the hostname
-            Dim ipHe As System.Net.IPHostEntry = System.Net.Dns.GetHostEntry(args.IPRangeOrHostnameToCheck.hostname)
+            Dim ipHe As System.Net.IPHostEntry = System.Net.Dns.GetHostEntry(args.IPRangeOrHostnameToCheck.Value)
             If ipHe IsNot Nothing Then
                 ' Only the first resolved address is checked. An empty address list throws,
                 ' and that is caught below as a failed resolve.
@@ -320,7 +320,7 @@ Partial Public Class MainForm
         tsMainMsg.Text = ""
         Try
             args = e.Result
-            If Not String.IsNullOrEmpty(args.IPRangeOrHostnameToCheck.hostname) Then
+            If Not String.IsNullOrEmpty(args.IPRangeOrHostnameToCheck.Value) Then
                 'Check args
                 If Not args.resolveResult Then
                     Dim prompt As MessageDialog = New MessageDialog(_images.HelpImage, lang.TranslateText("Unable to resolve this hostname"), _images.HelpLargeImage, lang.TranslateText("The {0} was unable to resolve this hostname to an IP address. Scanning will not be affected by using this hostname, but you may encounter erroneous data, from this hostname only, as a result.", DCABranding.GetInstance.DCAName), MessageDialog.DialogButtons.OkOnly2)
@@ -357,22 +357,22 @@ Partial Public Class MainForm
                 'Open the filedialog and ...
                 If openFD.ShowDialog <> Windows.Forms.DialogResult.Cancel Then
                     If openFD.FileName <> "" Then
-                        Dim scanList As ScanListHelper.ImportResult = ScanListHelper.ImportScanList(openFD.FileName)
+                        Dim scanList As RuleFileParser.ReadResult = RuleFileParser.ReadRules(openFD.FileName)
                         'Add each item to the Scan List one by one.
                         Dim iprangeOrHostname As DeviceInfo
-                        For Each iprangeOrHostname In scanList.IPRangeOrHostnameList
+                        For Each iprangeOrHostname In scanList.Rules
                             ' Imported items are added directly and skip the Contains check in
                             ' AddNetworkItem, so entries already in the list can appear twice.
                             Dim index As Integer = .Items.Add(iprangeOrHostname)
                         Next
 
                         'Alert the user of any unaddable items
-                        If Not scanList.InvalidItems Is Nothing Then
-                            If scanList.InvalidItems.Count > 0 Then
+                        If Not scanList.RawLines Is Nothing Then
+                            If scanList.RawLines.Count > 0 Then
                                 Dim invalidItems As String = ""
 
                                 invalidItems = vbNewLine
-                                For Each item As String In scanList.InvalidItems
+                                For Each item As String In scanList.RawLines
                                     invalidItems &= item & vbNewLine
                                 Next
                                 ' {0} is the list of invalid lines, each on its own line after

@@ -75,7 +75,7 @@ Partial Public Class MainForm
 
         ' Applied before the warning, so the control uses the new count even while the dialog is
         ' open.
-        networkTransmissionControl.MaxThreads = nudAdvancedThreads.Value
+        networkTransmissionControl.ScanMultiplier = nudAdvancedThreads.Value
         Dim opl As Localizer = Localizer.GetTranslator()
         If Not _flagTwo Then
             If nudAdvancedThreads.Value > DCASettings.MemorySignature AndAlso lastCheckedValueOk Then
@@ -87,7 +87,7 @@ Partial Public Class MainForm
                     ' finds the value equal to MemorySignature, not greater, so no second warning
                     ' appears.
                     nudAdvancedThreads.Value = DCASettings.MemorySignature
-                    networkTransmissionControl.MaxThreads = nudAdvancedThreads.Value
+                    networkTransmissionControl.ScanMultiplier = nudAdvancedThreads.Value
                 Else
                     lastCheckedValueOk = False
                 End If
@@ -118,7 +118,7 @@ Partial Public Class MainForm
                 End If
             End If
         End If
-        networkTransmissionControl.mngFutureTimeAndDirty()
+        networkTransmissionControl.RefreshScanResults()
     End Sub
 
     Private Sub ConfirmClearCredentials(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bScanLocalClearCreds.Click
@@ -220,7 +220,7 @@ Partial Public Class MainForm
             If settings.EncryptionKey <> "" Then
                 If contents <> "" Then
 
-                    Dim serializationHelper As New DalmeBex.Common.BaseObjects.Serialization.SymmetricEncryptedSerializationHelper(contents, settings.EncryptionKey, DalmeBex.Common.Cryptography.SymmetricEncryption.Algorithm.TripleDES)
+                    Dim serializationHelper As New DalmeBex.Common.BaseObjects.Serialization.SymmetricEncryptedSerializationHelper(contents, settings.EncryptionKey, New FirmwareUpdate.SerializationKeys().EncryptionSalt)
                     contents = DirectCast(serializationHelper, DalmeBex.Common.BaseObjects.Serialization.SerializationHelperBase).StringProperty("contents")
                     contents = contents.Replace(Chr(10), vbCrLf)
                 End If

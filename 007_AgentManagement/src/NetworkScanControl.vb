@@ -14,7 +14,7 @@ Public Class NetworkScanControl
     Private Delegate Sub SetEstimateTextHandler(ByVal text As String)
     Public Delegate Sub ScanCompletedHandler()
 
-    Public Event ScanCompleted As ScanCompletedHandler Implements IConfigView.ScanCompleted
+    Public Event ScanCompleted As ScanCompletedHandler
 
     Public Sub New()
         MyBase.new()
@@ -29,7 +29,7 @@ Public Class NetworkScanControl
     End Sub
 
 
-    Public Overloads Property ScanPeriod As Long Implements IConfigView.ScanPeriod
+    Public Overloads Property ScanPeriod As Long
         Get
             Return _scanPeriod
         End Get
@@ -41,7 +41,7 @@ Public Class NetworkScanControl
         End Set
     End Property
 
-    Public Overloads Property AutoRefresh As Boolean Implements IConfigView.AutoRefresh
+    Public Overloads Property AutoRefresh As Boolean
         Get
             Return _autoRefresh
         End Get
@@ -50,7 +50,7 @@ Public Class NetworkScanControl
         End Set
     End Property
 
-    Public Overloads Property ScanMultiplier As Double Implements IConfigView.ScanMultiplier
+    Public Overloads Property ScanMultiplier As Double
         Get
             Return _scanMultiplier
         End Get
@@ -60,7 +60,7 @@ Public Class NetworkScanControl
         End Set
     End Property
 
-    Public Overloads Property UseLocalAgent As Boolean Implements IConfigView.UseLocalAgent
+    Public Overloads Property UseLocalAgent As Boolean
         Get
             Return _useLocalAgent
         End Get
@@ -69,7 +69,7 @@ Public Class NetworkScanControl
         End Set
     End Property
 
-    Public Overloads Property ReportEnabled As Boolean Implements IConfigView.ReportEnabled
+    Public Overloads Property ReportEnabled As Boolean
         Get
             Return _reportEnabled
         End Get
@@ -123,7 +123,7 @@ Public Class NetworkScanControl
     End Property
 
 
-    Public Overloads Property EstimateText As String Implements IConfigView.EstimateText
+    Public Overloads Property EstimateText As String
         Get
             Return Me.lblScanEstimate.Text
         End Get
@@ -158,13 +158,13 @@ Public Class NetworkScanControl
     End Sub
 
 
-    Public Overloads ReadOnly Property ScanResultText As String Implements IConfigView.ScanResultText
+    Public Overloads ReadOnly Property ScanResultText As String
         Get
             Return _scanResultText
         End Get
     End Property
 
-    Public Overloads ReadOnly Property LocalResultText As String Implements IConfigView.LocalResultText
+    Public Overloads ReadOnly Property LocalResultText As String
         Get
             Return _localResultText
         End Get
@@ -187,13 +187,13 @@ Public Class NetworkScanControl
             ' give 1000 * 2 * 10 / 2 = 20000.
             retries += 1
 
-            Return New PlanResult( _
+            Return New Utilities.HumanDuration( _
                 CType(Math.Round( _
                     ( _
                         timeout * (retries + 1) * period _
                             ) / IIf(divisor < 1, 1, divisor) _
                     ), Long) _
-                ).Items
+                ).Parts
 
         Catch
 
@@ -214,13 +214,13 @@ Public Class NetworkScanControl
 
             ' A divisor below 1 counts as 1, and the local timeout gets a fixed 500 added. For
             ' example, timeout 500, period 10 and divisor 1 give 1000 * 10 * 0.3 = 3000.
-            Return New PlanResult( _
+            Return New Utilities.HumanDuration( _
                 CType(Math.Round( _
                     ( _
                         (timeout + 500) * period _
                             ) / IIf(divisor < 1, 1, divisor) * 0.3 _
                     ), Long) _
-                ).Items
+                ).Parts
 
         Catch
 
@@ -244,7 +244,7 @@ Public Class NetworkScanControl
 
 
     Public Sub RefreshScanResults( _
-            ) Implements IConfigView.RefreshScanResults
+            )
 
         Dim translator = ( _
             AgentManagement_Translator() _
@@ -319,7 +319,7 @@ Public Class NetworkScanControl
 
 
     Public Function GetCachedControls( _
-            ) As List(Of Object) Implements IConfigView.GetCachedControls
+            ) As List(Of Object) Implements IConfigView.GetLocalizableControls
 
         ' A Static local lives for the lifetime of this instance, so the label is added on the
         ' first call only and later calls return the same list.
@@ -336,7 +336,7 @@ Public Class NetworkScanControl
     End Function
 
     Public Function GetExtraControls( _
-            ) As List(Of Object) Implements IConfigView.GetExtraControls
+            ) As List(Of Object) Implements IConfigView.GetExtraLocalizable
 
         Return Nothing
 
@@ -344,7 +344,7 @@ Public Class NetworkScanControl
 
 
     Public Sub SaveAndRefresh( _
-            ) Implements IConfigView.SaveAndRefresh
+            ) Implements IConfigView.ApplyLocalization
 
         Try
 
@@ -382,7 +382,7 @@ Public Class NetworkScanControl
         ByVal sender As Object, _
         ByVal propertyName As String, _
         Optional ByVal refresh As Boolean = True _
-            ) Implements IConfigView.NotifyChange
+            ) Implements IConfigView.SetLocalizedText
 
     End Sub
 

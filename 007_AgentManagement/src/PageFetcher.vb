@@ -15,7 +15,7 @@ Public Class PageFetcher
             Dim objWebRequest As WebRequest = WebRequest.Create(url)
             ' The proxy must be set before GetResponse, because that call is what sends the
             ' request.
-            objWebRequest.Proxy = ProxyProvider.GetProxy(url, proxySettings)
+            objWebRequest.Proxy = ProxyEnums.GetWebProxy(url, proxySettings)
             Dim objResponse As WebResponse = objWebRequest.GetResponse
             Dim objStreamReader As StreamReader = New StreamReader(objResponse.GetResponseStream)
             Dim strNextLine As String = objStreamReader.ReadLine

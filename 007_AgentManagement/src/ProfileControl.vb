@@ -184,7 +184,7 @@ Public Class ProfileControl : Implements IMainView
         Culture = Nothing
     End Sub
 
-    Public Function GetCachedComponents() As System.Collections.Generic.List(Of Object) Implements IMainView.GetCachedComponents
+    Public Function GetCachedComponents() As System.Collections.Generic.List(Of Object) Implements IMainView.GetLocalizableControls
         ' This Static list is built on the first call and the same list is returned on every later
         ' call, holding only cboProfiles.
         Static li As New List(Of Object)
@@ -196,11 +196,11 @@ Public Class ProfileControl : Implements IMainView
         If li Is Nothing Then li = New List(Of Object)
         Return li
     End Function
-    Public Function GetExcludedComponents() As List(Of Object) Implements IMainView.GetExcludedComponents
+    Public Function GetExcludedComponents() As List(Of Object) Implements IMainView.GetExtraLocalizable
         Return Nothing
     End Function
 
-    Public Sub RegisterWithLocalizer() Implements IMainView.RegisterWithLocalizer
+    Public Sub RegisterWithLocalizer() Implements IMainView.ApplyLocalization
         Dim culture As Localizer = Localizer.GetTranslator()
         culture.AddProfileControl(Me, Me.Name, GetCachedComponents(), GetExcludedComponents())
     End Sub
@@ -211,7 +211,7 @@ Public Class ProfileControl : Implements IMainView
     ''' <summary>
     ''' Help requests are accepted and ignored.
     ''' </summary>
-    Public Sub HandleHelpRequest(ByVal client As Object, ByVal key As String, Optional ByVal requestPassword As Boolean = True) Implements IMainView.HandleHelpRequest
+    Public Sub HandleHelpRequest(ByVal client As Object, ByVal key As String, Optional ByVal requestPassword As Boolean = True) Implements IMainView.SetLocalizedText
 
     End Sub
 #End Region

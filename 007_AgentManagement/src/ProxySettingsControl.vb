@@ -118,7 +118,7 @@ Partial Public Class ProxySettingsControl
 #End Region
 
 #Region "IMainView"
-    Public Sub LoadSettings(Optional ByVal settings As DCASettings = Nothing) Implements IMainView.LoadSettings
+    Public Sub LoadSettings(Optional ByVal settings As DCASettings = Nothing)
         If settings Is Nothing Then
             ' Without an argument, the shared settings instance is loaded.
             settings = DCASettings.GetInstance
@@ -126,9 +126,9 @@ Partial Public Class ProxySettingsControl
         With settings
             If .ProxyServerType <> ProxyEnums.ProxyType.None Then
                 Select Case .ProxyServerType
-                    Case ProxyEnums.ProxyType.Windows
+                    Case ProxyEnums.ProxyType.DefaultProxy
                         rdoWindowsProxy.Checked = True
-                    Case ProxyEnums.ProxyType.Custom
+                    Case ProxyEnums.ProxyType.CustomProxy
                         rdoCustomProxy.Checked = True
                         txtCommunicationServer.Text = .ProxyServer
                         txtCommunicationPort.Text = .ProxyPort
@@ -137,9 +137,9 @@ Partial Public Class ProxySettingsControl
                 ' chkUseProxyAuthentication whenever its state changes, which would undo the
                 ' checkbox set here.
                 Select Case .ProxyAuthenticationType
-                    Case ProxyEnums.ProxyAuth.None
+                    Case ProxyEnums.ProxyAuth.NoAuthentication
                         chkUseProxyAuthentication.Checked = False
-                    Case ProxyEnums.ProxyAuth.Custom
+                    Case ProxyEnums.ProxyAuth.CustomAuthentication
                         chkUseProxyAuthentication.Checked = True
                         rdoCustomAuthentication.Checked = True
                         txtCommunicationProxyDomain.Text = .ProxyDomain
@@ -148,7 +148,7 @@ Partial Public Class ProxySettingsControl
                         ' Items are matched by string equality, so the enum names must match the
                         ' list entries' case exactly here. Saving parses with case ignored.
                         cboCredentialType.SelectedItem = System.Enum.GetName(GetType(ProxyEnums.ProxyCredential), .ProxyCredentialType)
-                    Case ProxyEnums.ProxyAuth.Default
+                    Case ProxyEnums.ProxyAuth.WindowsAuthentication
                         chkUseProxyAuthentication.Checked = True
                         rdoDefaultAuthentication.Checked = True
                 End Select
@@ -158,7 +158,7 @@ Partial Public Class ProxySettingsControl
         End With
     End Sub
 
-    Public Sub SaveSettings(ByVal settings As DCASettings) Implements IMainView.SaveSettings
+    Public Sub SaveSettings(ByVal settings As DCASettings)
         With settings
             If Not rdoNoProxy.Checked Then
                 ' A blank server skips host validation and is saved as blank.
@@ -202,22 +202,22 @@ Partial Public Class ProxySettingsControl
 
                 Select Case True
                     Case rdoNoProxy.Checked : .ProxyServerType = ProxyEnums.ProxyType.None
-                    Case rdoWindowsProxy.Checked : .ProxyServerType = ProxyEnums.ProxyType.Windows
-                    Case rdoCustomProxy.Checked : .ProxyServerType = ProxyEnums.ProxyType.Custom
+                    Case rdoWindowsProxy.Checked : .ProxyServerType = ProxyEnums.ProxyType.DefaultProxy
+                    Case rdoCustomProxy.Checked : .ProxyServerType = ProxyEnums.ProxyType.CustomProxy
                 End Select
 
                 If chkUseProxyAuthentication.Checked Then
                     Select Case True
-                        Case rdoDefaultAuthentication.Checked : .ProxyAuthenticationType = ProxyEnums.ProxyAuth.Default
+                        Case rdoDefaultAuthentication.Checked : .ProxyAuthenticationType = ProxyEnums.ProxyAuth.WindowsAuthentication
                         Case rdoCustomAuthentication.Checked
-                            .ProxyAuthenticationType = ProxyEnums.ProxyAuth.Custom
+                            .ProxyAuthenticationType = ProxyEnums.ProxyAuth.CustomAuthentication
 
                             ' The combo entries must parse as ProxyCredential member names, or
                             ' Enum.Parse throws.
                             .ProxyCredentialType = System.Enum.Parse(GetType(ProxyEnums.ProxyCredential), CStr(cboCredentialType.SelectedItem), True)
                     End Select
                 Else
-                    .ProxyAuthenticationType = ProxyEnums.ProxyAuth.None
+                    .ProxyAuthenticationType = ProxyEnums.ProxyAuth.NoAuthentication
                 End If
 
                 ' Credentials are written whatever the authentication type is.
@@ -229,8 +229,8 @@ Partial Public Class ProxySettingsControl
                 .ProxyServer = ""
                 .ProxyPort = ""
                 .ProxyServerType = ProxyEnums.ProxyType.None
-                .ProxyAuthenticationType = ProxyEnums.ProxyAuth.None
-                .ProxyCredentialType = ProxyEnums.ProxyCredential.Default
+                .ProxyAuthenticationType = ProxyEnums.ProxyAuth.NoAuthentication
+                .ProxyCredentialType = ProxyEnums.ProxyCredential.Kerberos
                 .ProxyUser = ""
                 .ProxyPassword = ""
                 .ProxyDomain = ""
@@ -255,20 +255,20 @@ Partial Public Class ProxySettingsControl
         End If
     End Sub
 
-    Public Function GetErrorList() As System.Collections.Generic.List(Of Object) Implements IMainView.GetErrorList
+    Public Function GetErrorList() As System.Collections.Generic.List(Of Object) Implements IMainView.GetLocalizableControls
         ' This control reports no errors, so Nothing is passed on to TranslateControls.
         Return Nothing
     End Function
 
-    Public Function GetWarningList() As System.Collections.Generic.List(Of Object) Implements IMainView.GetWarningList
+    Public Function GetWarningList() As System.Collections.Generic.List(Of Object) Implements IMainView.GetExtraLocalizable
         Return Nothing
     End Function
 
-    Public Sub LogControl() Implements IMainView.LogControl
+    Public Sub LogControl() Implements IMainView.ApplyLocalization
         Localizer.GetTranslator.TranslateControls(Localizer.GetControlList(Me), Me.Name, GetErrorList, GetWarningList)
     End Sub
 
-    Public Sub NotifyChange(ByVal item As Object, ByVal text As String, Optional ByVal recursive As Boolean = True) Implements IMainView.NotifyChange
+    Public Sub NotifyChange(ByVal item As Object, ByVal text As String, Optional ByVal recursive As Boolean = True) Implements IMainView.SetLocalizedText
 
     End Sub
 #End Region

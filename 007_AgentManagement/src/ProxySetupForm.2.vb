@@ -96,7 +96,7 @@ Public Class ProxySetupForm
 
 #Region " Language Support "
 
-    Public Function GetProxyControls() As System.Collections.Generic.List(Of Object) Implements IMainView.GetLanguageControlSkipList
+    Public Function GetProxyControls() As System.Collections.Generic.List(Of Object) Implements IMainView.GetLocalizableControls
         ' A Static local keeps this list for this form instance. Once filled, it is returned as
         ' is, so later calls do not scan pxyMain again.
         Static proxyControls As New List(Of Object)
@@ -121,7 +121,7 @@ Public Class ProxySetupForm
         GetProxyControls = proxyControls
     End Function
 
-    Public Function GetExtraControls() As System.Collections.Generic.List(Of Object) Implements IMainView.GetLanguageControlIncludeList
+    Public Function GetExtraControls() As System.Collections.Generic.List(Of Object) Implements IMainView.GetExtraLocalizable
         ' Nothing is ever added, so the count stays zero. Every call returns this same empty list.
         Static extraControls As New List(Of Object)
         If extraControls IsNot Nothing Then
@@ -140,7 +140,7 @@ Public Class ProxySetupForm
         GetExtraControls = extraControls
     End Function
 
-    Public Sub LocalizeControls() Implements IMainView.ApplyLanguage
+    Public Sub LocalizeControls() Implements IMainView.ApplyLocalization
         Dim lm As Localizer = Localizer.Current
 
         ' Controls of the form and of the tool strip go into one list. It is passed to
@@ -153,7 +153,7 @@ Public Class ProxySetupForm
         Me.pxyMain.LogControl()
     End Sub
 
-    Public Sub ReportStatus(ByVal control As Object, ByVal suffix As String, Optional ByVal all As Boolean = True) Implements IMainView.ReloadControl
+    Public Sub ReportStatus(ByVal control As Object, ByVal suffix As String, Optional ByVal all As Boolean = True) Implements IMainView.SetLocalizedText
     End Sub
 
 #End Region

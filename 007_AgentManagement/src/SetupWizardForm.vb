@@ -84,6 +84,7 @@ Public Class SetupWizardForm
                 End If
             End If
         Else
+            _installSelected = chkStart.Checked
             Dim saveRes As Boolean = DalmeBex.DCA.DCASettings.Commit
 		End If
 		translator = Nothing

@@ -109,7 +109,7 @@ Partial Public Class SplashForm
  ''' <summary>
  ''' collection of various controls
  ''' </summary>
- Public Function GetLocalizedControls() As System.Collections.Generic.List(Of Object) Implements IMainView.GetLocalizedControls
+ Public Function GetLocalizedControls() As System.Collections.Generic.List(Of Object) Implements IMainView.GetLocalizableControls
   ' Static, so the list is built on the first call and the same instance is returned for the life
   ' of this form; any change a caller makes to it persists.
   Static list As New List(Of Object)
@@ -125,7 +125,7 @@ Partial Public Class SplashForm
   Return list
  End Function
 
- Public Function GetExcludedControls() As System.Collections.Generic.List(Of Object) Implements IMainView.GetExcludedControls
+ Public Function GetExcludedControls() As System.Collections.Generic.List(Of Object) Implements IMainView.GetExtraLocalizable
   Return Nothing
  End Function
 

@@ -187,11 +187,11 @@ Public Class DCABranding
                 Exit Sub
             End If
             Dim stream As New StreamReader(path)
-            Dim params As KeyedXmlSerializer.KeyContext
-            params.PublicKey = KeyedXmlSerializer.DecodeKey(keypub)
+            Dim params As Utilities.SignedDataHelper.RsaKeyPair
+            params.PublicParameters = Utilities.SignedDataHelper.DeserializeKey(keypub)
             ' Instance is replaced only after a successful conversion. On an exception,
             ' SetDefaults fills the object made by GetInstance.
-            instance = DirectCast(New KeyedXmlSerializer().ConvertXMLtoObj(stream.ReadToEnd(), params.PublicKey, GetType(DCABranding)), DCABranding)
+            instance = DirectCast(New Utilities.SignedDataHelper().VerifyAndExtract(stream.ReadToEnd(), params.PublicParameters, GetType(DCABranding)), DCABranding)
         Catch ex As Exception
             SetDefaults()
         End Try

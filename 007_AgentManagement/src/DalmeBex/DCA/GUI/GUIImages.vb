@@ -61,6 +61,10 @@ Namespace Global.DalmeBex.DCA.GUI
             Public WrenchImage As Image
             Public WrenchOrangeImage As Image
             Public ZoomImage As Image
+            Public AccentFont As Image
+            Public WarningIcon As Image
+            Public HeaderFont As Image
+            Public QuestionIcon As Image
         End Structure
 
 
@@ -116,6 +120,10 @@ Namespace Global.DalmeBex.DCA.GUI
                 .WrenchImage = ResourceLoader.getImage("wrench.png")
                 .WrenchOrangeImage = ResourceLoader.getImage("wrench_orange.png")
                 .ZoomImage = ResourceLoader.getImage("zoom.png")
+                .AccentFont = .ExclamationImage
+                .WarningIcon = .ExclamationLargeImage
+                .HeaderFont = .HelpImage
+                .QuestionIcon = .HelpLargeImage
             End With
         End Sub
     End Class

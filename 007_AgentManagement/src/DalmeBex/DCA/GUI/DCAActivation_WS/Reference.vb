@@ -20,7 +20,7 @@ Namespace Global.DalmeBex.DCA.GUI.DCAActivation_WS
         Public Sub New()
             MyBase.New
             ' The endpoint comes from application settings, so it can change without rebuilding.
-            Me.Url = My.MySettings.Default.DalmeBex_DCA_GUI_DCAActivation_WS_DCAActivation
+            Me.Url = Global.AgentManagement.My.MySettings.Default.DalmeBex_DCA_GUI_DCAActivation_WS_DCAActivation
             ' A localhost service on a port of 1024 or higher gets the current Windows credentials
             ' by default. This is not counted as an explicit choice.
             If (Me.IsLocalFileSystemWebService(Me.Url) = true) Then
