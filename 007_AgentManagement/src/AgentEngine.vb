@@ -1,12 +1,9 @@
-Imports System.Reflection
 Imports System.Threading
-
 
 ''' <summary>
 ''' Runs local print agent commands for the Local Agent Management window: AgentScanner's own
 ''' steps (send a command and read the reply, find the .NET framework, check the host) for each
-''' host, on up to the given number of threads, reporting every result as an event. AgentScanner
-''' has no public entry of its own, so its steps are reached by reflection.
+''' host, on up to the given number of threads, reporting every result as an event.
 ''' </summary>
 Public Class AgentEngine
 
@@ -95,7 +92,7 @@ Public Class AgentEngine
     End Function
 
     Public Sub CancelScan()
-        GetType(AgentScanner).GetField("_cancelled", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(_scanner, True)
+        _scanner.Cancel()
     End Sub
 
     Public Sub StopScan()
@@ -132,7 +129,7 @@ Public Class AgentEngine
 
     Private Sub Process(ByVal agent As AgentScanner.AgentInfo, ByVal options As ScanOptions, ByVal timeout As Integer)
         Dim address As String = agent.RequestText
-        Step_("ProcessRequest", agent, timeout)
+        _scanner.ProcessRequest(agent, timeout)
         Select Case agent.Commands
             Case AgentScanner.AgentCommands.GetConfigure
                 RaiseEvent ConfigureFailed(address, agent.Configuration)
@@ -163,17 +160,12 @@ Public Class AgentEngine
                 End Try
                 RaiseEvent gotMAC(address, agent.Hostname2)
                 RaiseEvent GoingToGetFrameworkName()
-                Step_("InvokeScanWithTimeout", agent, address, account.UserName, account.Password, account.Domain, timeout)
+                _scanner.InvokeScanWithTimeout(agent, address, account.UserName, account.Password, account.Domain, timeout)
                 RaiseEvent FrameworkResolved(address, agent.Result)
                 RaiseEvent GoingToGetDescriptionFromFramework()
-                Step_("InvokeLocalWithTimeout", agent, timeout, account)
+                _scanner.InvokeLocalWithTimeout(agent, timeout, account)
                 RaiseEvent GoingToGetSnmpDescription(address, agent.Device)
         End Select
-    End Sub
-
-    ''' <summary>Runs one of AgentScanner's private steps on the agent.</summary>
-    Private Sub Step_(ByVal name As String, ByVal ParamArray arguments As Object())
-        GetType(AgentScanner).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(_scanner, arguments)
     End Sub
 
 End Class

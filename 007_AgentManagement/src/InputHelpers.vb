@@ -1,25 +1,6 @@
 Imports System.DirectoryServices
 Imports System.Text.RegularExpressions
 
-''' <summary>The checks the proxy settings make on what the user typed.</summary>
-Public Class ValidationHelper
-    Public Shared Function IsBlank(ByVal text As String) As Boolean
-        Return String.IsNullOrEmpty(text) OrElse text.Trim() = ""
-    End Function
-
-    ''' <summary>A host name (letters, digits, dots and dashes) or, with allowAddress, an IPv4 address.</summary>
-    Public Shared Function ValidateHost(ByVal host As String, ByVal allowAddress As Boolean) As Boolean
-        If IsBlank(host) Then Return False
-        If Regex.IsMatch(host, "^\d{1,3}(\.\d{1,3}){3}$") Then Return allowAddress AndAlso Net.IPAddress.TryParse(host, Nothing)
-        Return Regex.IsMatch(host, "^[A-Za-z0-9]([A-Za-z0-9-]*[A-Za-z0-9])?(\.[A-Za-z0-9]([A-Za-z0-9-]*[A-Za-z0-9])?)*$")
-    End Function
-
-    Public Shared Function IsValidPort(ByVal text As String) As Boolean
-        Dim port As Integer
-        Return Integer.TryParse(text, port) AndAlso port >= 1 AndAlso port <= 65535
-    End Function
-End Class
-
 ''' <summary>The computers of the Active Directory domain, for the default scan range.</summary>
 Public Class NetworkDeviceLocator
     Public Function GetNetworkComputers() As Object()

@@ -1,6 +1,11 @@
 Partial Public Class AgentScanner
     Implements IDisposable
 
+    ''' <summary>Stops the requests still to come.</summary>
+    Public Sub Cancel()
+        _cancelled = True
+    End Sub
+
     ''' <summary>
     ''' Stops further requests and lets go of the transport and the label codecs.
     ''' </summary>

@@ -173,7 +173,7 @@ Partial Public Class AgentScanner
         Return payload
     End Function
 
-    Private Sub ProcessRequest(ByRef agent As AgentInfo, ByVal timeout As Integer)
+    Public Sub ProcessRequest(ByRef agent As AgentInfo, ByVal timeout As Integer)
         Try
             If _cancelled Then
                 Return

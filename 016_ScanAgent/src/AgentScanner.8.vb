@@ -69,7 +69,7 @@ Partial Private Class PatternMatcher
     End Function
 End Class
 
-    Private Sub InvokeScanWithTimeout(ByRef info As AgentInfo, ByVal hostName As String, ByVal userName As String, ByVal password As String, ByVal domain As String, ByVal timeout As Integer)
+    Public Sub InvokeScanWithTimeout(ByRef info As AgentInfo, ByVal hostName As String, ByVal userName As String, ByVal password As String, ByVal domain As String, ByVal timeout As Integer)
 
         Try
             Dim frameworkSource As New NetFrameworkDetector
@@ -90,7 +90,7 @@ End Class
         End Try
     End Sub
 
-    Private Sub InvokeLocalWithTimeout(ByRef info As AgentInfo, ByVal timeout As Integer, ByVal accountInfo As RequestOptions.Credentials)
+    Public Sub InvokeLocalWithTimeout(ByRef info As AgentInfo, ByVal timeout As Integer, ByVal accountInfo As RequestOptions.Credentials)
         Try
             Dim scanDelegate As New LocalScanDelegate(AddressOf HostChecker.CheckHost)
             If _cancelled Then Exit Sub

@@ -6,10 +6,10 @@ Imports ScanAgent
 
 Public Class AgentScannerTests
 
-    ''' <summary>AgentScanner's own send-and-read step (it has no public entry).</summary>
+    ''' <summary>AgentScanner's own send-and-read step, as the console's AgentEngine runs it.</summary>
     Private Shared Sub ProcessRequest(ByVal agent As AgentScanner.AgentInfo)
         Using scanner As New AgentScanner()
-            GetType(AgentScanner).GetMethod("ProcessRequest", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(scanner, New Object() {agent, 3000})
+            scanner.ProcessRequest(agent, 3000)
         End Using
     End Sub
 
