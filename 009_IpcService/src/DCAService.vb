@@ -65,6 +65,22 @@ Public Class DCAService
     End Sub
 
     ''' <summary>
+    ''' Installs the local print agent on the profile's hosts with the profile's push account; each
+    ''' host that refuses is logged.
+    ''' </summary>
+    Private Sub OnLocalPushed(ByVal profileName As String) Handles _scheduler.LocalPushed
+        Dim profile As DCASettings.Profile = _settings.Profiles(profileName)
+        Dim worker As New Thread(Sub()
+                                     For Each address As String In TargetList(profile)
+                                         Dim result As ScanAgent.PushInstallService.InstallResult = New ScanAgent.PushInstallService.ComponentSelection(profile.LocalUser, profile.LocalPass, "", profile.LocalDomain, address).InstallAgent(Nothing)
+                                         If result.Message <> "" Then _log.LogError("Local agent push to {0} failed: {1}", address, result.Message)
+                                     Next
+                                 End Sub)
+        worker.IsBackground = True
+        worker.Start()
+    End Sub
+
+    ''' <summary>
     ''' Scans the profile's targets, writes the scan file into the transmit folder and sends the
     ''' queued files.
     ''' </summary>

@@ -25,7 +25,7 @@ Public Class DCAServiceTests
         Private ReadOnly _service As New Service
 
         ''' <summary>Writes the settings the service reads, then starts it.</summary>
-        Public Sub Start(ByVal serverUrl As String, ByVal trap As Boolean)
+        Public Sub Start(ByVal serverUrl As String, ByVal trap As Boolean, Optional ByVal push As Boolean = False)
             Hashing.SnmpAgentClient.SnmpPort = 16161
             Dim settings As DCASettings = DCASettings.GetInstance()
             settings.ReadSettings(AppPaths.GetDataDirectory() & "\DCAService.ini")
@@ -37,6 +37,9 @@ Public Class DCAServiceTests
             settings.EnableSemaphore = False
             settings.SNMPTrap = trap
             settings.Profiles("Default").MainIPList = New List(Of String) From {"127.0.0.1"}
+            settings.Profiles("Default").PerformLocalPush = push
+            settings.Profiles("Default").LocalCycle = Utilities.MonthlyRecurrence2.RuleFormat
+            settings.Profiles("Default").LocalStartDate = "2026-01-01"
             DCASettings.Commit()
             _service.Start()
         End Sub
@@ -51,9 +54,9 @@ Public Class DCAServiceTests
         Return File.ReadAllText("/proc/net/udp").Contains(":00A2 ")
     End Function
 
-    Private Shared Function StartIn(ByVal domain As AppDomain, ByVal serverUrl As String, ByVal trap As Boolean) As ServiceRun
+    Private Shared Function StartIn(ByVal domain As AppDomain, ByVal serverUrl As String, ByVal trap As Boolean, Optional ByVal push As Boolean = False) As ServiceRun
         Dim run As ServiceRun = CType(domain.CreateInstanceFromAndUnwrap(GetType(ServiceRun).Assembly.Location, GetType(ServiceRun).FullName), ServiceRun)
-        run.Start(serverUrl, trap)
+        run.Start(serverUrl, trap, push)
         Return run
     End Function
 
@@ -110,6 +113,32 @@ Public Class DCAServiceTests
             End Try
             Directory.Delete(dataDir, True)
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' With local push on, a due push cycle installs the local agent on the profile's hosts with
+    ''' the push account; here the host has no ADMIN$ share, so the service logs the refusal.
+    ''' </summary>
+    <Fact>
+    Public Sub DuePushInstallsTheLocalAgent()
+        Dim dataDir As String = Path.Combine(Path.GetTempPath(), "dcapush" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dataDir)
+        Dim domain As AppDomain = AppDomain.CreateDomain("push", Nothing, New AppDomainSetup() With {.ApplicationBase = dataDir})
+        Dim logged As Boolean
+        Try
+            Dim run As ServiceRun = StartIn(domain, "http://127.0.0.1:9/PFE_WS/Main.asmx", False, True)
+            For i As Integer = 1 To 100
+                Dim logs As String() = If(Directory.Exists(Path.Combine(dataDir, "Logs")), Directory.GetFiles(Path.Combine(dataDir, "Logs")), New String() {})
+                logged = logs.Any(Function(f) File.ReadAllText(f).Contains("Local agent push to 127.0.0.1 failed"))
+                If logged Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            run.Stop()
+        Finally
+            AppDomain.Unload(domain)
+        End Try
+        Assert.True(logged)
+        Directory.Delete(dataDir, True)
     End Sub
 
 End Class

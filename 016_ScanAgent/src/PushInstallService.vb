@@ -1,4 +1,5 @@
 Imports System.Management
+Imports DalmeBex.DCA
 
 ''' <summary>Installs the Local Print Agent's MSI on a remote Windows host.</summary>
 Public Class PushInstallService
@@ -10,20 +11,21 @@ Public Class PushInstallService
     Public Delegate Sub ProgressHandler(ByVal ipAddress As String, ByVal success As Boolean, ByVal result As InstallResult)
 
     ''' <summary>
-    ''' One host's install, with an administrator account of it: the MSI is copied into the host's
-    ''' Windows\Temp through its ADMIN$ share and msiexec is started there over WMI.
+    ''' One host's install, with an administrator account of it: the program's own MSI
+    ''' (support\Local Print Agent.msi) is copied into the host's Windows\Temp through its ADMIN$
+    ''' share and msiexec is started there over WMI.
     ''' </summary>
     Public Class ComponentSelection
         Public Event Progress As ProgressHandler
 
-        Private ReadOnly _user, _password, _domain, _msiPath As String
+        Private ReadOnly _user, _password, _domain As String
         Public ReadOnly Property IPAddress As String
 
-        Public Sub New(ByVal user As String, ByVal password As String, ByVal domain As String, ByVal msiPath As String, ByVal ipAddress As String)
+        ''' <param name="server">The directory server the account was checked against.</param>
+        Public Sub New(ByVal user As String, ByVal password As String, ByVal server As String, ByVal domain As String, ByVal ipAddress As String)
             _user = user
             _password = password
             _domain = domain
-            _msiPath = msiPath
             Me.IPAddress = ipAddress
         End Sub
 
@@ -31,8 +33,9 @@ Public Class PushInstallService
             Dim result As New InstallResult
             Dim started As Boolean = False
             Try
-                Dim fileName As String = IO.Path.GetFileName(_msiPath)
-                IO.File.Copy(_msiPath, "\\" & IPAddress & "\ADMIN$\Temp\" & fileName, True)
+                Dim msiPath As String = AppPaths.GetDataDirectory() & "\support\Local Print Agent.msi"
+                Dim fileName As String = IO.Path.GetFileName(msiPath)
+                IO.File.Copy(msiPath, "\\" & IPAddress & "\ADMIN$\Temp\" & fileName, True)
                 Dim account As New ConnectionOptions
                 If Not String.IsNullOrEmpty(_user) Then
                     account.Username = If(String.IsNullOrEmpty(_domain), _user, _domain & "\" & _user)
