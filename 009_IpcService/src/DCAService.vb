@@ -71,7 +71,7 @@ Public Class DCAService
     Private Sub OnLocalPushed(ByVal profileName As String) Handles _scheduler.LocalPushed
         Dim profile As DCASettings.Profile = _settings.Profiles(profileName)
         Dim worker As New Thread(Sub()
-                                     For Each address As String In TargetList(profile)
+                                     For Each address As String In TargetList(profile, False)
                                          Dim result As ScanAgent.PushInstallService.InstallResult = New ScanAgent.PushInstallService.ComponentSelection(profile.LocalUser, profile.LocalPass, "", profile.LocalDomain, address).InstallAgent(Nothing)
                                          If result.Message <> "" Then _log.LogError("Local agent push to {0} failed: {1}", address, result.Message)
                                      Next
@@ -90,7 +90,7 @@ Public Class DCAService
         Try
             Dim profile As DCASettings.Profile = _settings.Profiles(profileName)
             state.Profile = profileName
-            Dim scanner As New cls_ScanController(TargetList(profile), profile.SNMPTimeout, profile.MaxThreads, profile.CommunityStrings, profile.EnablePJL, profile.SNMPRetries, profile.MaskPhoneNumber, profile.WebPageTimeout, profile.SNMP3Enabled, profile.SNMP3Context, profile.SNMP3Authentication, profile.SNMP3Hash, profile.SNMP3Privacy, profile.SNMP3Encryption, profile.SNMP3User, profile.SNMP3UserPassword, profile.SNMP3EncryptionPassword)
+            Dim scanner As New cls_ScanController(TargetList(profile, True), profile.SNMPTimeout, profile.MaxThreads, profile.CommunityStrings, profile.EnablePJL, profile.SNMPRetries, profile.MaskPhoneNumber, profile.WebPageTimeout, profile.SNMP3Enabled, profile.SNMP3Context, profile.SNMP3Authentication, profile.SNMP3Hash, profile.SNMP3Privacy, profile.SNMP3Encryption, profile.SNMP3User, profile.SNMP3UserPassword, profile.SNMP3EncryptionPassword)
             Dim done As New ManualResetEvent(False)
             AddHandler scanner.Scan_AddItem_Dict, Sub(item) client.Outgoing.AddScanItem(New DeviceMetricCollection(item))
             AddHandler scanner.ScanComplete, Sub() done.Set()
@@ -120,10 +120,10 @@ Public Class DCAService
 
     ''' <summary>
     ''' The profile's scan list as addresses: single addresses and host names as they are, ranges
-    ''' (a-b) and wildcards (a.b.c.*) spelled out, entries in parentheses left out; then the
-    ''' addresses that sent traps.
+    ''' (a-b) and wildcards (a.b.c.*) spelled out, entries in parentheses left out; for a scan,
+    ''' then the addresses that sent traps (taken, so the next scan doesn't ask them again).
     ''' </summary>
-    Private Shared Function TargetList(ByVal profile As DCASettings.Profile) As String()
+    Private Shared Function TargetList(ByVal profile As DCASettings.Profile, ByVal takeTrapSenders As Boolean) As String()
         Dim targets As New List(Of String), excluded As New List(Of String)
         For Each rule As AddressRule In AddressRule.ParseAll(profile.MainIPList)
             Dim addresses As New List(Of String)
@@ -138,7 +138,7 @@ Public Class DCAService
             End Select
             If rule.IsParenthesized Then excluded.AddRange(addresses) Else targets.AddRange(addresses)
         Next
-        targets.AddRange(AddressCollector.TakeAddresses().Select(Function(a) a.ToString))
+        If takeTrapSenders Then targets.AddRange(AddressCollector.TakeAddresses().Select(Function(a) a.ToString))
         Return targets.Except(excluded).Distinct().ToArray()
     End Function
 
