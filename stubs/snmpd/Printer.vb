@@ -1,3 +1,4 @@
+' The tests' access to the printer's stand-in (stubs/snmpd), linked into each SNMP test project.
 Imports System.Diagnostics
 Imports System.IO
 
