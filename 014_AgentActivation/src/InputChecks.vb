@@ -15,8 +15,13 @@ Public Class InputChecks
         Return True
     End Function
 
+    ''' <summary>
+    ''' A single entry: text of digits and dots is an address and must be a valid one; any other
+    ''' text that isn't blank is a host name, as the console's Add (Hostname) takes it, resolved or not.
+    ''' </summary>
     Public Shared Function IsValidAddress(ByVal text As String) As Boolean
-        Return IsValid(text, False)
+        If text.Trim("0123456789.".ToCharArray()) = "" Then Return IsValid(text, False)
+        Return text.Trim() <> ""
     End Function
 
 End Class
