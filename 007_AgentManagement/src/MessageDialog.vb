@@ -29,7 +29,7 @@ Public Class MessageDialog
     ''' <summary>Raised as the dialog opens, so a caller can hide its progress window meanwhile.</summary>
     Public Event OnCloseForm()
 
-    Protected ReadOnly MessageLabel As New Label With {.AutoSize = True, .Location = New Point(80, 12), .MaximumSize = New Size(420, 0)}
+    Protected ReadOnly MessageLabel As New Label With {.Location = New Point(80, 12), .MaximumSize = New Size(420, 0)}
     Protected ReadOnly ButtonRow As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.RightToLeft, .Height = 36}
     Private _result As ConfirmResult = ConfirmResult.Declined
 
@@ -63,8 +63,17 @@ Public Class MessageDialog
         MessageLabel.Text = message
         Controls.Add(MessageLabel)
         Controls.Add(ButtonRow)
-        Dim textSize As Size = MessageLabel.GetPreferredSize(New Size(MessageLabel.MaximumSize.Width, 0))
-        ClientSize = New Size(Math.Max(ClientSize.Width, 92 + textSize.Width), Math.Max(81, 24 + textSize.Height) + ButtonRow.Height)
+        FitMessage()
+        AddHandler MessageLabel.TextChanged, AddressOf FitMessage
+        ClientSize = New Size(Math.Max(ClientSize.Width, 92 + MessageLabel.Width), Math.Max(81, 24 + MessageLabel.Height) + ButtonRow.Height)
+    End Sub
+
+    ''' <summary>
+    ''' Sizes the label to its text wrapped at its widest, now and whenever the text changes:
+    ''' Mono's AutoSize would give it one line a paragraph, cut at that width.
+    ''' </summary>
+    Private Sub FitMessage()
+        MessageLabel.Size = MessageLabel.GetPreferredSize(New Size(MessageLabel.MaximumSize.Width, 0))
     End Sub
 
     Private Sub AddButtons(ByVal buttons As DialogButtons)
