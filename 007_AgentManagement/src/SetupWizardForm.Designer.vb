@@ -256,13 +256,13 @@ Partial Class SetupWizardForm
 		'lnkProxy
 		'
 		Me.lnkProxy.Anchor = System.Windows.Forms.AnchorStyles.Right
-		Me.lnkProxy.Location = New System.Drawing.Point(13, 292)
+		Me.lnkProxy.AutoSize = True
+		Me.lnkProxy.Location = New System.Drawing.Point(262, 292)
 		Me.lnkProxy.Name = "lnkProxy"
-		Me.lnkProxy.Size = New System.Drawing.Size(379, 13)
+		Me.lnkProxy.Size = New System.Drawing.Size(130, 13)
 		Me.lnkProxy.TabIndex = 3
 		Me.lnkProxy.TabStop = True
 		Me.lnkProxy.Text = "Show Proxy Configuration"
-		Me.lnkProxy.TextAlign = System.Drawing.ContentAlignment.TopRight
 		'
 		'tpRanges
 		'
