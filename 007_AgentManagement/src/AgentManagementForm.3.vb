@@ -41,7 +41,9 @@ Partial Public Class AgentManagementForm
         If allRangesList IsNot Nothing Then
             tsTopCancel.Enabled = True
             tsTopScanAll.Enabled = False
-            Dim ipList As New List(Of String)(allRangesList)
+            ' Ranges and wildcards are spelled out and exclusions left out, as the service's scan
+            ' reads the list; the other commands work on the rows this one fills.
+            Dim ipList As List(Of String) = IpcService.DCAService.ExpandAddresses(allRangesList)
 
             lblStatus.Text = ""
             tsProgressBar.Value = 0

@@ -66,23 +66,10 @@ Partial Public Class AgentManagementForm
                             Dim deltaFile As New DeltaFile("", "", "", False)
                             If IsNothing(scanResults) = False Then
                                 For Each deviceData In scanResults
-                                    If deviceData.ContainsKey("DEVICEINFO_IPADDRESS") Then
-                                        If IsNothing(deviceData("DEVICEINFO_IPADDRESS")) = False Then
-                                            ' Entries with a missing or blank address are left out
-                                            ' of the delta file.
-                                            If Trim(deviceData("DEVICEINFO_IPADDRESS")) <> "" Then
-
-                                                Dim metrics As New Dictionary(Of String, MetricValue)
-                                                For Each entry In deviceData
-                                                    ' Keys come from one dictionary, so Add cannot hit a
-                                                    ' duplicate.
-                                                    metrics.Add(entry.Key, MetricValue.Create(MetricSource.Enum.Unknown, entry.Value))
-                                                Next
-
-                                                deltaFile.AddScanItem(New DeviceMetricCollection(metrics))
-                                                Log.Debug(String.Format("Data returned for IP: {0}, Printer Name: {1}", deviceData("DEVICEINFO_IPADDRESS"), deviceData("DEVICEINFO_OSPRINTERNAME")))
-                                            End If
-                                        End If
+                                    ' Entries with a missing or blank address are left out of the
+                                    ' delta file.
+                                    If deltaFile.AddAgentRecord(deviceData) Then
+                                        Log.Debug(String.Format("Data returned for IP: {0}, Printer Name: {1}", deviceData("DEVICEINFO_IPADDRESS"), deviceData("DEVICEINFO_OSPRINTERNAME")))
                                     End If
                                 Next
 

@@ -1,4 +1,6 @@
 Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
 Imports System.Xml.Serialization
 Imports DalmeBex.Common
 Imports DalmeBex.DCA
@@ -24,9 +26,13 @@ Public Class DCAServiceTests
 
         Private ReadOnly _service As New Service
 
-        ''' <summary>Writes the settings the service reads, then starts it.</summary>
-        Public Sub Start(ByVal serverUrl As String, ByVal trap As Boolean, Optional ByVal push As Boolean = False)
-            Hashing.SnmpAgentClient.SnmpPort = 16161
+        ''' <summary>
+        ''' Writes the settings the service reads, then starts it. With localScan, the profile
+        ''' scans through the local agents (on agentPort) instead of the network.
+        ''' </summary>
+        Public Sub Start(ByVal serverUrl As String, ByVal trap As Boolean, Optional ByVal push As Boolean = False, Optional ByVal localScan As Boolean = False, Optional ByVal snmpPort As Integer = 16161, Optional ByVal agentPort As Integer = 5656)
+            Hashing.SnmpAgentClient.SnmpPort = snmpPort
+            ScanAgent.AgentConfig.Port = agentPort
             Dim settings As DCASettings = DCASettings.GetInstance()
             settings.ReadSettings(AppPaths.GetDataDirectory() & "\DCAService.ini")
             settings.WebServiceURL = serverUrl
@@ -38,6 +44,9 @@ Public Class DCAServiceTests
             settings.SNMPTrap = trap
             settings.Profiles("Default").MainIPList = New List(Of String) From {"127.0.0.1"}
             settings.Profiles("Default").PerformLocalPush = push
+            settings.Profiles("Default").PerformNetworkScan = Not localScan
+            settings.Profiles("Default").PerformLocalScan = localScan
+            settings.Profiles("Default").LocalAgentTimeout = 2000
             settings.Profiles("Default").LocalCycle = Utilities.MonthlyRecurrence2.RuleFormat
             settings.Profiles("Default").LocalStartDate = "2026-01-01"
             DCASettings.Commit()
@@ -54,21 +63,15 @@ Public Class DCAServiceTests
         Return File.ReadAllText("/proc/net/udp").Contains(":00A2 ")
     End Function
 
-    Private Shared Function StartIn(ByVal domain As AppDomain, ByVal serverUrl As String, ByVal trap As Boolean, Optional ByVal push As Boolean = False) As ServiceRun
+    Private Shared Function StartIn(ByVal domain As AppDomain, ByVal serverUrl As String, ByVal trap As Boolean, Optional ByVal push As Boolean = False, Optional ByVal localScan As Boolean = False, Optional ByVal snmpPort As Integer = 16161, Optional ByVal agentPort As Integer = 5656) As ServiceRun
         Dim run As ServiceRun = CType(domain.CreateInstanceFromAndUnwrap(GetType(ServiceRun).Assembly.Location, GetType(ServiceRun).FullName), ServiceRun)
-        run.Start(serverUrl, trap, push)
+        run.Start(serverUrl, trap, push, localScan, snmpPort, agentPort)
         Return run
     End Function
 
-    ''' <summary>
-    ''' Started with a settings file, the service listens for traps, scans the due profile
-    ''' (127.0.0.1, the printer stand-in) and sends the scan file to the server; stopped, it
-    ''' lets the trap port go. With traps switched off it leaves the port alone.
-    ''' </summary>
-    <Fact>
-    Public Sub StartScansAndUploadsStopEnds()
-        Dim uploads As New List(Of DCATransmission)
-        Using server As New SoapStandIn(
+    ''' <summary>The server's stand-in: keeps each scan file uploaded and answers OK.</summary>
+    Private Shared Function UploadServer(ByVal uploads As List(Of DCATransmission)) As SoapStandIn
+        Return New SoapStandIn(
             Function(operation)
                 If operation.Name.LocalName = "DetailedUpload" Then
                     SyncLock uploads
@@ -79,7 +82,17 @@ Public Class DCAServiceTests
                 Call New XmlSerializer(GetType(DCAResponse)).Serialize(writer, New DCAResponse() With {.statusEnum = DCAResponse.TransferResultStatus.OK})
                 Return SoapStandIn.Text(writer.ToString())
             End Function)
+    End Function
 
+    ''' <summary>
+    ''' Started with a settings file, the service listens for traps, scans the due profile
+    ''' (127.0.0.1, the printer stand-in) and sends the scan file to the server; stopped, it
+    ''' lets the trap port go. With traps switched off it leaves the port alone.
+    ''' </summary>
+    <Fact>
+    Public Sub StartScansAndUploadsStopEnds()
+        Dim uploads As New List(Of DCATransmission)
+        Using server As SoapStandIn = UploadServer(uploads)
             Dim dataDir As String = Path.Combine(Path.GetTempPath(), "dcaservice" & Guid.NewGuid().ToString("N"))
             Directory.CreateDirectory(dataDir)
             Dim domain As AppDomain = AppDomain.CreateDomain("service", Nothing, New AppDomainSetup() With {.ApplicationBase = dataDir})
@@ -139,6 +152,71 @@ Public Class DCAServiceTests
         End Try
         Assert.True(logged)
         Directory.Delete(dataDir, True)
+    End Sub
+
+    ''' <summary>
+    ''' A profile with the network scan off and the local scan on: the printer (a stand-in on the
+    ''' SNMP port) is not asked; the local agent on 127.0.0.1 is, as the console asks it: Locate
+    ''' with the profile's timeout, then Scan, as it located a printer. The stand-in answers in the
+    ''' locate reply's form ("name:vVERSION$PRINTERS"). Its Scan reply can't be read into printers
+    ''' here (the reply markers are in the scan agent's absent string table), so a printer an agent
+    ''' returns is put into the scan file as the service puts it there.
+    ''' </summary>
+    <Fact>
+    Public Sub LocalScanAsksTheAgentNotThePrinter()
+        Dim uploads As New List(Of DCATransmission), asked As New List(Of String)
+        Using server As SoapStandIn = UploadServer(uploads), printer As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0)), agent As New UdpClient(New IPEndPoint(IPAddress.Loopback, 0))
+            Dim answering As New Threading.Thread(
+                Sub()
+                    Dim sender As New IPEndPoint(IPAddress.Any, 0)
+                    Dim reply As Byte() = Text.Encoding.ASCII.GetBytes("Agent:v1.0.0.1$1")
+                    Try
+                        Do
+                            asked.Add(Text.Encoding.ASCII.GetString(agent.Receive(sender)))
+                            agent.Send(reply, reply.Length, sender)
+                        Loop
+                    Catch ex As SocketException
+                    End Try
+                End Sub) With {.IsBackground = True}
+            answering.Start()
+            Dim dataDir As String = Path.Combine(Path.GetTempPath(), "dcalocal" & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(dataDir)
+            Dim domain As AppDomain = AppDomain.CreateDomain("local", Nothing, New AppDomainSetup() With {.ApplicationBase = dataDir})
+            Try
+                Dim run As ServiceRun = StartIn(domain, server.Url & "Main.asmx", False, False, True, CType(printer.Client.LocalEndPoint, IPEndPoint).Port, CType(agent.Client.LocalEndPoint, IPEndPoint).Port)
+                For i As Integer = 1 To 300
+                    If uploads.Count > 0 Then Exit For
+                    Threading.Thread.Sleep(100)
+                Next
+                run.Stop()
+            Finally
+                AppDomain.Unload(domain)
+            End Try
+            Assert.Single(uploads)
+            Assert.Equal(0, printer.Available)
+            Assert.Equal({"2000", ""}, asked)
+            Directory.Delete(dataDir, True)
+        End Using
+
+        Dim scanFile As New Transmission.DeltaFile("", "", "", False)
+        Assert.True(scanFile.AddAgentRecord(New Dictionary(Of String, String) From {{"SCANTIME", "20260101120000"}, {"DEVICEID", "1"}, {"DEVICEINFO_IPADDRESS", "127.0.0.1"}, {"DEVICEINFO_OSPRINTERNAME", "Printer1"}}))
+        Assert.False(scanFile.AddAgentRecord(New Dictionary(Of String, String) From {{"SCANTIME", "20260101120000"}, {"DEVICEID", "2"}, {"DEVICEINFO_OSPRINTERNAME", "Printer2"}}))
+        Dim contents As String = scanFile.FileContents(False, "", False)
+        Assert.Contains("Printer1", contents)
+        Assert.DoesNotContain("Printer2", contents)
+    End Sub
+
+    ''' <summary>
+    ''' An update check, as the service's Update command makes it, tells the server the product's
+    ''' version as that of the part that asks.
+    ''' </summary>
+    <Fact>
+    Public Sub UpdateCheckReportsTheProductVersion()
+        Using server As New SoapStandIn(Function(operation) "")
+            Dim check As New Agent.Activation.UpdateChecker(server.Url & "Main.asmx", server.Url, "Printer DCA")
+            Assert.Contains("<version>4.4.15.30611</version>", Assert.Single(server.Requests))
+        End Using
+        Assert.Equal(New Version(4, 4, 15, 30611), GetType(DCAService).Assembly.GetName().Version)
     End Sub
 
 End Class

@@ -132,6 +132,21 @@ Public Class DeltaFile
         If Not IsNothing(newScanItem("SCANTIME")) AndAlso Trim(CStr(newScanItem("SCANTIME").Value)) <> "" Then _contents_Current.AddScanItem(newScanItem)
     End Sub
 
+    ''' <summary>
+    ''' Adds a printer that a local agent returned (one of AgentScanner's records) as a scan item,
+    ''' each of its values as it came. A record with a missing or blank address is left out: False.
+    ''' </summary>
+    Public Function AddAgentRecord(ByVal deviceData As Dictionary(Of String, String)) As Boolean
+        If Not deviceData.ContainsKey("DEVICEINFO_IPADDRESS") OrElse Trim(deviceData("DEVICEINFO_IPADDRESS")) = "" Then Return False
+        Dim metrics As New Dictionary(Of String, DeviceMetric2)
+        For Each entry As KeyValuePair(Of String, String) In deviceData
+            ' Keys come from one dictionary, so Add cannot hit a duplicate.
+            metrics.Add(entry.Key, DeviceMetric2.Create(ValueStateTypes.Enum.Unknown, entry.Value))
+        Next
+        AddScanItem(New DeviceMetricCollection(metrics))
+        Return True
+    End Function
+
     Private Sub ConstructDiff()
         ' _contents_Previous stays Nothing until NewScan runs, so a differential request before
         ' then throws here and falls through to the catch, giving a diff with no devices.
