@@ -22,10 +22,21 @@ namespace SnmpSharpNet
         public OctetString Community { get; set; } = new OctetString("");
         public virtual Pdu Pdu { get; set; } = new Pdu();
 
-        /// <summary>The version field of a received message.</summary>
+        /// <summary>
+        /// The version field of a received message; -1, a version no packet class takes, for a
+        /// datagram that isn't an SNMP message (as the library answers it, without an exception).
+        /// </summary>
         public static SnmpVersion GetProtocolVersion(byte[] buffer, int length)
         {
-            return (SnmpVersion)((Integer32)new BerReader(buffer, 0, length).Next(0x30).Value()).Value;
+            try
+            {
+                var version = new BerReader(buffer, 0, length).Next(0x30).Value() as Integer32;
+                if (version != null) return (SnmpVersion)version.Value;
+            }
+            catch (Exception)
+            {
+            }
+            return (SnmpVersion)(-1);
         }
 
         internal byte[] Encode()

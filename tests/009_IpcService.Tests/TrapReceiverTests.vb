@@ -1,4 +1,5 @@
 Imports System.Net
+Imports System.Net.Sockets
 Imports System.Threading
 
 Public Class TrapReceiverTests
@@ -10,17 +11,45 @@ Public Class TrapReceiverTests
         TrapReceiver.GetInstance().Start()
         Try
             Thread.Sleep(500)
-            Diagnostics.Process.Start("snmptrap", "-v 2c -c public 127.0.0.1 """" 1.3.6.1.6.3.1.1.5.1 1.3.6.1.2.1.1.5.0 s printer").WaitForExit()
-            Dim senders As New List(Of IPAddress)
-            For i As Integer = 1 To 50
-                senders.AddRange(AddressCollector.TakeAddresses())
-                If senders.Count > 0 Then Exit For
-                Thread.Sleep(100)
-            Next
-            Assert.Equal({IPAddress.Loopback}, senders.ToArray())
+            Assert.Equal({IPAddress.Loopback}, SendTrap())
         Finally
             TrapReceiver.GetInstance().Stop()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Datagrams on port 162 that aren't SNMP messages (text, a cut-off sequence) are logged and
+    ''' dropped: the receiver still takes the trap that follows them.
+    ''' </summary>
+    <Fact>
+    Public Sub StrayDatagramsLeaveTheReceiverListening()
+        AddressCollector.TakeAddresses()
+        TrapReceiver.GetInstance().Start()
+        Try
+            Thread.Sleep(500)
+            Using stray As New UdpClient()
+                For Each datagram As Byte() In {Text.Encoding.ASCII.GetBytes("not an SNMP message"), New Byte() {&H30, &H82, &H1}, New Byte() {&H30, &H3, &H4, &H1, &H0}}
+                    stray.Send(datagram, datagram.Length, "127.0.0.1", 162)
+                Next
+            End Using
+            Thread.Sleep(500)
+            Assert.Empty(AddressCollector.TakeAddresses())
+            Assert.Equal({IPAddress.Loopback}, SendTrap())
+        Finally
+            TrapReceiver.GetInstance().Stop()
+        End Try
+    End Sub
+
+    ''' <summary>Sends a v2c trap with snmptrap and returns the senders queued within 5 s.</summary>
+    Private Shared Function SendTrap() As IPAddress()
+        Diagnostics.Process.Start("snmptrap", "-v 2c -c public 127.0.0.1 """" 1.3.6.1.6.3.1.1.5.1 1.3.6.1.2.1.1.5.0 s printer").WaitForExit()
+        Dim senders As New List(Of IPAddress)
+        For i As Integer = 1 To 50
+            senders.AddRange(AddressCollector.TakeAddresses())
+            If senders.Count > 0 Then Exit For
+            Thread.Sleep(100)
+        Next
+        Return senders.ToArray()
+    End Function
 
 End Class
