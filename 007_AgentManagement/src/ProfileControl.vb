@@ -141,10 +141,11 @@ Public Class ProfileControl : Implements IMainView
 
     ''' <summary>
     ''' ProfileSelected is raised only when the name differs from the last one raised, so
-    ''' reselecting the same profile, or setting SelectedProfile to it, sends nothing.
+    ''' reselecting the same profile, or setting SelectedProfile to it, sends nothing. No selection
+    ''' (Mono raises the event when the selected item is removed) sends nothing either.
     ''' </summary>
     Private Sub cboProfiles_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboProfiles.SelectedIndexChanged
-        If cboProfiles.SelectedItem.ToString <> String.Empty Then
+        If cboProfiles.SelectedItem IsNot Nothing AndAlso cboProfiles.SelectedItem.ToString <> String.Empty Then
             If previousSelection <> cboProfiles.SelectedItem.ToString Then
                 RaiseEvent ProfileSelected(Me, cboProfiles.SelectedItem.ToString)
                 previousSelection = cboProfiles.SelectedItem.ToString
