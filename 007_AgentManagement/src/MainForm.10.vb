@@ -137,9 +137,7 @@ Partial Public Class MainForm
                         _languageFileName = .LocalDomain
                         _languageTag = .LocalPass
 
-                        lblAdvancedCredentials.Text = Localizer.GetTranslator().T("Username: {0}", .LocalUser)
-                        ' The domain is appended after five spaces, only when it is not empty.
-                        If .LocalDomain <> "" Then lblAdvancedCredentials.Text &= Space(5) & Localizer.GetTranslator().T("Domain: {0}", .LocalDomain)
+                        ShowPushCredentials()
                     End If
                 End If
 

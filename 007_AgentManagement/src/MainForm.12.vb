@@ -71,6 +71,9 @@ Partial Public Class MainForm
             .SNMP3UserPassword = txtAdvancedSNMP3AuthPass.Text
             .SNMP3Encryption = If(String.Equals(CStr(cboAdvancedSNMP3PrivProtocol.SelectedItem), "None", StringComparison.OrdinalIgnoreCase), "", CStr(cboAdvancedSNMP3PrivProtocol.SelectedItem))
             .SNMP3EncryptionPassword = txtAdvancedSNMP3PrivPass.Text
+            ' "None" is stored as an empty protocol (MainForm.10.vb shows an empty one as "None").
+            .SNMP3Authentication = .SNMP3Hash <> ""
+            .SNMP3Privacy = .SNMP3Encryption <> ""
             .LocalUser = _currentLanguage
             .LocalDomain = _languageFileName
             .LocalPass = _languageTag
@@ -197,6 +200,7 @@ Partial Public Class MainForm
         bAdvancedUp.Enabled = hasStrings
         bAdvancedDown.Enabled = hasStrings
         ToggleCommStringRemoveButton()
+        pnlAdvancedCommunityWarn.Visible = Not lstAdvancedCommunityStrings.Items.Contains("public")
     End Sub
 
     Private Sub ToggleCommStringRemoveButton()

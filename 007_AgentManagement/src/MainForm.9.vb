@@ -138,6 +138,25 @@ Partial Public Class MainForm
         opl = Nothing
     End Sub
 
+    ''' <summary>Asks for the push install's user, domain and password as the Local Agent window does.</summary>
+    Private Sub ChangePushCredentials(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bAdvancedCredChange.Click
+        Dim changeCreds As New CustomLoginForm(ImageResources.PasswordNoSize, Localizer.GetTranslator().Translate("Change Push Install Credentials"), ImageResources.PasswordLarge, "")
+        Dim result As DialogResult = changeCreds.ShowDialog()
+        ' Accepted is False only after a valid OK.
+        If changeCreds.Accepted = False Then
+            _currentLanguage = changeCreds.UserName
+            _languageFileName = changeCreds.Domain
+            _languageTag = changeCreds.Password
+            ShowPushCredentials()
+        End If
+    End Sub
+
+    ''' <summary>The user and, when one is set, the domain, with five spaces between.</summary>
+    Private Sub ShowPushCredentials()
+        lblAdvancedCredentials.Text = Localizer.GetTranslator().T("Username: {0}", _currentLanguage)
+        If _languageFileName <> "" Then lblAdvancedCredentials.Text &= Space(5) & Localizer.GetTranslator().T("Domain: {0}", _languageFileName)
+    End Sub
+
     Private Sub ResetCredentialFields()
         Dim profile As DCASettings.Profile = _
             CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile)).Item(DCASettings.CurrentProfile)
@@ -318,9 +337,9 @@ Partial Public Class MainForm
             txtAdvancedCommunityString.Text = ""
         End If
 
-        ' Runs on every path, so the remove button's state follows the list even after a rejected
-        ' entry.
-        ToggleCommStringRemoveButton()
+        ' Runs on every path, so the list's buttons and the "public" warning follow the list even
+        ' after a rejected entry.
+        EnDisCommunityStringControls()
     End Sub
 
     Private Sub RemoveCommunityString(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bAdvancedRemove.Click
@@ -349,23 +368,36 @@ Partial Public Class MainForm
         End If
         list = Nothing
 
-        ToggleCommStringRemoveButton()
+        EnDisCommunityStringControls()
     End Sub
 
     Private Sub MoveCommunityStringUp(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bAdvancedUp.Click
+        MoveSelectedCommunityString(-1)
+    End Sub
+
+    Private Sub MoveCommunityStringDown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bAdvancedDown.Click
+        MoveSelectedCommunityString(1)
+    End Sub
+
+    Private Sub MoveSelectedCommunityString(ByVal offset As Integer)
         Dim list As ListBox = lstAdvancedCommunityStrings
 
-        If list.Items.Count > 1 Then
-            ' Index 0 cannot move up. An item at index 2 is reinserted at 1 and stays selected.
-            If list.SelectedIndex > 0 Then
-                Dim item As String = list.SelectedItem.ToString()
-                Dim index As Integer = list.SelectedIndex
-                list.Items.RemoveAt(index)
-                list.Items.Insert(index - 1, item)
-                list.SelectedIndex = index - 1
-            End If
+        ' The first item cannot move up, nor the last down. An item at index 2 moved up is
+        ' reinserted at 1 and stays selected.
+        If list.SelectedIndex > -1 AndAlso list.SelectedIndex + offset >= 0 AndAlso list.SelectedIndex + offset < list.Items.Count Then
+            Dim item As String = list.SelectedItem.ToString()
+            Dim index As Integer = list.SelectedIndex
+            list.Items.RemoveAt(index)
+            list.Items.Insert(index + offset, item)
+            list.SelectedIndex = index + offset
         End If
         list = Nothing
+    End Sub
+
+    Private Sub AddPublicCommunityString(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnkAdvancedCommunityFix.LinkClicked
+        ' The link shows only while "public" is missing from the list.
+        lstAdvancedCommunityStrings.Items.Add("public")
+        EnDisCommunityStringControls()
     End Sub
 
 End Class
