@@ -40,34 +40,21 @@ Public Class ConsoleRun
     Private Shared _server As SoapStandIn
     Private Shared ReadOnly _seen As New List(Of String)
 
-    ''' <summary>Assertion failures are passed back as plain exceptions: xunit's don't cross domains.</summary>
     Public Sub Run()
+        Check(AddressOf Start)
+    End Sub
+
+    ''' <summary>Assertion failures are passed back as plain exceptions: xunit's don't cross domains.</summary>
+    Friend Shared Sub Check(ByVal test As Action)
         Try
-            Start()
+            test()
         Catch ex As Exception
             Throw New Exception(ex.ToString())
         End Try
     End Sub
 
     Private Sub Start()
-        For Each file As String In {"DCAService.ini", DCASettings.ConfigFileName}
-            IO.File.Delete(Path.Combine(DataDir, file))
-        Next
-        _server = New SoapStandIn(Function(operation) SoapStandIn.Text(New ActivationResponse() With {.Succeeded = False}.SerializeToXml()))
-        Dim shown As New ManualResetEvent(False)
-        Dim form As MainForm = Nothing
-        Dim ui As New Thread(Sub()
-                                 Dim driver As New Windows.Forms.Timer With {.Interval = 300}
-                                 AddHandler driver.Tick, AddressOf PlayUser
-                                 driver.Start()
-                                 form = New MainForm()
-                                 AddHandler form.Shown, Sub() shown.Set()
-                                 Application.Run(form)
-                             End Sub)
-        ui.IsBackground = True
-        ui.SetApartmentState(ApartmentState.STA)
-        ui.Start()
-        Assert.True(shown.WaitOne(TimeSpan.FromMinutes(3)), "the main window did not open")
+        Dim form As MainForm = OpenMainWindow(AddressOf PlayUser)
 
         ' The activation was tried and failed: nothing was stored that would pass the gate.
         Assert.Contains("Activation Failure", File.ReadAllText(ErrorLog.FilePath))
@@ -124,8 +111,34 @@ Public Class ConsoleRun
         Assert.Null(launched)
     End Sub
 
+    ''' <summary>
+    ''' Starts the console on fresh settings and a thread of its own, the player acting on its
+    ''' dialogs every 300 ms, and returns the main window once shown.
+    ''' </summary>
+    Friend Shared Function OpenMainWindow(ByVal player As Action) As MainForm
+        For Each file As String In {"DCAService.ini", DCASettings.ConfigFileName}
+            IO.File.Delete(Path.Combine(DataDir, file))
+        Next
+        _server = New SoapStandIn(Function(operation) SoapStandIn.Text(New ActivationResponse() With {.Succeeded = False}.SerializeToXml()))
+        Dim shown As New ManualResetEvent(False)
+        Dim form As MainForm = Nothing
+        Dim ui As New Thread(Sub()
+                                 Dim driver As New Windows.Forms.Timer With {.Interval = 300}
+                                 AddHandler driver.Tick, Sub() player()
+                                 driver.Start()
+                                 form = New MainForm()
+                                 AddHandler form.Shown, Sub() shown.Set()
+                                 Application.Run(form)
+                             End Sub)
+        ui.IsBackground = True
+        ui.SetApartmentState(ApartmentState.STA)
+        ui.Start()
+        Assert.True(shown.WaitOne(TimeSpan.FromMinutes(3)), "the main window did not open")
+        Return form
+    End Function
+
     ''' <summary>Acts on the top dialog, the way a user accepting every default would.</summary>
-    Private Shared Sub PlayUser()
+    Friend Shared Sub PlayUser()
         Dim top As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible AndAlso Not TypeOf f Is SplashForm AndAlso Not TypeOf f Is MainForm)
         If top Is Nothing Then Return
         ' The activation's failure message is shown from the activation's worker thread.
@@ -156,11 +169,11 @@ Public Class ConsoleRun
         AllControls(dialog).OfType(Of Button)().LastOrDefault(Function(b) {"Yes", "OK", "Ignore"}.Contains(b.Text.Replace("&", "")))?.PerformClick()
     End Sub
 
-    Private Shared Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
+    Friend Shared Function AllControls(ByVal parent As Control) As IEnumerable(Of Control)
         Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(AllControls(c)))
     End Function
 
-    Private Shared Function Find(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
+    Friend Shared Function Find(Of T As Control)(ByVal parent As Control, ByVal name As String) As T
         Return CType(parent.Controls.Find(name, True).First(), T)
     End Function
 
