@@ -130,26 +130,32 @@ Public Class DCAServiceTests
 
     ''' <summary>
     ''' With local push on, a due push cycle installs the local agent on the profile's hosts with
-    ''' the push account; here the host has no ADMIN$ share, so the service logs the refusal.
+    ''' the push account; here the host has no ADMIN$ share, so the service logs the refusal. The
+    ''' test lets the due scan's upload end first: under Mono, AppDomain.Unload can hang on a web
+    ''' request still under way.
     ''' </summary>
     <Fact>
     Public Sub DuePushInstallsTheLocalAgent()
+        Dim uploads As New List(Of DCATransmission)
         Dim dataDir As String = Path.Combine(Path.GetTempPath(), "dcapush" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dataDir)
         Dim domain As AppDomain = AppDomain.CreateDomain("push", Nothing, New AppDomainSetup() With {.ApplicationBase = dataDir})
         Dim logged As Boolean
-        Try
-            Dim run As ServiceRun = StartIn(domain, "http://127.0.0.1:9/PFE_WS/Main.asmx", False, True)
-            For i As Integer = 1 To 100
-                Dim logs As String() = If(Directory.Exists(Path.Combine(dataDir, "Logs")), Directory.GetFiles(Path.Combine(dataDir, "Logs")), New String() {})
-                logged = logs.Any(Function(f) File.ReadAllText(f).Contains("Local agent push to 127.0.0.1 failed"))
-                If logged Then Exit For
-                Threading.Thread.Sleep(100)
-            Next
-            run.Stop()
-        Finally
-            AppDomain.Unload(domain)
-        End Try
+        Using server As SoapStandIn = UploadServer(uploads)
+            Try
+                Dim run As ServiceRun = StartIn(domain, server.Url & "Main.asmx", False, True)
+                For i As Integer = 1 To 300
+                    Dim logs As String() = If(Directory.Exists(Path.Combine(dataDir, "Logs")), Directory.GetFiles(Path.Combine(dataDir, "Logs")), New String() {})
+                    logged = logs.Any(Function(f) File.ReadAllText(f).Contains("Local agent push to 127.0.0.1 failed"))
+                    If logged AndAlso uploads.Count > 0 Then Exit For
+                    Threading.Thread.Sleep(100)
+                Next
+                Threading.Thread.Sleep(500)
+                run.Stop()
+            Finally
+                AppDomain.Unload(domain)
+            End Try
+        End Using
         Assert.True(logged)
         Directory.Delete(dataDir, True)
     End Sub
