@@ -4,25 +4,13 @@ Imports System.Threading
 
 Public Class TrapReceiverTests
 
-    ''' <summary>A v2c trap sent with snmptrap to port 162 queues its sender for the next scan.</summary>
-    <Fact>
-    Public Sub V2cTrapQueuesTheSender()
-        AddressCollector.TakeAddresses()
-        TrapReceiver.GetInstance().Start()
-        Try
-            Thread.Sleep(500)
-            Assert.Equal({IPAddress.Loopback}, SendTrap())
-        Finally
-            TrapReceiver.GetInstance().Stop()
-        End Try
-    End Sub
-
     ''' <summary>
-    ''' Datagrams on port 162 that aren't SNMP messages (text, a cut-off sequence) are logged and
-    ''' dropped: the receiver still takes the trap that follows them.
+    ''' A v2c trap sent with snmptrap to port 162 queues its sender for the next scan. Datagrams
+    ''' before it that aren't SNMP messages (text, a cut-off sequence) are logged and dropped: they
+    ''' queue nothing and leave the receiver listening.
     ''' </summary>
     <Fact>
-    Public Sub StrayDatagramsLeaveTheReceiverListening()
+    Public Sub V2cTrapQueuesTheSender()
         AddressCollector.TakeAddresses()
         TrapReceiver.GetInstance().Start()
         Try
@@ -34,22 +22,18 @@ Public Class TrapReceiverTests
             End Using
             Thread.Sleep(500)
             Assert.Empty(AddressCollector.TakeAddresses())
-            Assert.Equal({IPAddress.Loopback}, SendTrap())
+
+            Diagnostics.Process.Start("snmptrap", "-v 2c -c public 127.0.0.1 """" 1.3.6.1.6.3.1.1.5.1 1.3.6.1.2.1.1.5.0 s printer").WaitForExit()
+            Dim senders As New List(Of IPAddress)
+            For i As Integer = 1 To 50
+                senders.AddRange(AddressCollector.TakeAddresses())
+                If senders.Count > 0 Then Exit For
+                Thread.Sleep(100)
+            Next
+            Assert.Equal({IPAddress.Loopback}, senders.ToArray())
         Finally
             TrapReceiver.GetInstance().Stop()
         End Try
     End Sub
-
-    ''' <summary>Sends a v2c trap with snmptrap and returns the senders queued within 5 s.</summary>
-    Private Shared Function SendTrap() As IPAddress()
-        Diagnostics.Process.Start("snmptrap", "-v 2c -c public 127.0.0.1 """" 1.3.6.1.6.3.1.1.5.1 1.3.6.1.2.1.1.5.0 s printer").WaitForExit()
-        Dim senders As New List(Of IPAddress)
-        For i As Integer = 1 To 50
-            senders.AddRange(AddressCollector.TakeAddresses())
-            If senders.Count > 0 Then Exit For
-            Thread.Sleep(100)
-        Next
-        Return senders.ToArray()
-    End Function
 
 End Class
