@@ -147,9 +147,14 @@ Public Class PrintMe
 
     Protected Overrides Sub OnPrintPage(ByVal e As PrintPageEventArgs)
         Dim chars, lines As Integer
-        Dim area As New SizeF(e.MarginBounds.Width, e.MarginBounds.Height)
-        e.Graphics.MeasureString(_text.Substring(_printed), pf, area, StringFormat.GenericTypographic, chars, lines)
-        e.Graphics.DrawString(_text.Substring(_printed, chars), pf, Brushes.Black, e.MarginBounds, StringFormat.GenericTypographic)
+        Dim bounds As RectangleF = e.MarginBounds
+        ' Mono's printer graphics draws a unit as a point (1/72 inch) whatever its PageUnit; the
+        ' margins are in hundredths of an inch.
+        If Type.GetType("Mono.Runtime") IsNot Nothing Then
+            bounds = New RectangleF(bounds.X * 0.72F, bounds.Y * 0.72F, bounds.Width * 0.72F, bounds.Height * 0.72F)
+        End If
+        e.Graphics.MeasureString(_text.Substring(_printed), pf, bounds.Size, StringFormat.GenericTypographic, chars, lines)
+        e.Graphics.DrawString(_text.Substring(_printed, chars), pf, Brushes.Black, bounds, StringFormat.GenericTypographic)
         _printed += chars
         e.HasMorePages = _printed < _text.Length
         MyBase.OnPrintPage(e)

@@ -17,11 +17,12 @@ Public Class InputChecks
 
     ''' <summary>
     ''' A single entry: text of digits and dots is an address and must be a valid one; any other
-    ''' text that isn't blank is a host name, as the console's Add (Hostname) takes it, resolved or not.
+    ''' text that isn't blank is a host name, as the console's Add (Hostname) takes it, resolved or not,
+    ''' unless it ends with "." or "-", which the import's refusal message names as invalid.
     ''' </summary>
     Public Shared Function IsValidAddress(ByVal text As String) As Boolean
         If text.Trim("0123456789.".ToCharArray()) = "" Then Return IsValid(text, False)
-        Return text.Trim() <> ""
+        Return text.Trim() <> "" AndAlso Not text.EndsWith(".") AndAlso Not text.EndsWith("-")
     End Function
 
 End Class
