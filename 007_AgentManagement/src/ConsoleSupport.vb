@@ -148,9 +148,9 @@ Public Class PrintMe
     Protected Overrides Sub OnPrintPage(ByVal e As PrintPageEventArgs)
         Dim chars, lines As Integer
         Dim bounds As RectangleF = e.MarginBounds
-        ' Mono's printer graphics draws a unit as a point (1/72 inch) whatever its PageUnit; the
-        ' margins are in hundredths of an inch.
-        If Type.GetType("Mono.Runtime") IsNot Nothing Then
+        ' Off Windows (Mono's CUPS printing) the printer graphics draws a unit as a point (1/72 inch)
+        ' whatever its PageUnit; the margins are in hundredths of an inch.
+        If Environment.OSVersion.Platform <> PlatformID.Win32NT Then
             bounds = New RectangleF(bounds.X * 0.72F, bounds.Y * 0.72F, bounds.Width * 0.72F, bounds.Height * 0.72F)
         End If
         e.Graphics.MeasureString(_text.Substring(_printed), pf, bounds.Size, StringFormat.GenericTypographic, chars, lines)
