@@ -25,6 +25,8 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor
 
         private string partialResponse = "";
 
+        private bool initializationAnswered;
+
         #region Constructors
 
         public MailslotAdaptor(string printerName, string portName)
@@ -92,13 +94,21 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor
             Debug("CONSTRUCTOR(): Read thread started");
 
             this.writeSlotName = @"\\.\mailslot\jalrovik\caldaza\langmonitor\rx";
-            WriteSlot(new MailslotPacket(printerName, portName, mailslotName));
+            try
+            {
+                WriteSlot(new MailslotPacket(printerName, portName, mailslotName));
+            }
+            catch
+            {
+                this.Dispose(); // Release resources
+                throw;
+            }
 
             Debug("CONSTRUCTOR(): After writing initialization command. Waiting for response");
 
             lock (this.initializationTimer)
             {
-                if (!Monitor.Wait(this.initializationTimer, initializationTimeout))
+                if (!this.initializationAnswered && !Monitor.Wait(this.initializationTimer, initializationTimeout))
                 {
                     this.Dispose(); // Release tesources
 
@@ -433,6 +443,8 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor
                     lock (this.initializationTimer)
                     {
                         Debug("RenameWriteSlot(): Pulsing initializationTimer");
+
+                        this.initializationAnswered = true;
 
                         Monitor.PulseAll(this.initializationTimer);
                     }
