@@ -1,5 +1,4 @@
 using System;
-using System.Runtime.InteropServices;
 using System.Text;
 using Jalrovik.LocalDeviceComponents.Common;
 
@@ -47,7 +46,7 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor
                     this.bytes[index++] = b;
 
                 packetField = new byte[2 * (portName.Length + 1)];
-                MultiByteToWideChar(0, 1, Encoding.UTF8.GetBytes(portName), -1, packetField, 2 * (portName.Length + 1));
+                Encoding.Unicode.GetBytes(portName, 0, portName.Length, packetField, 0);
                 foreach (byte b in packetField)
                     this.bytes[index++] = b;
 
@@ -56,7 +55,7 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor
                     this.bytes[index++] = b;
 
                 packetField = new byte[2 * (mailslotName.Length + 1)];
-                MultiByteToWideChar(0, 1, Encoding.UTF8.GetBytes(mailslotName), -1, packetField, 2 * (mailslotName.Length + 1));
+                Encoding.Unicode.GetBytes(mailslotName, 0, mailslotName.Length, packetField, 0);
                 foreach (byte b in packetField)
                     this.bytes[index++] = b;
 
@@ -65,7 +64,7 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor
                     this.bytes[index++] = b;
 
                 packetField = new byte[2 * (printerName.Length + 1)];
-                MultiByteToWideChar(0, 1, Encoding.UTF8.GetBytes(printerName), -1, packetField, 2 * (printerName.Length + 1));
+                Encoding.Unicode.GetBytes(printerName, 0, printerName.Length, packetField, 0);
                 foreach (byte b in packetField)
                     this.bytes[index++] = b;
             }
@@ -133,9 +132,6 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor
                 this.bytes = new byte[0];
             }
         }
-
-        [DllImport("kernel32.dll")]
-        static extern int MultiByteToWideChar(UInt32 CodePage, UInt32 dwFlags, [MarshalAs(UnmanagedType.LPArray)] byte[] lpMultiByteStr, Int32 cbMultiByte, [Out, MarshalAs(UnmanagedType.LPArray)] byte[] lpWideCharStr, Int32 cchWideChar);
 
         public byte[] Bytes
         {
