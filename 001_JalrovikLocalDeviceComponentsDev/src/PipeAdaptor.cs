@@ -42,6 +42,7 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor {
 		private readonly object initializationTimer = new object();
 		private readonly object writeLocker = new object();
 		private readonly object readLocker = new object();
+		private bool pipeSwitched;
 		/// <summary>
 		/// Text gathered over truncated reads; it is cleared once a complete reply has been
 		/// dispatched and whenever the read thread ends.
@@ -110,7 +111,7 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor {
 			try
 			{
 				Debug("Send(): Command is " + command);
-				WritePipe(PreprocessCommand(command));
+				WriteToStream(PreprocessCommand(command));
 				Debug("Send(): Done. Command was " + command);
 			}
 			catch (Exception e)
@@ -158,13 +159,16 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor {
 			}
 			
 			Debug("Sending initialization request to the control pipe");
+			lock (initializationTimer) {
+				pipeSwitched = false;
+			}
 			sendInitializationCommandToControlPipe(printerName, portName);
 			
 			// The read thread pulses this lock once it has switched to the data pipe. If no pulse
-			// arrives within the timeout the adaptor is disposed. A pulse sent before this Wait
-			// starts is lost, so a very fast reply also ends in a timeout.
+			// arrives within the timeout the adaptor is disposed. A switch completed before this
+			// Wait starts is recorded in pipeSwitched, so a very fast reply is not missed.
 			lock (initializationTimer) {
-				if (!Monitor.Wait(initializationTimer, initializationTimeout)) {
+				if (!pipeSwitched && !Monitor.Wait(initializationTimer, initializationTimeout)) {
 					Dispose();
 					Debug("Init(): After writing initialization request to the control pipe. Throwing timout exception");
 					throw new PipeException(pipeName);
@@ -279,13 +283,7 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor {
 			// cannot tell a failed write from a successful one.
 			try
 			{
-				lock (writeLocker)
-				{
-					Debug("sendCommand(): command = " + command);
-					byte[] outBuffer = Encoding.UTF8.GetBytes(command);
-					stream.Write(outBuffer, 0, outBuffer.Length);
-					stream.Flush();
-				}
+				WriteToStream(command);
 			}
 			catch (TimeoutException)
 			{
@@ -295,6 +293,21 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor {
 			{
 				Debug(string.Format("Error! {0}", ex));
 			}	
+		}
+
+		/// <summary>
+		/// Writes text to the pipe and lets any error reach the caller.
+		/// </summary>
+		/// <param name="command">Text to write.</param>
+		private void WriteToStream(string command)
+		{
+			lock (writeLocker)
+			{
+				Debug("sendCommand(): command = " + command);
+				byte[] outBuffer = Encoding.UTF8.GetBytes(command);
+				stream.Write(outBuffer, 0, outBuffer.Length);
+				stream.Flush();
+			}
 		}
 
 		/// <summary>
@@ -312,6 +325,7 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor {
 				lock (initializationTimer)
 				{
 					Debug("swichToCommandPipe(): Pulsing initializationTimer");
+					pipeSwitched = true;
 					// Wakes the Init waiting on initializationTimer; this is the only place that
 					// sends the success signal.
 					Monitor.PulseAll(initializationTimer);
@@ -340,7 +354,7 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor {
 
 			try
 			{
-				if (readThread != null)
+				if (readThread != null && readThread != Thread.CurrentThread)
 				{
 					// Interrupt only reaches a thread that is blocked in a wait or sleep. The
 					// one-second sleep gives the reader time to leave before the stream is closed
