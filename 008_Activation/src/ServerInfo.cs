@@ -50,12 +50,12 @@ namespace Activation
 
             set
             {
-                // Normalizes the supplied path through UriBuilder, then re-parses the current Url
-                // so URL picks up the new path.
+                // Normalizes the supplied path through UriBuilder, then rebuilds URL from the
+                // current components so URL picks up the new path.
                 UriBuilder builder = new UriBuilder(Protocol, Hostname, Port, value);
                 _path = builder.Path;
                 if (!string.IsNullOrEmpty(_url))
-                    PopulateServerInfo(_url);
+                    URL = builder.ToString();
             }
         }
 
