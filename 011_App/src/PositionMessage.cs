@@ -85,9 +85,9 @@ namespace App
             builder.Append(this.FormatCoordinate(this.lon, PositionMessage._lon));
             builder.Append(ResourceStrings.ReadString(699));
             builder.Append(ResourceStrings.ReadString(856));
-            // Subtracting 10000000 in unsigned arithmetic wraps for values below it before the
-            // cast to double, e.g. alt 10012345 gives 123.45.
-            builder.Append(((double)(this.alt - 10000000)) / 100);
+            // Converting to double before subtracting 10000000 keeps values below it negative,
+            // e.g. alt 10012345 gives 123.45.
+            builder.Append(((double)this.alt - 10000000) / 100);
             builder.Append(ResourceStrings.ReadString(717));
 
             this.text = builder.ToString();
