@@ -166,7 +166,7 @@ namespace App{
                 case ProtocolType.Tcp:
                     throw new NotImplementedException(ResourceStrings.ReadString(TCPNOTIMPLEMENTED));
                 case ProtocolType.Udp:
-                    UdpClient udpMessageChannel= new UdpClient();
+                    UdpClient udpMessageChannel= new UdpClient(addr.AddressFamily);
                     try{
                         udpMessageChannel.Client.ReceiveTimeout = recvTimeout;
                         udpMessageChannel.Connect(remoteEP);
