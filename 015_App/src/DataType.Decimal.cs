@@ -106,8 +106,8 @@ namespace App
 
         public override int GetHashCode()
         {
-            return Name.GetHashCode() + Description.GetHashCode() +
-                Value.GetHashCode() + Status.GetHashCode();
+            return (Name ?? "").GetHashCode() + (Description ?? "").GetHashCode() +
+                (Value == null ? 0 : Value.GetHashCode()) + Status.GetHashCode();
         }
 
         public override string ToString()
