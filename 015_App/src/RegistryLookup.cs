@@ -46,9 +46,9 @@ namespace App
                             continue;
                         }
 
-                        // Throws if the matching subkey lacks valueName, since GetValue returns
+                        // Stays null if the matching subkey lacks valueName, since GetValue returns
                         // null there.
-                        result = subKey.GetValue(valueName).ToString();
+                        result = subKey.GetValue(valueName)?.ToString();
                     }
 
                     if (result == null)
