@@ -30,8 +30,8 @@ namespace App.Validation
 
 			if (availableOids != null) 
 			{
-			    // charset is dereferenced here without a null check, so a non-null availableOids
-			    // with a null charset throws; with null availableOids the remap is skipped
+			    // A null charset matches neither remap below and is left as reported; with null
+			    // availableOids the remap is skipped
 			    // entirely.
 			    if (charset == StringTable.ReadString(8) &&
 			        availableOids.Contains(StringTable.ReadString(630)))
@@ -42,7 +42,7 @@ namespace App.Validation
 			    {
 			        // This remap applies only when the device does not match ProductNameFilter,
 			        // the reverse of the test used for the other product-specific branches.
-			        if (charset.StartsWith(StringTable.ReadString(639)) && 
+			        if (charset != null && charset.StartsWith(StringTable.ReadString(639)) && 
 			            availableOids.Contains(StringTable.ReadString(652)) && !ProductNameFilter.IsProductNameMatch(_productName))
 			        {
 			            _charset = StringTable.ReadString(57);
