@@ -72,21 +72,14 @@ namespace App.Validation
             {
                 MeterExpression.Add(MeterExpression.Add(MeterExpression.Add(MeterExpression.Add(base[MeterKey.OtherBlack], base[MeterKey.ListBlack]), base[MeterKey.PrintsBlack]), base[MeterKey.PrintsBlackLarge]), copiesBlack)
             });
-            // ColorCount gets two candidate expressions: the sum of colour meters and, for
-            // monochrome devices, total minus black. For example, total 1200 and black 1150 give
+            // ColorCount gets two candidate expressions: the sum of colour meters and total minus
+            // black. For example, total 1200 and black 1150 give
             // 50.
             CalculateMeter(MeterKey.ColorCount, new[]
             {
                 MeterExpression.Add(MeterExpression.Add(MeterExpression.Add(MeterExpression.Add(base[MeterKey.OtherColor], listColor), copiesColor), largeColor), printsColor),
-                IsMonochrome ? MeterExpression.Subtract(total, black) : total
+                MeterExpression.Subtract(total, black)
             });
-
-            // A valid device-reported duplex total stops the method here, so fax, scan and duplex
-            // totals are not derived for such devices.
-            if (base[MeterKey.DuplexTotal].IsValid())
-            {
-                return;
-            }
 
             CalculateMeter(MeterKey.FaxTotal, new[]
             {
@@ -96,6 +89,14 @@ namespace App.Validation
             {
                 MeterExpression.Add(MeterExpression.Add(base[MeterKey.ScannedFax], base[MeterKey.ScannedCopy]), base[MeterKey.ScannedOther])
             });
+
+            // A valid device-reported duplex total stops the method here, so the duplex total is
+            // not derived for such devices.
+            if (base[MeterKey.DuplexTotal].IsValid())
+            {
+                return;
+            }
+
             CalculateMeter(MeterKey.DuplexTotal, new[]
             {
                 MeterExpression.Add(base[MeterKey.DuplexColor], base[MeterKey.DuplexBlack])

@@ -30,7 +30,7 @@ public class MeterTests
     }
 
     [Fact]
-    public void MonochromeColourIsTotalLessBlackAndDeviceDuplexStopsTheRest()
+    public void MonochromeColourIsTotalLessBlackAndDeviceDuplexStopsOnlyTheDuplexTotal()
     {
         MeterScanner scanner = new MeterScanner("device", false, null, null) { IsMonochrome = true };
         scanner[MeterKey.TotalCount] = Count(1200);
@@ -40,7 +40,19 @@ public class MeterTests
         scanner.ComputeCalculatedMeters();
 
         Assert.Equal(50m, scanner.CalculatedMeters[MeterKey.ColorCount].Value);
-        Assert.False(scanner.CalculatedMeters.ContainsKey(MeterKey.FaxTotal));
+        Assert.Equal(4m, scanner.CalculatedMeters[MeterKey.FaxTotal].Value);
+        Assert.False(scanner.CalculatedMeters.ContainsKey(MeterKey.DuplexTotal));
+    }
+
+    [Fact]
+    public void ColourDeviceWithoutColourMetersCountsTotalLessBlack()
+    {
+        MeterScanner scanner = new MeterScanner("device", false, null, null);
+        scanner[MeterKey.TotalCount] = Count(1200);
+        scanner[MeterKey.BlackCount] = Count(1150);
+        scanner.ComputeCalculatedMeters();
+
+        Assert.Equal(50m, scanner.CalculatedMeters[MeterKey.ColorCount].Value);
     }
 
     [Fact]
