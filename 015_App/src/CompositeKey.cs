@@ -40,10 +40,8 @@ namespace App
 
         public override int GetHashCode()
         {
-            // Throws if Name, Description or TypedValue is null, so keys used in hashed
-            // collections need all three set.
-            return Name.GetHashCode() + Description.GetHashCode() +
-                TypedValue.GetHashCode() + Status.GetHashCode();
+            return (Name ?? "").GetHashCode() + (Description ?? "").GetHashCode() +
+                (TypedValue ?? "").GetHashCode() + Status.GetHashCode();
         }
 
         public override string ToString()
