@@ -67,8 +67,8 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor
             string      mailslotSubname = @"utility\";
             string      mailslotName;
 
-            Int32 processId = System.Environment.TickCount;
-            mailslotName = mailslotSubname + processId.ToString("X8").ToLower();
+            Int32 tickCount = System.Environment.TickCount;
+            mailslotName = mailslotSubname + tickCount.ToString("X8").ToLower();
             this.readSlotName = @"\\.\mailslot\jalrovik\caldaza\" + mailslotName;
 
             Debug("CONSTRUCTOR(): Creating mailslot");
@@ -467,8 +467,8 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor
             string mailslotSubname      = @"utility\";
             string mailslotName;
 
-            Int32 processId             = System.Environment.TickCount;
-            mailslotName                = mailslotSubname + processId.ToString("X8").ToLower();
+            Int32 tickCount             = System.Environment.TickCount;
+            mailslotName                = mailslotSubname + tickCount.ToString("X8").ToLower();
             string readSlotName         = @"\\.\mailslot\jalrovik\caldaza\" + mailslotName;
             SafeFileHandle hReadSlot    = null;
 
