@@ -421,12 +421,12 @@ namespace NetworkAddressing {
             if (ipAdressBytes.Length != subnetMaskBytes.Length)
                 return null;
 
-            var broadcastAddress = new byte[ipAdressBytes.Length];
-            for (int i = 0; i < broadcastAddress.Length; i++) {
-                broadcastAddress[i] = (byte)(ipAdressBytes[i] & subnetMaskBytes[i]);
+            var networkAddress = new byte[ipAdressBytes.Length];
+            for (int i = 0; i < networkAddress.Length; i++) {
+                networkAddress[i] = (byte)(ipAdressBytes[i] & subnetMaskBytes[i]);
             }
 
-            return new IPAddress(broadcastAddress);
+            return new IPAddress(networkAddress);
         }
 
 

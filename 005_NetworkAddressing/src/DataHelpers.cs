@@ -21,7 +21,7 @@ namespace NetworkAddressing
             // Blank input yields an empty string, never null.
             if (IsBlank(str)) return String.Empty;
 
-            string sTirm = string.Empty;
+            string result = string.Empty;
             int sLen = str.Length;
 
             for (int i = 0; i < sLen; i++)
@@ -29,12 +29,12 @@ namespace NetworkAddressing
                 char cChar = str[i];
                 // Drops control characters and U+FFFD, the replacement character a decoder emits
                 // for bytes it cannot map.
-                if (!(char.IsControl(cChar)|| (cChar == (char)65533))) sTirm += cChar;
+                if (!(char.IsControl(cChar)|| (cChar == (char)65533))) result += cChar;
             }
 
             // Trimming happens after removal, so whitespace left exposed at the ends by removed
             // characters is trimmed too.
-            return sTirm.Trim();
+            return result.Trim();
         }
 
         #endregion

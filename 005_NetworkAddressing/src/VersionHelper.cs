@@ -8,9 +8,9 @@ namespace NetworkAddressing
 {
     public class VersionHelper
     {
-        public static bool IsListEmpty(List<string> iS)
+        public static bool IsListEmpty(List<string> list)
         {
-            if (iS != null) return (iS.Count == 0);
+            if (list != null) return (list.Count == 0);
 
             return true;
         }
@@ -26,17 +26,17 @@ namespace NetworkAddressing
 
             if ((s_prepared == null) || (s_prepared.Length <= 0)) return null;
 
-            Match ipMatch = Regex.Match(s_prepared, ResourceStrings.ReadString(1));
-            if (!ipMatch.Success) return null;
+            Match versionMatch = Regex.Match(s_prepared, ResourceStrings.ReadString(1));
+            if (!versionMatch.Success) return null;
 
-            string[] ipStrQuads = s_prepared.Split('.');
-            List<uint> iQuads = new List<uint>();
+            string[] parts = s_prepared.Split('.');
+            List<uint> numbers = new List<uint>();
             // Convert.ToUInt32 throws on a part that is not a number or is above uint.MaxValue, so
             // the pattern check above must keep such parts out.
-            foreach (string arg in ipStrQuads)
-                iQuads.Add(Convert.ToUInt32(arg));
+            foreach (string arg in parts)
+                numbers.Add(Convert.ToUInt32(arg));
 
-            return iQuads.ToArray();
+            return numbers.ToArray();
         }
 
         public static string FormatVersion(uint[] iArray)

@@ -88,7 +88,7 @@ namespace NetworkAddressing
 
             private static bool ChangeServiceState(ServiceAction action, string serviceName, int timeout)
             {
-                bool timeOut = false;
+                bool succeeded = false;
                 int msCounter = 0;
                 try
                 {
@@ -125,16 +125,16 @@ namespace NetworkAddressing
                     }
 
                     // true means the target status was reached within the timeout.
-                    timeOut = true;
+                    succeeded = true;
                 }
                 catch (Exception ex)
                 {
-                    timeOut = false;
+                    succeeded = false;
                     WindowHelper.logger.LogError(ResourceStrings.ReadString(36557), new object[] { ex.Message });
                     WindowHelper.logger.LogDebug(ex.StackTrace);
                 }
 
-                return timeOut;
+                return succeeded;
             }
         }
     }
