@@ -31,7 +31,7 @@ namespace NetworkAddressing {
                 }
                 bool joined;
                 try {
-                    Domain domain = Domain.GetCurrentDomain();
+                    Domain.GetCurrentDomain();
                     joined = true;
                 } catch (Exception ex) {
                     joined = false;
@@ -142,9 +142,7 @@ namespace NetworkAddressing {
                     if (!results.Contains(key)) results.Add(key);
                 }
 
-                string[] retVal = (string[])results.ToArray(typeof(string));
-
-                return retVal;
+                return (string[])results.ToArray(typeof(string));
 
             } catch (Exception exception) {
 				log.ErrorFormat("An error occurred when splitAddressRanges - {0}", new object[] { exception.Message });

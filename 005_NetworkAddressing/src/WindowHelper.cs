@@ -36,7 +36,7 @@ namespace NetworkAddressing
                 {
                     // Every matching process with a window is brought forward in turn, so the last
                     // one ends up in front; the return value is ignored.
-                    int ret = SetForegroundWindow((int)mainWndIntPtr);
+                    SetForegroundWindow((int)mainWndIntPtr);
                 }
             }
         }
