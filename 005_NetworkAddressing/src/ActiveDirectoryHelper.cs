@@ -102,7 +102,7 @@ namespace NetworkAddressing {
                                             }
 
                                         } catch (SocketException socketException) {
-                                            if (socketException.ErrorCode != 11001) {
+                                            if (socketException.ErrorCode != (int)SocketError.HostNotFound) {
                                                 log.Debug("There are some invalid ip addresses", socketException);
                                             }
                                         }
