@@ -85,11 +85,11 @@ namespace Activation
 				// passed here. Values other than Windows and Custom select None.
 				switch (value)
 				{
-                    case var @case when @case == ProxyType.Windows:
+                    case ProxyType.Windows:
 
 						uiProxyOptionWindows.Checked = true;
 						break;
-                    case var case1 when case1 == ProxyType.Custom:
+                    case ProxyType.Custom:
 
 						uiProxyOptionCustom.Checked = true;
 						break;
@@ -121,7 +121,7 @@ namespace Activation
 			set 
 			{
 				var port  = default(int);
-				bool parsed = int.TryParse(value, out port);
+				int.TryParse(value, out port);
                 
 				// Text that does not parse, and a port of zero or less, leaves the masked box
 				// empty rather than showing 0. For example, "8080" shows 8080, while "" or "0"
@@ -140,7 +140,7 @@ namespace Activation
 			{
 				switch (value)
 				{
-                    case var @case when @case == ProxyAuth.Default:
+                    case ProxyAuth.Default:
 
 						uiAuthenticationCheckBox.Checked = true;
 						uiAuthenticationOptionDefault.Checked = true;
@@ -181,7 +181,7 @@ namespace Activation
 			}
 			set 
 			{
-				uiAuthenticationUsername.Text = value ?? null;
+				uiAuthenticationUsername.Text = value;
 			}
 		}	
 	
@@ -193,7 +193,7 @@ namespace Activation
 			}
 			set 
 			{
-				uiAuthenticationPassword.Text = value ?? null;
+				uiAuthenticationPassword.Text = value;
 			}
 		}	
 	
@@ -205,7 +205,7 @@ namespace Activation
 			}
 			set 
 			{
-				uiAuthenticationDomain.Text = value ?? null;
+				uiAuthenticationDomain.Text = value;
 			}
 		}	
 
@@ -268,7 +268,7 @@ namespace Activation
 				
 				// An empty or unparsable port field leaves ProxyPort at 0 in the freshly created
 				// record.
-				bool parsed = int.TryParse(ProxyPort, out connection.proxySettings.ProxyPort);
+				int.TryParse(ProxyPort, out connection.proxySettings.ProxyPort);
 				
 				connection.proxySettings.ProxyAuthenticationType = AuthenticationSource;
 								
@@ -323,7 +323,7 @@ namespace Activation
 			// checked now, not from the sender.
 			proxySource = ((ProxyTypeRadioButton)GetCheckedRadioButton(uiGroupProxyOptions)).ProxySource;
 			
-			uiGroupCustomProxy.Enabled = uiProxyOptionCustom.Checked ? true : false;
+			uiGroupCustomProxy.Enabled = uiProxyOptionCustom.Checked;
 			
 			if((!uiGroupCustomProxy.Enabled))
 			{
@@ -427,7 +427,7 @@ namespace Activation
 		{
 			if((control != null))
 			{
-				bool selected = this.SelectNextControl(control, true, true, true, true);
+				this.SelectNextControl(control, true, true, true, true);
 			}
 		}
 
