@@ -2,7 +2,7 @@ namespace Activation
 {
 	internal class ProxyTypeRadioButton : System.Windows.Forms.RadioButton
 	{
-		private ProxySettings.ProxyType t;
+		private ProxySettings.ProxyType proxySource;
 
 		internal ProxyTypeRadioButton()
 		{
@@ -23,11 +23,11 @@ namespace Activation
 		{
 			get
 			{
-				return this.t;
+				return this.proxySource;
 			}
 			set
 			{
-				this.t = value;
+				this.proxySource = value;
 			}
 		}
 	}
