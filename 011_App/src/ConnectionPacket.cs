@@ -16,13 +16,13 @@ namespace App
 		: DnsRecord
 	{
 		#region Private variables
-		private string sourceHost;
-		private string destinationHost;
-		private UInt32 ipAddress;
-		private UInt32 subnetMask;
-		private UInt32 gatewayAddress;
-		private UInt32 broadcastAddress;
-		private int prefixLength;
+		private string nameServer;
+		private string mailbox;
+		private UInt32 serialNumber;
+		private UInt32 refreshInterval;
+		private UInt32 retryInterval;
+		private UInt32 expireLimit;
+		private int minimumTtl;
 		#endregion Private variables
 
 		internal ConnectionPacket(MessageHeader header)
@@ -35,9 +35,9 @@ namespace App
 		/// <summary>
 		/// Name server (primary DNS server).
 		/// </summary>
-		public string SourceHost
+		public string NameServer
 		{
-			get { return this.sourceHost; }
+			get { return this.nameServer; }
 		}
 	
 		/// <summary>
@@ -46,17 +46,17 @@ namespace App
 		/// <example>
 		///		administrator.somewhere.com would be administrator@somewhere.com
 		/// </example>
-		public string DestinationHost
+		public string Mailbox
 		{
-			get { return this.destinationHost; }
+			get { return this.mailbox; }
 		}
 
 		/// <summary>
 		/// Version number of zone file.
 		/// </summary>
-		public UInt32 IpAddress
+		public UInt32 SerialNumber
 		{
-			get { return this.ipAddress; }
+			get { return this.serialNumber; }
 		}
 
 		/// <summary>
@@ -68,33 +68,33 @@ namespace App
 		///		master server to refresh its own copy.
 		///		</para>
 		/// </remarks>
-		public UInt32 SubnetMask
+		public UInt32 RefreshInterval
 		{
-			get { return this.subnetMask; }
+			get { return this.refreshInterval; }
 		}
 
 		/// <summary>
 		/// Seconds to wait before retrying a refresh of the SOA record (recomended to be low for dynamic DNS).
 		/// </summary>
-		public UInt32 GatewayAddress
+		public UInt32 RetryInterval
 		{
-			get { return this.gatewayAddress; }
+			get { return this.retryInterval; }
 		}
 
 		/// <summary>
 		/// Seconds before this zone record expires (Since 2003 recomended minimum is 2 hours or 7200 seconds).
 		/// </summary>
-		public UInt32 BroadcastAddress
+		public UInt32 ExpireLimit
 		{
-			get { return this.broadcastAddress; }
+			get { return this.expireLimit; }
 		}
 
 		/// <summary>
 		/// Seconds to obey in caching during Negative Results - A requested RR not found response (since RFC 2308)
 		/// </summary>
-		public int PrefixLength
+		public int MinimumTtl
 		{
-			get { return this.prefixLength; }
+			get { return this.minimumTtl; }
 		}
 		#endregion Properties
 
@@ -110,15 +110,15 @@ namespace App
 			StringBuilder outputString = new StringBuilder();
 
 			// Set private variables
-			sourceHost = DnsRecord.ReadName(ref ms);
+			nameServer = DnsRecord.ReadName(ref ms);
 			outputString.Append("DNS Name Server: ");
-			outputString.Append(sourceHost);
+			outputString.Append(nameServer);
 			outputString.Append("\r\n");
 
 
-			destinationHost = DnsRecord.ReadName(ref ms);
+			mailbox = DnsRecord.ReadName(ref ms);
 			outputString.Append("Email Address: ");
-			outputString.Append(destinationHost);
+			outputString.Append(mailbox);
 			outputString.Append("\r\n");
 
 			// Serial Number (4 byte, Host Oriented Bit Order)
@@ -128,33 +128,33 @@ namespace App
 			intBytesRead = ms.Read(bytes, 0, 4);
 			// The four bytes are in network (big-endian) order, so NetworkToHostOrder swaps them
 			// on little-endian hosts; bytes 00 00 01 2C give 300.
-			ipAddress = (uint)IPAddress.NetworkToHostOrder(BitConverter.ToInt32(bytes, 0));
+			serialNumber = (uint)IPAddress.NetworkToHostOrder(BitConverter.ToInt32(bytes, 0));
 			outputString.Append("Serial Number: ");
-			outputString.Append(ipAddress);
+			outputString.Append(serialNumber);
 			outputString.Append("\r\n");
 
 			// Refresh interval (4 byte, Host Oriented Bit Order)
 			bytes = new byte[4];
 			intBytesRead = ms.Read(bytes, 0, 4);
-			subnetMask = (uint) IPAddress.NetworkToHostOrder(BitConverter.ToInt32(bytes, 0));
+			refreshInterval = (uint) IPAddress.NetworkToHostOrder(BitConverter.ToInt32(bytes, 0));
 			outputString.Append("Referesh Interval: ");
-			outputString.Append(subnetMask);
+			outputString.Append(refreshInterval);
 			outputString.Append("\r\n");
 
 			// Retry interval (4 byte, Host Oriented Bit Order)
 			bytes = new byte[4];
 			intBytesRead = ms.Read(bytes, 0, 4);
-			gatewayAddress = (uint)IPAddress.NetworkToHostOrder(BitConverter.ToInt32(bytes, 0));
+			retryInterval = (uint)IPAddress.NetworkToHostOrder(BitConverter.ToInt32(bytes, 0));
 			outputString.Append("Retry Interval: ");
-			outputString.Append(gatewayAddress);
+			outputString.Append(retryInterval);
 			outputString.Append("\r\n");
 
 			// Expire limit (4 byte, Host Oriented Bit Order)
 			bytes = new byte[4];
 			intBytesRead = ms.Read(bytes, 0, 4);
-			broadcastAddress = (uint)IPAddress.NetworkToHostOrder(BitConverter.ToInt32(bytes, 0));
+			expireLimit = (uint)IPAddress.NetworkToHostOrder(BitConverter.ToInt32(bytes, 0));
 			outputString.Append("Expire Limit: ");
-			outputString.Append(broadcastAddress);
+			outputString.Append(expireLimit);
 			outputString.Append("\r\n");
 
 			// Minimum (negative results) time to live (4 byte, Host Oriented Bit Order)
@@ -162,9 +162,9 @@ namespace App
 			intBytesRead = ms.Read(bytes, 0, 4);
 			// Unlike the four fields above this one stays signed, so a wire value of 0x80000000 or
 			// more reads as negative.
-			prefixLength = IPAddress.NetworkToHostOrder(BitConverter.ToInt32(bytes, 0));
+			minimumTtl = IPAddress.NetworkToHostOrder(BitConverter.ToInt32(bytes, 0));
 			outputString.Append("Minimum TTL (negative results): ");
-			outputString.Append(prefixLength);
+			outputString.Append(minimumTtl);
 			outputString.Append("\r\n");
 
 			// Set Base Variables to be used as properties
@@ -179,10 +179,10 @@ namespace App
 	public sealed class EndpointPacket
 		: DnsRecord
 	{
-		private UInt16 sourcePort;
-		private UInt16 destinationPort;
-		private UInt16 windowSize;
-		private string payloadText;
+		private UInt16 priority;
+		private UInt16 weight;
+		private UInt16 port;
+		private string target;
 
 		internal EndpointPacket(MessageHeader header)
 			: base(header) {
@@ -194,34 +194,34 @@ namespace App
 		///		Priority of this target. A client MUST attempt to contact the target host with the
 		///		lowest-numbered priority it can reach;
 		/// </summary>
-		public UInt16 SourcePort
+		public UInt16 Priority
 		{
-			get { return this.sourcePort; }
+			get { return this.priority; }
 		}
 
 		/// <summary>
 		///		A server selection mechanism. The weight field specifies a relative weight for entries with the
 		///		same priority.
 		/// </summary>
-		public UInt16 DestinationPort
+		public UInt16 Weight
 		{
-			get { return this.destinationPort; }
+			get { return this.weight; }
 		}
 
 		/// <summary>
 		///		The port on this target host of this service.
 		/// </summary>
-		public UInt16 WindowSize
+		public UInt16 Port
 		{
-			get { return this.windowSize; }
+			get { return this.port; }
 		}
 
 		/// <summary>
 		///		The domain name of the target host.
 		/// </summary>
-		public string PayloadText
+		public string Target
 		{
-			get { return this.payloadText; }
+			get { return this.target; }
 		}
 
 		/// <summary>
@@ -234,23 +234,23 @@ namespace App
 			int intBytesRead = ms.Read(bytes, 0, 2);
 			// The cast to Int16 picks the 16-bit overload of NetworkToHostOrder; the cast back to
 			// UInt16 keeps values above 32767, so bytes 01 BB give 443.
-			sourcePort = (UInt16) IPAddress.NetworkToHostOrder((Int16)BitConverter.ToUInt16(bytes, 0));
+			priority = (UInt16) IPAddress.NetworkToHostOrder((Int16)BitConverter.ToUInt16(bytes, 0));
 
 			bytes = new byte[2];
 			intBytesRead = ms.Read(bytes, 0, 2);
-			destinationPort = (UInt16) IPAddress.NetworkToHostOrder((Int16)BitConverter.ToUInt16(bytes, 0));
+			weight = (UInt16) IPAddress.NetworkToHostOrder((Int16)BitConverter.ToUInt16(bytes, 0));
 
 			bytes = new byte[2];
 			intBytesRead = ms.Read(bytes, 0, 2);
-			windowSize = (UInt16) IPAddress.NetworkToHostOrder((Int16)BitConverter.ToUInt16(bytes, 0));
+			port = (UInt16) IPAddress.NetworkToHostOrder((Int16)BitConverter.ToUInt16(bytes, 0));
 
-			payloadText = DnsRecord.ReadName(ref ms);
+			target = DnsRecord.ReadName(ref ms);
 
 			text =
-				"Priority: " + sourcePort.ToString() +
-				", Weight: " + destinationPort.ToString() +
-				", Port: " + windowSize.ToString() +
-				", Target Host: " + payloadText + "\r\n";
+				"Priority: " + priority.ToString() +
+				", Weight: " + weight.ToString() +
+				", Port: " + port.ToString() +
+				", Target Host: " + target + "\r\n";
 		}
 	}
 
@@ -290,15 +290,14 @@ namespace App
 		}
 
 		/// <summary>
-		/// Header.Sequence is taken as the data length; exactly that many single bytes are consumed
-		/// whatever their content.
+		/// Exactly Header.DataLength single bytes are consumed whatever their content.
 		/// </summary>
 		public override void ReadFrom(ref MemoryStream ms)
 		{
 			// Setup as string
-			StringBuilder strOutput = new StringBuilder((int) Header.Sequence);
+			StringBuilder strOutput = new StringBuilder((int) Header.DataLength);
 			byte[] bytes = new byte[1];
-			for(int i=0;i<Header.Sequence;i++)
+			for(int i=0;i<Header.DataLength;i++)
 			{
 				ms.Read(bytes, 0, 1);
 				
@@ -367,7 +366,7 @@ namespace App
 		{
 			// Data length minus 4 address bytes minus 1 protocol byte leaves the port bitmap;
 			// Math.Max keeps a short record from giving a negative array size.
-			int intBitmapSize = Math.Max(0, Header.Sequence - 4 - 1);
+			int intBitmapSize = Math.Max(0, Header.DataLength - 4 - 1);
 
 			byte[] bytes = new byte[4];
 			byte[] bitmap = new byte[intBitmapSize];

@@ -12,7 +12,7 @@ namespace App
         private MessageType kind;
         private StatusCode mode;
         private int length;
-        private short sequence;
+        private short dataLength;
         public MessageHeader() {}
 
         public string Identifier { get { return identifier; } }
@@ -23,10 +23,10 @@ namespace App
 
         public Int32 Length { get { return length; } }
 
-        public Int16 Sequence { get { return sequence; } }
+        public Int16 DataLength { get { return dataLength; } }
 
         /// <summary>
-        /// Layout: a name, then big-endian type (2 bytes), mode (2), length (4) and sequence (2),
+        /// Layout: a name, then big-endian type (2 bytes), mode (2), length (4) and dataLength (2),
         /// read in that order.
         /// </summary>
         public void ReadHeader(ref MemoryStream stream)
@@ -50,7 +50,7 @@ namespace App
             this.kind = (MessageType)System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt16(ArrayOfType, 0));
             this.mode = (StatusCode)System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt16(ArunOfInt16, 0));
             this.length = System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt32(ArayOfInt32, 0));
-            this.sequence = System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt16(ArayOfInt163, 0));
+            this.dataLength = System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt16(ArayOfInt163, 0));
         }
     } 
 }

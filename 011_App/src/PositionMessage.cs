@@ -40,7 +40,7 @@ namespace App
 
         public uint Longitude { get { return this.lon; } }
 
-        public uint Timestamp { get { return this.alt; } }
+        public uint Altitude { get { return this.alt; } }
 
         public override void ReadFrom(ref MemoryStream stream)
         {

@@ -26,9 +26,9 @@ namespace App
         /// <param name="stream">The record data stream.</param>
         public override void ReadFrom(ref MemoryStream stream)
         {
-            byte[] rdata = new byte[Header.Sequence - 1];
+            byte[] rdata = new byte[Header.DataLength - 1];
             Kind = (TextKind)(byte)stream.ReadByte();
-            stream.Read(rdata, 0, Header.Sequence - 1);
+            stream.Read(rdata, 0, Header.DataLength - 1);
             Text = Encoding.ASCII.GetString(rdata);
             text = ResourceStrings.ReadString(545) + Text + ResourceStrings.ReadString(564) + Kind;
         }

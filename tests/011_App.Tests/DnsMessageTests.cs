@@ -23,7 +23,7 @@ public class DnsMessageTests
         Assert.IsType<AckMessage>(answer);
         Assert.Equal(MessageType.Code2, answer.Header.Kind);
         Assert.Equal(3600, answer.Header.Length);
-        Assert.Equal(1, answer.Header.Sequence);
+        Assert.Equal(1, answer.Header.DataLength);
     }
 
     [Fact]
