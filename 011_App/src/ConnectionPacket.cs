@@ -105,7 +105,6 @@ namespace App
 		public override void ReadFrom(ref MemoryStream ms)
 		{
 			byte[] bytes = null;
-			int intBytesRead = 0;
 
 			StringBuilder outputString = new StringBuilder();
 
@@ -125,7 +124,7 @@ namespace App
 			bytes = new byte[4];
 			// The count from Read is not checked, so a short stream leaves trailing zero bytes in
 			// the array and the value comes out scaled.
-			intBytesRead = ms.Read(bytes, 0, 4);
+			ms.Read(bytes, 0, 4);
 			// The four bytes are in network (big-endian) order, so NetworkToHostOrder swaps them
 			// on little-endian hosts; bytes 00 00 01 2C give 300.
 			serialNumber = (uint)IPAddress.NetworkToHostOrder(BitConverter.ToInt32(bytes, 0));
@@ -135,7 +134,7 @@ namespace App
 
 			// Refresh interval (4 byte, Host Oriented Bit Order)
 			bytes = new byte[4];
-			intBytesRead = ms.Read(bytes, 0, 4);
+			ms.Read(bytes, 0, 4);
 			refreshInterval = (uint) IPAddress.NetworkToHostOrder(BitConverter.ToInt32(bytes, 0));
 			outputString.Append("Referesh Interval: ");
 			outputString.Append(refreshInterval);
@@ -143,7 +142,7 @@ namespace App
 
 			// Retry interval (4 byte, Host Oriented Bit Order)
 			bytes = new byte[4];
-			intBytesRead = ms.Read(bytes, 0, 4);
+			ms.Read(bytes, 0, 4);
 			retryInterval = (uint)IPAddress.NetworkToHostOrder(BitConverter.ToInt32(bytes, 0));
 			outputString.Append("Retry Interval: ");
 			outputString.Append(retryInterval);
@@ -151,7 +150,7 @@ namespace App
 
 			// Expire limit (4 byte, Host Oriented Bit Order)
 			bytes = new byte[4];
-			intBytesRead = ms.Read(bytes, 0, 4);
+			ms.Read(bytes, 0, 4);
 			expireLimit = (uint)IPAddress.NetworkToHostOrder(BitConverter.ToInt32(bytes, 0));
 			outputString.Append("Expire Limit: ");
 			outputString.Append(expireLimit);
@@ -159,7 +158,7 @@ namespace App
 
 			// Minimum (negative results) time to live (4 byte, Host Oriented Bit Order)
 			bytes = new byte[4];
-			intBytesRead = ms.Read(bytes, 0, 4);
+			ms.Read(bytes, 0, 4);
 			// Unlike the four fields above this one stays signed, so a wire value of 0x80000000 or
 			// more reads as negative.
 			minimumTtl = IPAddress.NetworkToHostOrder(BitConverter.ToInt32(bytes, 0));
@@ -231,17 +230,17 @@ namespace App
 		public override void ReadFrom(ref MemoryStream ms)
 		{
 			byte[] bytes = new byte[2];
-			int intBytesRead = ms.Read(bytes, 0, 2);
+			ms.Read(bytes, 0, 2);
 			// The cast to Int16 picks the 16-bit overload of NetworkToHostOrder; the cast back to
 			// UInt16 keeps values above 32767, so bytes 01 BB give 443.
 			priority = (UInt16) IPAddress.NetworkToHostOrder((Int16)BitConverter.ToUInt16(bytes, 0));
 
 			bytes = new byte[2];
-			intBytesRead = ms.Read(bytes, 0, 2);
+			ms.Read(bytes, 0, 2);
 			weight = (UInt16) IPAddress.NetworkToHostOrder((Int16)BitConverter.ToUInt16(bytes, 0));
 
 			bytes = new byte[2];
-			intBytesRead = ms.Read(bytes, 0, 2);
+			ms.Read(bytes, 0, 2);
 			port = (UInt16) IPAddress.NetworkToHostOrder((Int16)BitConverter.ToUInt16(bytes, 0));
 
 			target = DnsRecord.ReadName(ref ms);
@@ -372,7 +371,7 @@ namespace App
 			byte[] bitmap = new byte[intBitmapSize];
 
 			// Get Internet Service IP Address
-			int intBytesRead = ms.Read(bytes, 0, 4);
+			ms.Read(bytes, 0, 4);
 			// IPAddress built from a 4-byte array gives an IPv4 address in the same byte order as
 			// the wire.
 			this.address = new IPAddress(bytes);
@@ -381,7 +380,7 @@ namespace App
 			this.protocol = (ProtocolType) ms.ReadByte();
 
 			// Get Service Ports
-			intBytesRead = ms.Read(bitmap, 0, bitmap.Length);
+			ms.Read(bitmap, 0, bitmap.Length);
 			this.openPorts = ParsePorts(bitmap);
 
 			// Set Base Variables to be used as properties

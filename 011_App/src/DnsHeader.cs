@@ -170,7 +170,7 @@ namespace App{
                     try{
                         udpMessageChannel.Client.ReceiveTimeout = recvTimeout;
                         udpMessageChannel.Connect(remoteEP);
-                        int send = udpMessageChannel.Send (sendBytes, sendBytes.Length);
+                        udpMessageChannel.Send (sendBytes, sendBytes.Length);
                         recvBytes = udpMessageChannel.Receive (ref remoteEP);
                     }
                     finally{udpMessageChannel.Close();}
@@ -188,8 +188,7 @@ namespace App{
         private byte[] CreateRequestPayload(string ip_address, MessageType queryType, StatusCode queryClass){
 
             //Update DnsHeader variables from parameters.
-            ushort data = (ushort) ((ushort)this.messageType | (ushort)this.opCode | (ushort)this.headerFlags);
-            rawFlags = data;
+            rawFlags = (ushort) ((ushort)this.messageType | (ushort)this.opCode | (ushort)this.headerFlags);
             this.queryType = queryType;
             this.queryClass = queryClass;
             byte [] packetID = new byte [2];
@@ -228,8 +227,7 @@ namespace App{
             requestStream.Write (classBytes, 0, classBytes.Length); 
 
             //return byte array.
-            byte[] outBuf = requestStream.ToArray();
-            return outBuf;
+            return requestStream.ToArray();
         }
 
     }
@@ -277,12 +275,12 @@ namespace App{
             byte[] bArr8   = new byte[2];
             
             bytesreceived = responsePayload.Length;
-            int val1       = stream.Read (bArr1, 0, 2);
-            int val2       = stream.Read (bArr2, 0, 2);
-            int val3       = stream.Read (bArr3, 0, 2);
-            int val4       = stream.Read (bArr4, 0, 2);
-            int val5       = stream.Read (bArr5, 0, 2);
-            int val6       = stream.Read (bArr6, 0, 2);
+            stream.Read (bArr1, 0, 2);
+            stream.Read (bArr2, 0, 2);
+            stream.Read (bArr3, 0, 2);
+            stream.Read (bArr4, 0, 2);
+            stream.Read (bArr5, 0, 2);
+            stream.Read (bArr6, 0, 2);
 
             id       = (ushort)IPAddress.NetworkToHostOrder ((short)(BitConverter.ToUInt16 (bArr1, 0)));
             rawFlags = (ushort)IPAddress.NetworkToHostOrder ((short)(BitConverter.ToUInt16 (bArr2, 0)));
@@ -301,8 +299,8 @@ namespace App{
             additionalRecordsRRecs= new  DnsRecord[additionalCount];
             
             query = CreateQuestion(ref stream);
-            int val7       = stream.Read (bArr7, 0, 2);
-            int val8       = stream.Read (bArr8, 0, 2);
+            stream.Read (bArr7, 0, 2);
+            stream.Read (bArr8, 0, 2);
             queryType  = (MessageType)(uint)IPAddress.NetworkToHostOrder (BitConverter.ToInt16 (bArr7, 0));
             queryClass = (StatusCode)(byte)IPAddress.NetworkToHostOrder (BitConverter.ToInt16 (bArr8, 0));
             

@@ -84,7 +84,7 @@ namespace App
                 {
                     Debug.Assert(bits < 192, ResourceStrings.ReadString(284));
                     byte[] ascii = new byte[bits];
-                    int bytesRead = stream.Read(ascii, 0, (int)bits);
+                    stream.Read(ascii, 0, (int)bits);
                     stringBuilder.Append(Encoding.ASCII.GetString(ascii) + ResourceStrings.ReadString(58));
                     bits = (uint)stream.ReadByte();
                 }
@@ -102,7 +102,7 @@ namespace App
             StringBuilder stringBuilder = new StringBuilder();
             int length = stream.ReadByte();
             byte[] data = new byte[length];
-            int bytesRead = stream.Read(data, 0, length);
+            stream.Read(data, 0, length);
             stringBuilder.Append(Encoding.ASCII.GetString(data));
             return stringBuilder.ToString();
         }

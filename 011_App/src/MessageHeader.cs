@@ -40,10 +40,10 @@ namespace App
 
             // The four reads must keep this order because each one moves the stream forward; short
             // reads are not checked.
-            Int32 d = stream.Read(ArrayOfType, 0, 2);
-            Int32 e = stream.Read(ArunOfInt16, 0, 2);
-            Int32 f = stream.Read(ArayOfInt32, 0, 4);
-            Int32 g = stream.Read(ArayOfInt163, 0, 2);
+            stream.Read(ArrayOfType, 0, 2);
+            stream.Read(ArunOfInt16, 0, 2);
+            stream.Read(ArayOfInt32, 0, 4);
+            stream.Read(ArayOfInt163, 0, 2);
 
             // Each value is read as signed; type and mode are cast to their enums without checking
             // that the value is defined.

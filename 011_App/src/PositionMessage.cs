@@ -54,15 +54,15 @@ namespace App
             this.latMin = (byte)stream.ReadByte();
             this.latSec = (byte)stream.ReadByte();
             this.latSecFrac = (byte)stream.ReadByte();
-            Int32 x = stream.Read(latA, 0, latA.Length);
+            stream.Read(latA, 0, latA.Length);
             // The wire order is big-endian; NetworkToHostOrder reverses the bytes on little-endian
             // hosts before the cast to unsigned.
             this.lat = (uint)System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt32(latA, 0));
 
-            Int32 y = stream.Read(lonA, 0, lonA.Length);
+            stream.Read(lonA, 0, lonA.Length);
             this.lon = (uint)System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt32(lonA, 0));
 
-            Int32 z = stream.Read(altA, 0, altA.Length);
+            stream.Read(altA, 0, altA.Length);
             this.alt = (uint)System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt32(altA, 0));
 
             StringBuilder builder = new StringBuilder();

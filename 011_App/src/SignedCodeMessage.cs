@@ -20,7 +20,7 @@ namespace App
         {
             byte[] array = new byte[2];
             // The byte count is not checked; a short read leaves zeros in the unfilled bytes.
-            Int32 t = stream.Read(array, 0, 2);
+            stream.Read(array, 0, 2);
             // This converts big-endian to host order, so values of 0x8000 and above come out
             // negative.
             this.code = System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt16(array, 0));

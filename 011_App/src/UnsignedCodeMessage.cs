@@ -19,7 +19,7 @@ namespace App
         public override void ReadFrom(ref MemoryStream stream)
         {
             byte[] buffer = new byte[2];
-            Int32 read = stream.Read(buffer, 0, 2);
+            stream.Read(buffer, 0, 2);
             // The value goes through Int16 for the byte swap and back to UInt16, which keeps all
             // 16 bits, e.g. bytes FF FE give 65534.
             this.code = (UInt16)System.Net.IPAddress.NetworkToHostOrder((Int16)System.BitConverter.ToUInt16(buffer, 0));
