@@ -284,10 +284,10 @@ namespace App{
 
             id       = (ushort)IPAddress.NetworkToHostOrder ((short)(BitConverter.ToUInt16 (bArr1, 0)));
             rawFlags = (ushort)IPAddress.NetworkToHostOrder ((short)(BitConverter.ToUInt16 (bArr2, 0)));
-            messageType  = (ControlFlags)(rawFlags & 0x8000);
-            opCode       = (ExtendedFlags)(rawFlags & 0x7800);
-            headerFlags  = (OptionFlags)(rawFlags & 0x07F0);
-            responseCode = (OptionMask)(rawFlags & 0x000F);
+            messageType  = (ControlFlags)(rawFlags & (ushort)HeaderMask.MessageType);
+            opCode       = (ExtendedFlags)(rawFlags & (ushort)HeaderMask.OpCode);
+            headerFlags  = (OptionFlags)(rawFlags & (ushort)HeaderMask.HeaderFlags);
+            responseCode = (OptionMask)(rawFlags & (ushort)HeaderMask.ResponseCode);
             questionCount = (ushort)IPAddress.NetworkToHostOrder ((short)(BitConverter.ToUInt16 (bArr3, 0)));
             
             answerCount     = (ushort)IPAddress.NetworkToHostOrder (BitConverter.ToInt16 (bArr4, 0));

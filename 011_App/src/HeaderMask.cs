@@ -6,9 +6,9 @@ namespace App
 	/// </summary>
 	internal enum HeaderMask : ushort
 	{
-		Bit32768 = 32768,
-		Bits30720 = 30720,
-		Bits2032 = 0x7F0,
-		Bits15 = 0x0F
+		MessageType = 32768,
+		OpCode = 30720,
+		HeaderFlags = 0x7F0,
+		ResponseCode = 0x0F
 	}
 }
