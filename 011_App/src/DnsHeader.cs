@@ -152,7 +152,7 @@ namespace App{
             return names.ToArray();
         }
         
-        public DnsResponse SendQuery(string target, string hostIPAddress, MessageType queryType, StatusCode queryClass, ProtocolType tt){
+        public DnsResponse SendQuery(string target, string hostIPAddress, MessageType queryType, StatusCode queryClass, ProtocolType protocol){
             
             dnsPermission.Demand(); 
             byte[] sendBytes = CreateRequestPayload(hostIPAddress, queryType, queryClass); 
@@ -162,7 +162,7 @@ namespace App{
             IPEndPoint remoteEP = new IPEndPoint(addr, 53);
 
             byte[] recvBytes = null;
-            switch(tt){
+            switch(protocol){
                 case ProtocolType.Tcp:
                     throw new NotImplementedException(ResourceStrings.ReadString(TCPNOTIMPLEMENTED));
                 case ProtocolType.Udp:
@@ -176,7 +176,7 @@ namespace App{
                     finally{udpMessageChannel.Close();}
                     break;
                 default:
-                    throw new InvalidOperationException(ResourceStrings.ReadString(UNDEFINEDPROTOCOLTYPE) + tt.ToString());
+                    throw new InvalidOperationException(ResourceStrings.ReadString(UNDEFINEDPROTOCOLTYPE) + protocol.ToString());
             }
                     
             Trace.Assert(recvBytes!=null, ResourceStrings.ReadString(NORESPONSEFROMTHISADDRESS));
@@ -265,44 +265,44 @@ namespace App{
         internal void ParseResponse (byte[] responsePayload){            
             MemoryStream stream = new MemoryStream(responsePayload);
 
-            byte[] bArr1   = new byte[2];
-            byte[] bArr2   = new byte[2];
-            byte[] bArr3   = new byte[2];
-            byte[] bArr4   = new byte[2];
-            byte[] bArr5   = new byte[2];
-            byte[] bArr6   = new byte[2];
-            byte[] bArr7   = new byte[2];
-            byte[] bArr8   = new byte[2];
+            byte[] idBytes      = new byte[2];
+            byte[] flagBytes    = new byte[2];
+            byte[] qdCountBytes = new byte[2];
+            byte[] anCountBytes = new byte[2];
+            byte[] nsCountBytes = new byte[2];
+            byte[] arCountBytes = new byte[2];
+            byte[] typeBytes    = new byte[2];
+            byte[] classBytes   = new byte[2];
             
             bytesreceived = responsePayload.Length;
-            stream.Read (bArr1, 0, 2);
-            stream.Read (bArr2, 0, 2);
-            stream.Read (bArr3, 0, 2);
-            stream.Read (bArr4, 0, 2);
-            stream.Read (bArr5, 0, 2);
-            stream.Read (bArr6, 0, 2);
+            stream.Read (idBytes, 0, 2);
+            stream.Read (flagBytes, 0, 2);
+            stream.Read (qdCountBytes, 0, 2);
+            stream.Read (anCountBytes, 0, 2);
+            stream.Read (nsCountBytes, 0, 2);
+            stream.Read (arCountBytes, 0, 2);
 
-            id       = (ushort)IPAddress.NetworkToHostOrder ((short)(BitConverter.ToUInt16 (bArr1, 0)));
-            rawFlags = (ushort)IPAddress.NetworkToHostOrder ((short)(BitConverter.ToUInt16 (bArr2, 0)));
+            id       = (ushort)IPAddress.NetworkToHostOrder ((short)(BitConverter.ToUInt16 (idBytes, 0)));
+            rawFlags = (ushort)IPAddress.NetworkToHostOrder ((short)(BitConverter.ToUInt16 (flagBytes, 0)));
             messageType  = (ControlFlags)(rawFlags & (ushort)HeaderMask.MessageType);
             opCode       = (ExtendedFlags)(rawFlags & (ushort)HeaderMask.OpCode);
             headerFlags  = (OptionFlags)(rawFlags & (ushort)HeaderMask.HeaderFlags);
             responseCode = (OptionMask)(rawFlags & (ushort)HeaderMask.ResponseCode);
-            questionCount = (ushort)IPAddress.NetworkToHostOrder ((short)(BitConverter.ToUInt16 (bArr3, 0)));
+            questionCount = (ushort)IPAddress.NetworkToHostOrder ((short)(BitConverter.ToUInt16 (qdCountBytes, 0)));
             
-            answerCount     = (ushort)IPAddress.NetworkToHostOrder (BitConverter.ToInt16 (bArr4, 0));
-            authorityCount  = (ushort)IPAddress.NetworkToHostOrder (BitConverter.ToInt16 (bArr5, 0));
-            additionalCount = (ushort)IPAddress.NetworkToHostOrder (BitConverter.ToInt16 (bArr6, 0));
+            answerCount     = (ushort)IPAddress.NetworkToHostOrder (BitConverter.ToInt16 (anCountBytes, 0));
+            authorityCount  = (ushort)IPAddress.NetworkToHostOrder (BitConverter.ToInt16 (nsCountBytes, 0));
+            additionalCount = (ushort)IPAddress.NetworkToHostOrder (BitConverter.ToInt16 (arCountBytes, 0));
 
             answersRRecs= new DnsRecord[answerCount];
             nameServersRRecs= new DnsRecord[authorityCount];
             additionalRecordsRRecs= new  DnsRecord[additionalCount];
             
             query = CreateQuestion(ref stream);
-            stream.Read (bArr7, 0, 2);
-            stream.Read (bArr8, 0, 2);
-            queryType  = (MessageType)(uint)IPAddress.NetworkToHostOrder (BitConverter.ToInt16 (bArr7, 0));
-            queryClass = (StatusCode)(byte)IPAddress.NetworkToHostOrder (BitConverter.ToInt16 (bArr8, 0));
+            stream.Read (typeBytes, 0, 2);
+            stream.Read (classBytes, 0, 2);
+            queryType  = (MessageType)(uint)IPAddress.NetworkToHostOrder (BitConverter.ToInt16 (typeBytes, 0));
+            queryClass = (StatusCode)(byte)IPAddress.NetworkToHostOrder (BitConverter.ToInt16 (classBytes, 0));
             
             for(int i=0; i<answerCount; i++)
                 answersRRecs[i]= MessageFactory.ReadMessage(ref stream);

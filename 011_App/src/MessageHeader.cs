@@ -31,26 +31,26 @@ namespace App
         /// </summary>
         public void ReadHeader(ref MemoryStream stream)
         {
-            byte[] ArrayOfType = new byte[2];
-            byte[] ArunOfInt16 = new byte[2];
-            byte[] ArayOfInt32 = new byte[4];
-            byte[] ArayOfInt163 = new byte[2];
+            byte[] typeBytes = new byte[2];
+            byte[] modeBytes = new byte[2];
+            byte[] lengthBytes = new byte[4];
+            byte[] dataLengthBytes = new byte[2];
 
             this.identifier = DnsRecord.ReadName(ref stream);
 
             // The four reads must keep this order because each one moves the stream forward; short
             // reads are not checked.
-            stream.Read(ArrayOfType, 0, 2);
-            stream.Read(ArunOfInt16, 0, 2);
-            stream.Read(ArayOfInt32, 0, 4);
-            stream.Read(ArayOfInt163, 0, 2);
+            stream.Read(typeBytes, 0, 2);
+            stream.Read(modeBytes, 0, 2);
+            stream.Read(lengthBytes, 0, 4);
+            stream.Read(dataLengthBytes, 0, 2);
 
             // Each value is read as signed; type and mode are cast to their enums without checking
             // that the value is defined.
-            this.kind = (MessageType)System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt16(ArrayOfType, 0));
-            this.mode = (StatusCode)System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt16(ArunOfInt16, 0));
-            this.length = System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt32(ArayOfInt32, 0));
-            this.dataLength = System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt16(ArayOfInt163, 0));
+            this.kind = (MessageType)System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt16(typeBytes, 0));
+            this.mode = (StatusCode)System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt16(modeBytes, 0));
+            this.length = System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt32(lengthBytes, 0));
+            this.dataLength = System.Net.IPAddress.NetworkToHostOrder(BitConverter.ToInt16(dataLengthBytes, 0));
         }
     } 
 }
