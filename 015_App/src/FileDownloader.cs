@@ -42,8 +42,7 @@ namespace App
                     throw new Exception(string.Format(StringTable.ReadString(2322), filePath));
                 }
 
-                string result = filePath;
-                return result;
+                return filePath;
             }
             catch (Exception ex)
             {

@@ -65,8 +65,7 @@ namespace App
                         continue;
                     }
 
-                    string found = result;
-                    return found;
+                    return result;
                 }
             }
 
