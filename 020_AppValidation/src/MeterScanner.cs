@@ -4,8 +4,8 @@ namespace App.Validation
 {
     public class MeterScanner : MeterScanBase
     {
-        public MeterScanner(string plugInName, bool isSecure, OidDelegates.FindHandler findHandler, OidDelegates.ExpandHandler expandHandler, string protocol = "public")
-            : base(plugInName, isSecure, findHandler, expandHandler, protocol)
+        public MeterScanner(string plugInName, bool isSecure, OidDelegates.FindHandler findHandler, OidDelegates.ExpandHandler expandHandler, string community = "public")
+            : base(plugInName, isSecure, findHandler, expandHandler, community)
         {
         }
 
