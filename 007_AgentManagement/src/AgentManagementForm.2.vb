@@ -132,7 +132,7 @@ Partial Public Class AgentManagementForm
         End If
 
         ' A MaxThreads of zero or less becomes 1.
-        Me._sortOrder = IIf(p.MaxThreads <= 0, 1, p.MaxThreads)
+        Me._maxThreads = IIf(p.MaxThreads <= 0, 1, p.MaxThreads)
         p = Nothing
 
         Log.LogInfo("Performing translation")

@@ -8,11 +8,11 @@ Partial Public Class AgentManagementForm
     Private Sub LoadInstallerStatus()
         Dim localSock As Translator = Translator.GetTranslator()
         'Finds the Local Print Agent install file
-        _authStatusText = AppPaths.GetDataDirectory() & "\support\Local Print Agent.msi"
-        If Not System.IO.File.Exists(_authStatusText) Then
+        _installerPath = AppPaths.GetDataDirectory() & "\support\Local Print Agent.msi"
+        If Not System.IO.File.Exists(_installerPath) Then
             Log.LogError("Local Print Agent install file not found!")
             ' An empty path marks that no installer was found.
-            _authStatusText = "" 'clear out path (found nothing)
+            _installerPath = "" 'clear out path (found nothing)
             tsBottomCurrentMSI.Text = localSock.TranslateString("None found")
         Else 'found file
             Log.LogLine("Found Local Print Agent install file.")
@@ -60,9 +60,9 @@ Partial Public Class AgentManagementForm
             ' keep their defaults.
             If scanSettings.UseSNMP = True Then
                 With scanSettings.SNMPSettings
-                    .Username = _scanTarget
-                    .Password = _uninstallTarget
-                    .ADServer = _installTarget
+                    .Username = _userName
+                    .Password = _password
+                    .ADServer = _domain
                 End With
             End If
             Log.LogLine("Locating All Local Print Agents")
@@ -70,7 +70,7 @@ Partial Public Class AgentManagementForm
             ' HandleItemChecked.
             RemoveHandler lvData.ItemChecked, AddressOf HandleItemChecked
             ' The timeout comes from the current profile's LocalAgentTimeout.
-            Dim LpaFound As List(Of AgentScanner.AgentInfo) = engine.SendMultiRequest(AgentScanner.AgentCommands.Locate, ipList, scanSettings, DCASettings.Profiles.Item(DCASettings.CurrentProfile).LocalAgentTimeout, _sortOrder, True)
+            Dim LpaFound As List(Of AgentScanner.AgentInfo) = engine.SendMultiRequest(AgentScanner.AgentCommands.Locate, ipList, scanSettings, DCASettings.Profiles.Item(DCASettings.CurrentProfile).LocalAgentTimeout, _maxThreads, True)
             SetBottomToolbarEnabled(False)
             _cancelRequested = False
             ' Menu items are found by their translated caption, so these strings must match the
@@ -156,17 +156,17 @@ Partial Public Class AgentManagementForm
     ''' <summary>
     ''' Push-installs the agent to the specified IP.
     ''' </summary>
-    ''' <param name="domain">Service account domain</param>
+    ''' <param name="installerPath">Local Print Agent installer (MSI) path</param>
     ''' <param name="ipList">IP list</param>
     ''' <param name="resultsList">IP's that returned errors</param>
     ''' <remarks></remarks>
-    Private Sub PushInstallAgents(ByVal domain As String, ByVal ipList As List(Of String), Optional ByVal resultsList As List(Of String) = Nothing)
+    Private Sub PushInstallAgents(ByVal installerPath As String, ByVal ipList As List(Of String), Optional ByVal resultsList As List(Of String) = Nothing)
         Dim DCASettings As DCASettings = DCASettings.GetInstance()
         If resultsList IsNot Nothing Then   'If Results List is NOT empty
             If resultsList.Count > 0 Then  'If Results List contains items
                 ' IPs that returned errors are first pushed through the engine with a fixed 500
                 ' timeout and default scan options.
-                Dim LpaFound As List(Of AgentScanner.AgentInfo) = engine.SendMultiRequest(AgentScanner.AgentCommands.Locate, resultsList, New AgentScanModels.ScanOptions, 500, _sortOrder, True) 'push agent install to ip's with errors
+                Dim LpaFound As List(Of AgentScanner.AgentInfo) = engine.SendMultiRequest(AgentScanner.AgentCommands.Locate, resultsList, New AgentScanModels.ScanOptions, 500, _maxThreads, True) 'push agent install to ip's with errors
                 ' This adds to the caller's list. Those IPs also get a thread below, and an IP in
                 ' both lists gets two.
                 ipList.AddRange(resultsList)
@@ -175,9 +175,9 @@ Partial Public Class AgentManagementForm
 
         For Each ip As String In ipList
             Try
-                ' The argument order matches ValidateCredentials: _scanTarget as user,
-                ' _uninstallTarget as password, _installTarget as server.
-                Dim ipData As New PushInstallService.ComponentSelection(_scanTarget, _uninstallTarget, _installTarget, domain, ip)
+                ' The argument order matches ValidateCredentials: _userName as user,
+                ' _password as password, _domain as server.
+                Dim ipData As New PushInstallService.ComponentSelection(_userName, _password, _domain, installerPath, ip)
                 ' Each IP gets its own thread. New threads are foreground by default, so the
                 ' process stays alive until every install finishes.
                 Dim installThread As New Thread(AddressOf OnItemSelected)
@@ -220,7 +220,7 @@ Partial Public Class AgentManagementForm
         Log.LogLine("Attempting to validate credentials")
         Dim result As Boolean
         Dim validate As DirectoryServices.DirectoryEntry = _
-            New DirectoryServices.DirectoryEntry("LDAP://" & _installTarget, _scanTarget, _uninstallTarget)
+            New DirectoryServices.DirectoryEntry("LDAP://" & _domain, _userName, _password)
         Dim search As DirectorySearcher = New DirectorySearcher(validate)
         search.SearchScope = SearchScope.OneLevel
         Try

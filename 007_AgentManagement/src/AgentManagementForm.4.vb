@@ -33,7 +33,7 @@ Partial Public Class AgentManagementForm
 
     Private Sub HandleAuthenticationCheck(ByVal sender As Object, ByVal e As System.EventArgs) Handles _
         tsBottomSpecify.Click
-        _authStatusText = BrowseForInstaller()
+        _installerPath = BrowseForInstaller()
     End Sub
 
     Private Sub HandleShiftKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles lvData.KeyDown

@@ -29,13 +29,13 @@ Partial Public Class AgentManagementForm
         configData.OverrideOSDetect = True
         configData.NoDatabaseWrite = True
         configData.DoOSDetect = chkDoOSDetect.Checked
-        ' WMI credentials are copied only when OS detection is ticked. _scanTarget holds the user,
-        ' _uninstallTarget the password and _installTarget the domain, as SetCredentials stores
+        ' WMI credentials are copied only when OS detection is ticked. _userName holds the user,
+        ' _password the password and _domain the domain, as SetCredentials stores
         ' them.
         If configData.DoOSDetect Then
-            configData.WMICredentialVariables.User = _scanTarget
-            configData.WMICredentialVariables.Password = _uninstallTarget
-            configData.WMICredentialVariables.Domain = _installTarget
+            configData.WMICredentialVariables.User = _userName
+            configData.WMICredentialVariables.Password = _password
+            configData.WMICredentialVariables.Domain = _domain
         End If
 
         If iplist IsNot Nothing Then
@@ -51,7 +51,7 @@ Partial Public Class AgentManagementForm
                     engine.getDeviceList(AgentScanner.AgentCommands.Locate, _
                     iplist, configData, _
                     CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile).LocalAgentTimeout, _
-                    _sortOrder, True)
+                    _maxThreads, True)
         End If
     End Sub
 
@@ -115,7 +115,7 @@ Partial Public Class AgentManagementForm
                     engine.getDeviceList(AgentScanner.AgentCommands.GetConfigure, _
                     iplist, New AgentEngine.ScanOptions(), _
                     CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile).LocalAgentTimeout, _
-                    _sortOrder, True)
+                    _maxThreads, True)
         End If
     End Sub
 
@@ -151,7 +151,7 @@ Partial Public Class AgentManagementForm
             Dim devicelist As List(Of AgentScanner.AgentInfo) = _
                     engine.setDeviceList(listItems, _
                     CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile).LocalAgentTimeout, _
-                    _sortOrder)
+                    _maxThreads)
         End If
     End Sub
 
@@ -167,11 +167,11 @@ Partial Public Class AgentManagementForm
 
         Dim ipstoinstall As New List(Of String)
         Dim ipstoupgrade As New List(Of String)
-        ' The installer path is asked for only once and is then reused from _authStatusText.
+        ' The installer path is asked for only once and is then reused from _installerPath.
         ' Cancelling the dialog leaves it empty and aborts.
-        If String.IsNullOrEmpty(_authStatusText) Then
-            _authStatusText = BrowseForInstaller()
-            If String.IsNullOrEmpty(_authStatusText) Then
+        If String.IsNullOrEmpty(_installerPath) Then
+            _installerPath = BrowseForInstaller()
+            If String.IsNullOrEmpty(_installerPath) Then
                 Exit Sub
             End If
         End If
@@ -192,7 +192,7 @@ Partial Public Class AgentManagementForm
             End If
         Next
         If ipstoinstall IsNot Nothing Then
-                PushInstallAgents(_authStatusText, ipstoinstall, ipstoupgrade)
+                PushInstallAgents(_installerPath, ipstoinstall, ipstoupgrade)
         End If
     End Sub
 
@@ -221,7 +221,7 @@ Partial Public Class AgentManagementForm
                 engine.getDeviceList(AgentScanner.AgentCommands.GetLog, devList, _
                 New AgentEngine.ScanOptions(), _
                 CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile).LocalAgentTimeout, _
-                _sortOrder, True)
+                _maxThreads, True)
         End If
     End Sub
 
@@ -243,7 +243,7 @@ Partial Public Class AgentManagementForm
                 If Not String.IsNullOrEmpty(dlgBrowse.FileName) Then
                     ' The status label changes only when the chosen file differs from the current
                     ' installer path.
-                    If Not dlgBrowse.FileName.Equals(_authStatusText) Then
+                    If Not dlgBrowse.FileName.Equals(_installerPath) Then
                         tsBottomCurrentMSI.Text = lang.getTranslation("User Specified", New String() {})
                         tsBottomCurrentMSI.ToolTipText = _
                             lang.getTranslation("Full Path: {0}", New String() {dlgBrowse.FileName})
@@ -274,7 +274,7 @@ Partial Public Class AgentManagementForm
 
         If ips IsNot Nothing Then
             Dim objResults As List(Of AgentScanner.AgentInfo) = _
-            engine.getDeviceList(AgentScanner.AgentCommands.Uninstall, ips, New AgentEngine.ScanOptions(), 500, _sortOrder, True)
+            engine.getDeviceList(AgentScanner.AgentCommands.Uninstall, ips, New AgentEngine.ScanOptions(), 500, _maxThreads, True)
 
             ' Two seconds after starting the uninstall, the cached rows are sent to StartRelocate
             ' once.
@@ -325,13 +325,13 @@ Partial Public Class AgentManagementForm
 
 
     Private Sub SetCredentials(ByVal user As String, ByVal pass As String, ByVal domain As String)
-        _scanTarget = user
-        _uninstallTarget = pass
-        _installTarget = domain
-        If Not String.IsNullOrEmpty(_installTarget) Then
-            Me.tsTopUser.Text = _installTarget & "\" & _scanTarget
+        _userName = user
+        _password = pass
+        _domain = domain
+        If Not String.IsNullOrEmpty(_domain) Then
+            Me.tsTopUser.Text = _domain & "\" & _userName
         Else
-            Me.tsTopUser.Text = _scanTarget
+            Me.tsTopUser.Text = _userName
         End If
 
     End Sub
@@ -342,9 +342,9 @@ Partial Public Class AgentManagementForm
         ' cleared.
         Me.tsTopUser.Text = System.Environment.UserDomainName & "\" & _
           System.Environment.UserName
-        _scanTarget = String.Empty
-        _installTarget = String.Empty
-        _uninstallTarget = String.Empty
+        _userName = String.Empty
+        _domain = String.Empty
+        _password = String.Empty
     End Sub
 
     Private Sub OnUninstallTimerTick(ByVal sender As Object, ByVal e As EventArgs)

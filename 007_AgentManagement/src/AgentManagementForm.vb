@@ -55,13 +55,13 @@ Partial Public Class AgentManagementForm
     Private WithEvents engine As New AgentEngine
     Private _completedCount As Integer = 0
 
-    Private _scanTarget As String
-    Private _uninstallTarget As String
-    Private _installTarget As String
+    Private _userName As String
+    Private _password As String
+    Private _domain As String
     Private _imageSet As DalmeBex.DCA.GUI.GUIImages.ImageSet = DalmeBex.DCA.GUI.GUIImages.Images
     Private _contextMenu As ContextMenuStrip
     Private _sortColumn As Integer
-    Private _sortOrder As Integer
+    Private _maxThreads As Integer
     Private _logForm As FileViewerForm = New FileViewerForm("", FileViewer.ContentKind2.Plain, True)
     Private _itemCache As List(Of ListViewItem)
     Private _refreshTimer As System.Windows.Forms.Timer
@@ -69,7 +69,7 @@ Partial Public Class AgentManagementForm
     Private _profileSettingsMap As Dictionary(Of String, KeyValuePair(Of String, String)) = New Dictionary(Of String, KeyValuePair(Of String, String))
     Private _activeProfile As String
     Private _selectedProfile As String
-    Private _authStatusText As String
+    Private _installerPath As String
     Private _allowEdit As Boolean
     Private _cancelRequested As Boolean
     Private _pendingHosts As List(Of String)
