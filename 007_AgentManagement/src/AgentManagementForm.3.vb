@@ -123,7 +123,7 @@ Partial Public Class AgentManagementForm
     ''' <summary>
     ''' Retrieves LPA Data
     ''' </summary>
-    Private Sub UninstallSelected(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsBottomGetData.Click
+    Private Sub GetDataSelected(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsBottomGetData.Click
         If lvData.CheckedItems IsNot Nothing Then
             If lvData.CheckedItems.Count > 0 Then
                 StartLocalScan(lvData.CheckedItems)
@@ -134,7 +134,7 @@ Partial Public Class AgentManagementForm
     ''' <summary>
     ''' Re-scans the checked LPA's
     ''' </summary>
-    Private Sub CollectDataSelected(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsBottomRescan.Click
+    Private Sub RescanSelected(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsBottomRescan.Click
         If lvData.CheckedItems IsNot Nothing Then
             If lvData.CheckedItems.Count > 0 Then
                 StartRelocate(lvData.CheckedItems)
@@ -145,7 +145,7 @@ Partial Public Class AgentManagementForm
     ''' <summary>
     ''' Uninstalls LPA
     ''' </summary>
-    Private Sub RescanSelected(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsBottomUninstall.Click
+    Private Sub UninstallSelected(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsBottomUninstall.Click
         If lvData.CheckedItems IsNot Nothing Then
             If lvData.CheckedItems.Count > 0 Then
                 StartUninstall(lvData.CheckedItems)
@@ -418,7 +418,7 @@ Partial Public Class AgentManagementForm
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
     ''' <remarks></remarks>
-    Private Sub HandlePlaceholderClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkDoOSDetect.CheckedChanged
+    Private Sub OnOSDetectChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkDoOSDetect.CheckedChanged
     End Sub
 
     ''' <summary>

@@ -26,12 +26,12 @@ Partial Public Class AgentManagementForm
         End Try
     End Sub
 
-    Private Sub HandleRefreshRequest(ByVal sender As Object, ByVal e As System.EventArgs) Handles _
+    Private Sub UseDefaultInstaller(ByVal sender As Object, ByVal e As System.EventArgs) Handles _
         tsBottomDefault.Click
         LoadInstallerStatus()
     End Sub
 
-    Private Sub HandleAuthenticationCheck(ByVal sender As Object, ByVal e As System.EventArgs) Handles _
+    Private Sub SpecifyInstaller(ByVal sender As Object, ByVal e As System.EventArgs) Handles _
         tsBottomSpecify.Click
         _installerPath = BrowseForInstaller()
     End Sub
