@@ -28,12 +28,12 @@ Partial Public Class AgentManagementForm
 
         _contextMenu = New ContextMenuStrip
         With _contextMenu
-            .Items.Add(loc.Translate("Install"), Nothing, AddressOf OnRefreshClick)
-            .Items.Add(loc.Translate("Uninstall"), Nothing, AddressOf OnExportClick)
-            .Items.Add(loc.Translate("Re-Scan"), Nothing, AddressOf OnCloseClick)
-            .Items.Add(loc.Translate("Get Data"), Nothing, AddressOf OnSelectAllClick)
-            .Items.Add(loc.Translate("Configure"), Nothing, AddressOf OnCopyClick)
-            .Items.Add(loc.Translate("Get Log Files"), Nothing, AddressOf OnPrintClick)
+            .Items.Add(loc.Translate("Install"), Nothing, AddressOf OnInstallClick)
+            .Items.Add(loc.Translate("Uninstall"), Nothing, AddressOf OnUninstallClick)
+            .Items.Add(loc.Translate("Re-Scan"), Nothing, AddressOf OnRescanClick)
+            .Items.Add(loc.Translate("Get Data"), Nothing, AddressOf OnGetDataClick)
+            .Items.Add(loc.Translate("Configure"), Nothing, AddressOf OnConfigureClick)
+            .Items.Add(loc.Translate("Get Log Files"), Nothing, AddressOf OnGetLogFilesClick)
         End With
 
         AddHandler _contextMenu.Opening, AddressOf OnContextMenuOpening

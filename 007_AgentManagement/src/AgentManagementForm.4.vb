@@ -177,7 +177,7 @@ Partial Public Class AgentManagementForm
             End If
 
             _allowEdit = True
-            EditSelectedDevice()
+            GetLogOfSelectedDevice()
         End If
     End Sub
 

@@ -316,7 +316,7 @@ Partial Public Class AgentManagementForm
     End Sub
 
 #Region " ContextMenu "
-    Private Sub ExportSelectedDevices()
+    Private Sub InstallSelectedDevices()
         If lvData.SelectedItems IsNot Nothing Then
             If lvData.SelectedItems.Count > 0 Then
                 ' Does nothing with no selection; otherwise the whole selection goes to the
@@ -326,7 +326,7 @@ Partial Public Class AgentManagementForm
         End If
     End Sub
 
-    Private Sub RescanSelectedDevices()
+    Private Sub UninstallSelectedDevices()
         If lvData.SelectedItems IsNot Nothing Then
             If lvData.SelectedItems.Count > 0 Then
                 StartUninstall(lvData.SelectedItems)
@@ -334,7 +334,7 @@ Partial Public Class AgentManagementForm
         End If
     End Sub
 
-    Private Sub PingSelectedDevices()
+    Private Sub RescanSelectedDevices()
         If lvData.SelectedItems IsNot Nothing Then
             If lvData.SelectedItems.Count > 0 Then
                 StartRelocate(lvData.SelectedItems)
@@ -342,7 +342,7 @@ Partial Public Class AgentManagementForm
         End If
     End Sub
 
-    Private Sub ShowSelectedDevices()
+    Private Sub GetDataForSelectedDevices()
         If lvData.SelectedItems IsNot Nothing Then
             If lvData.SelectedItems.Count > 0 Then
                 StartLocalScan(lvData.SelectedItems)
@@ -350,7 +350,7 @@ Partial Public Class AgentManagementForm
         End If
     End Sub
 
-    Private Sub DeleteSelectedDevices()
+    Private Sub ConfigureSelectedDevices()
         If lvData.SelectedItems IsNot Nothing Then
             If lvData.SelectedItems.Count > 0 Then
                 StartConfigurationGet(lvData.SelectedItems)
@@ -358,7 +358,7 @@ Partial Public Class AgentManagementForm
         End If
     End Sub
 
-    Private Sub EditSelectedDevice()
+    Private Sub GetLogOfSelectedDevice()
         If lvData.SelectedItems IsNot Nothing Then
             If lvData.SelectedItems.Count > 0 Then
                 Dim dateForm As New LogDateSelectForm(_allowEdit)

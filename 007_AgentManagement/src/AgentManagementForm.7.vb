@@ -47,28 +47,28 @@ Partial Public Class AgentManagementForm
 
 #End Region
 
-    Private Sub OnRefreshClick(ByVal sender As Object, ByVal e As EventArgs)
-        ExportSelectedDevices()
+    Private Sub OnInstallClick(ByVal sender As Object, ByVal e As EventArgs)
+        InstallSelectedDevices()
     End Sub
 
-    Private Sub OnExportClick(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub OnUninstallClick(ByVal sender As Object, ByVal e As EventArgs)
+        UninstallSelectedDevices()
+    End Sub
+
+    Private Sub OnRescanClick(ByVal sender As Object, ByVal e As EventArgs)
         RescanSelectedDevices()
     End Sub
 
-    Private Sub OnCloseClick(ByVal sender As Object, ByVal e As EventArgs)
-        PingSelectedDevices()
+    Private Sub OnGetDataClick(ByVal sender As Object, ByVal e As EventArgs)
+        GetDataForSelectedDevices()
     End Sub
 
-    Private Sub OnSelectAllClick(ByVal sender As Object, ByVal e As EventArgs)
-        ShowSelectedDevices()
+    Private Sub OnConfigureClick(ByVal sender As Object, ByVal e As EventArgs)
+        ConfigureSelectedDevices()
     End Sub
 
-    Private Sub OnCopyClick(ByVal sender As Object, ByVal e As EventArgs)
-        DeleteSelectedDevices()
-    End Sub
-
-    Private Sub OnPrintClick(ByVal sender As Object, ByVal e As EventArgs)
-        EditSelectedDevice()
+    Private Sub OnGetLogFilesClick(ByVal sender As Object, ByVal e As EventArgs)
+        GetLogOfSelectedDevice()
     End Sub
 
     Private Sub OnItemSelected(ByVal item As Object)
