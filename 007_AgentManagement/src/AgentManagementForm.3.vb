@@ -180,7 +180,7 @@ Partial Public Class AgentManagementForm
                 Dim ipData As New PushInstallService.ComponentSelection(_userName, _password, _domain, installerPath, ip)
                 ' Each IP gets its own thread. New threads are foreground by default, so the
                 ' process stays alive until every install finishes.
-                Dim installThread As New Thread(AddressOf OnItemSelected)
+                Dim installThread As New Thread(AddressOf RunPushInstall)
                 installThread.Start(ipData)
             Catch ex As Exception
                 Log.LogError("setupPushInstall Error", ex)
@@ -196,7 +196,7 @@ Partial Public Class AgentManagementForm
         If changeCreds.Accepted = False Then
             Dim DCASettings As DCASettings = DCASettings.GetInstance()
             SetCredentials(changeCreds.UserName, changeCreds.Password, changeCreds.Domain)
-            Dim validateCreds As New Thread(AddressOf OnLoadComplete)
+            Dim validateCreds As New Thread(AddressOf RunCredentialValidation)
             ' IsBackground lets the application close while the check is still running.
             validateCreds.IsBackground = True
             validateCreds.Start()

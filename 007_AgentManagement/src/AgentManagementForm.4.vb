@@ -242,7 +242,7 @@ Partial Public Class AgentManagementForm
         engine.gotMAC
         If Me.lvData.InvokeRequired Then
             If Not Me.IsDisposed Then
-                Dim de As New MessageHandler(AddressOf Me.OnSettingChanged)
+                Dim de As New MessageHandler(AddressOf Me.CallUpdateHostnameProgress)
                 If Not _cancelRequested Then
                     Dim de_res As Object = Me.Invoke(de, New Object() {m_ipAddress, m_mac})
 
@@ -263,7 +263,7 @@ Partial Public Class AgentManagementForm
     Private Sub ShowResolvingDescription() Handles _
         engine.GoingToGetFrameworkName
         If Me.InvokeRequired Then
-            Dim de As New StatusTextHandler(AddressOf Me.OnSettingRemoved)
+            Dim de As New StatusTextHandler(AddressOf Me.CallShowResolvingDescription)
             Dim de_res As Object = Me.Invoke(de, New Object() {Localizer.GetTranslator().Translate("Resolving Description")})
         End If
     End Sub
@@ -272,7 +272,7 @@ Partial Public Class AgentManagementForm
         engine.GoingToGetSnmpDescription
         If Me.lvData.InvokeRequired Then
             If Not Me.IsDisposed Then
-                Dim de As New MessageHandler(AddressOf Me.OnProductChanged)
+                Dim de As New MessageHandler(AddressOf Me.CallUpdateDeviceDetails)
                 If Not _cancelRequested Then
                     Dim de_res As Object = Me.Invoke(de, New Object() {ipAddress, d})
 
@@ -312,7 +312,7 @@ Partial Public Class AgentManagementForm
     Private Sub ShowResolvingFramework() Handles _
         engine.GoingToGetDescriptionFromFramework
         If Me.InvokeRequired Then
-            Dim de As New StatusTextHandler(AddressOf Me.OnProductRemoved)
+            Dim de As New StatusTextHandler(AddressOf Me.CallShowResolvingFramework)
             Dim de_res As Object = Me.Invoke(de, New Object() {Localizer.GetTranslator().Translate("Resolving Framework")})
         End If
     End Sub

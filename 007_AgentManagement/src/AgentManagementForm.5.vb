@@ -24,9 +24,9 @@ Partial Public Class AgentManagementForm
         ' is bumped once per resolved address.
         If lvData.InvokeRequired Then
             If Me.IsDisposed = False Then
-                Dim d As New MessageHandler(AddressOf OnFrameworkChanged)
+                Dim d As New MessageHandler(AddressOf CallReportProgress)
                 If _cancelRequested = False Then
-                    ' Invoke blocks this worker until the UI thread has run OnFrameworkChanged.
+                    ' Invoke blocks this worker until the UI thread has run CallReportProgress.
                     Dim o As Object = Me.Invoke(d, address, frameworkInfo)
 
                     ' The Cancelled status is the UpdateListItem case that stores FrameworkInfo on
@@ -147,7 +147,7 @@ Partial Public Class AgentManagementForm
         ' Called on the UI thread this does nothing; the status text is only set when raised from
         ' a worker.
         If Me.InvokeRequired Then
-            Dim d As New StatusTextHandler(AddressOf OnFrameworkRemoved)
+            Dim d As New StatusTextHandler(AddressOf CallShowResolvingHosts)
             Dim o As Object = Me.Invoke(d, Translator.GetTranslator().Translate("Resolving Hostnames"))
         End If
     End Sub
@@ -262,9 +262,9 @@ Partial Public Class AgentManagementForm
     Private Sub UpdateListItem(ByVal status As AgentStatus, ByVal address As String, ByVal value As Object)
         'This will be executed by the thread that reports the status of the collector.
         Try
-            ' Invoke blocks the reporting thread until OnEntryUpdated has run on the UI thread.
+            ' Invoke blocks the reporting thread until CallUpdateListItem has run on the UI thread.
             If lvData.InvokeRequired Then
-                Dim d As New ColumnMessageHandler(AddressOf OnEntryUpdated)
+                Dim d As New ColumnMessageHandler(AddressOf CallUpdateListItem)
                 Dim o As Object = Me.Invoke(d, status, address, value)
 
             Else

@@ -71,40 +71,40 @@ Partial Public Class AgentManagementForm
         GetLogOfSelectedDevice()
     End Sub
 
-    Private Sub OnItemSelected(ByVal item As Object)
+    Private Sub RunPushInstall(ByVal item As Object)
         ' The item must be a ComponentSelection, otherwise the cast throws.
         StartPushInstall(CType(item, PushInstallService.ComponentSelection))
     End Sub
 
-    Private Sub OnLoadComplete()
+    Private Sub RunCredentialValidation()
         Dim bValid As Boolean = ValidateCredentials()
     End Sub
 
-    Private Sub OnSettingChanged(ByVal name As String, ByVal value As Object)
+    Private Sub CallUpdateHostnameProgress(ByVal name As String, ByVal value As Object)
         UpdateHostnameProgress(name, CStr(value))
     End Sub
 
-    Private Sub OnSettingRemoved(ByVal name As String)
+    Private Sub CallShowResolvingDescription(ByVal name As String)
         ShowResolvingDescription()
     End Sub
 
-    Private Sub OnProductChanged(ByVal name As String, ByVal value As Object)
+    Private Sub CallUpdateDeviceDetails(ByVal name As String, ByVal value As Object)
         UpdateDeviceDetails(name, CType(value, DeviceDetails))
     End Sub
 
-    Private Sub OnProductRemoved(ByVal name As String)
+    Private Sub CallShowResolvingFramework(ByVal name As String)
         ShowResolvingFramework()
     End Sub
 
-    Private Sub OnFrameworkChanged(ByVal name As String, ByVal value As Object)
+    Private Sub CallReportProgress(ByVal name As String, ByVal value As Object)
         ReportProgress(name, CType(value, FrameworkInfo))
     End Sub
 
-    Private Sub OnFrameworkRemoved(ByVal name As String)
+    Private Sub CallShowResolvingHosts(ByVal name As String)
         ShowResolvingHosts()
     End Sub
 
-    Private Sub OnEntryUpdated(ByVal status As Integer, ByVal name As String, ByVal value As Object)
+    Private Sub CallUpdateListItem(ByVal status As Integer, ByVal name As String, ByVal value As Object)
         ' The integer status is converted to AgentStatus before the row is updated.
         UpdateListItem(CType(status, AgentStatus), name, value)
     End Sub
