@@ -238,15 +238,15 @@ Partial Public Class AgentManagementForm
         End If
     End Sub
 
-    Private Sub UpdateHostnameProgress(ByVal m_ipAddress As String, ByVal m_mac As String) Handles _
+    Private Sub UpdateHostnameProgress(ByVal m_ipAddress As String, ByVal m_hostname As String) Handles _
         engine.gotMAC
         If Me.lvData.InvokeRequired Then
             If Not Me.IsDisposed Then
                 Dim de As New MessageHandler(AddressOf Me.CallUpdateHostnameProgress)
                 If Not _cancelRequested Then
-                    Dim de_res As Object = Me.Invoke(de, New Object() {m_ipAddress, m_mac})
+                    Dim de_res As Object = Me.Invoke(de, New Object() {m_ipAddress, m_hostname})
 
-                    UpdateListItem(AgentStatus.Completed, m_ipAddress, m_mac)
+                    UpdateListItem(AgentStatus.Completed, m_ipAddress, m_hostname)
 
                     SyncLock _progressLock
                         _completedCount += 1

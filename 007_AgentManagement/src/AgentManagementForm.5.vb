@@ -270,14 +270,14 @@ Partial Public Class AgentManagementForm
             Else
                 SyncLock _listLock 'Since scan events may occur quite fast. Lock the threads so they queue up for processing.
                     Try
-                        ' The status chooses which row property the value fills: version, product
+                        ' The status chooses which row property the value fills: hostname, product
                         ' details, secondary text, tertiary text or framework info.
                         Select Case status
                             Case AgentStatus.Completed
                                 ' Rows are keyed by address; an unknown address yields Nothing,
                                 ' and the resulting error is swallowed below, so the update is
                                 ' dropped.
-                                DirectCast(lvData.Items(address), AgentListItem).Version = CType(value, String)
+                                DirectCast(lvData.Items(address), AgentListItem).Hostname = CType(value, String)
                             Case AgentStatus.Failed
                                 DirectCast(lvData.Items(address), AgentListItem).Product = CType(value, DeviceDetails)
                                 If value IsNot Nothing Then

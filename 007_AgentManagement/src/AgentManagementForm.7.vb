@@ -252,7 +252,7 @@ Partial Public Class AgentManagementForm
             End Set
         End Property
 
-        Public Property Version() As String
+        Public Property Hostname() As String
             Get
                 Return _componentEntry.Hostname2
             End Get
