@@ -6,20 +6,20 @@ Partial Public Class AgentManagementForm
     Inherits System.Windows.Forms.Form
 
     Private Sub LoadInstallerStatus()
-        Dim localSock As Translator = Translator.GetTranslator()
+        Dim lang As Translator = Translator.GetTranslator()
         'Finds the Local Print Agent install file
         _installerPath = AppPaths.GetDataDirectory() & "\support\Local Print Agent.msi"
         If Not System.IO.File.Exists(_installerPath) Then
             Log.LogError("Local Print Agent install file not found!")
             ' An empty path marks that no installer was found.
             _installerPath = "" 'clear out path (found nothing)
-            tsBottomCurrentMSI.Text = localSock.TranslateString("None found")
+            tsBottomCurrentMSI.Text = lang.TranslateString("None found")
         Else 'found file
             Log.LogLine("Found Local Print Agent install file.")
-            tsBottomCurrentMSI.Text = localSock.TranslateString("Default")
-            tsBottomCurrentMSI.ToolTipText = localSock.TranslateString("Default")
+            tsBottomCurrentMSI.Text = lang.TranslateString("Default")
+            tsBottomCurrentMSI.ToolTipText = lang.TranslateString("Default")
         End If
-        localSock = Nothing
+        lang = Nothing
     End Sub
 
     Private Sub ResizeProgressBar(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
@@ -37,7 +37,7 @@ Partial Public Class AgentManagementForm
         ' are included.
         DCASettings.ReadSettings(AppPaths.GetDataDirectory() & "\DCAService.ini")
         Dim allRangesList As String() = DCASettings.Profiles.Item(DCASettings.CurrentProfile).IPList
-        Dim localSock As Translator = Translator.GetTranslator()
+        Dim lang As Translator = Translator.GetTranslator()
         If allRangesList IsNot Nothing Then
             tsTopCancel.Enabled = True
             tsTopScanAll.Enabled = False
@@ -75,17 +75,17 @@ Partial Public Class AgentManagementForm
             _cancelRequested = False
             ' Menu items are found by their translated caption, so these strings must match the
             ' ones the menu was built with.
-            FindMenuItem(_contextMenu, localSock.TranslateString("Install")).Enabled = False
-            FindMenuItem(_contextMenu, localSock.TranslateString("Uninstall")).Enabled = False
-            FindMenuItem(_contextMenu, localSock.TranslateString("Get Data")).Enabled = False
-            FindMenuItem(_contextMenu, localSock.TranslateString("Re-Scan")).Enabled = False
-            FindMenuItem(_contextMenu, localSock.TranslateString("Configure")).Enabled = False
-            FindMenuItem(_contextMenu, localSock.TranslateString("Get Log Files")).Enabled = False
+            FindMenuItem(_contextMenu, lang.TranslateString("Install")).Enabled = False
+            FindMenuItem(_contextMenu, lang.TranslateString("Uninstall")).Enabled = False
+            FindMenuItem(_contextMenu, lang.TranslateString("Get Data")).Enabled = False
+            FindMenuItem(_contextMenu, lang.TranslateString("Re-Scan")).Enabled = False
+            FindMenuItem(_contextMenu, lang.TranslateString("Configure")).Enabled = False
+            FindMenuItem(_contextMenu, lang.TranslateString("Get Log Files")).Enabled = False
         Else
-            Dim dr As DialogResult = New MessageDialog(ImageResources.IPRanges, localSock.TranslateString("No ranges loaded"), _
-                                        ImageResources.Warning, localSock.TranslateString("There are no IP ranges currently loaded. To load an IP range, switch back to the main configuration window and use the ""scan"" panel."), MessageDialog.DialogButtons.OkOnly2).ShowDialog()
+            Dim dr As DialogResult = New MessageDialog(ImageResources.IPRanges, lang.TranslateString("No ranges loaded"), _
+                                        ImageResources.Warning, lang.TranslateString("There are no IP ranges currently loaded. To load an IP range, switch back to the main configuration window and use the ""scan"" panel."), MessageDialog.DialogButtons.OkOnly2).ShowDialog()
         End If
-        localSock = Nothing
+        lang = Nothing
     End Sub
 
     ''' <summary>
@@ -288,10 +288,10 @@ Partial Public Class AgentManagementForm
         ' Setting Checked in the loops raises ItemChecked again, so the handler is detached first
         ' to stop it re-entering itself. It is rebound at the end.
         RemoveHandler lvData.ItemChecked, AddressOf HandleItemChecked
-        If lvData.IsLoaded Then
+        If lvData.IsShiftDown Then
             Try
-                ' This runs on every check change once the list is loaded; no modifier key is
-                ' tested. Every item from the previous anchor (_selectedItem) to the clicked item,
+                ' This runs on every check change while Shift is held down.
+                ' Every item from the previous anchor (_selectedItem) to the clicked item,
                 ' both ends included, takes the clicked item's state. For example, anchor at 2 and
                 ' click at 5 sets items 2 through 5.
                 If e.Item.Index - lvData._selectedItem.Index > 0 Then
@@ -331,7 +331,7 @@ Partial Public Class AgentManagementForm
                                 Translator.GetTranslator.TranslateString("Get Data"))
             Dim reScanMenuItem As ToolStripItem = FindMenuItem(_contextMenu, _
                                 Translator.GetTranslator.TranslateString("Re-Scan"))
-            Dim scriptManagerMenuItem As ToolStripItem = FindMenuItem(_contextMenu, _
+            Dim configureMenuItem As ToolStripItem = FindMenuItem(_contextMenu, _
                                 Translator.GetTranslator.TranslateString("Configure"))
             Dim getLogsMenuItem As ToolStripItem = FindMenuItem(_contextMenu, _
                                 Translator.GetTranslator.TranslateString("Get Log Files"))
@@ -353,7 +353,7 @@ Partial Public Class AgentManagementForm
                 End If
             End If
             ' Configure stays off unless an installed item re-enables it in the loop.
-            scriptManagerMenuItem.Enabled = False
+            configureMenuItem.Enabled = False
             If listedItems IsNot Nothing Then
                 If listedItems.Count > 0 Then
                     tsBottomInstall.Enabled = True
@@ -372,7 +372,7 @@ Partial Public Class AgentManagementForm
                             tsBottomGetData.Enabled = True
                             ' The version gates use only that first installed item: Configure
                             ' needs 4.1.2 or later and Get Log Files needs 4.0.5 or later.
-                            scriptManagerMenuItem.Enabled = lvLine.Entry.HostInfo.AgentVersion >= New Version(4, 1, 2)
+                            configureMenuItem.Enabled = lvLine.Entry.HostInfo.AgentVersion >= New Version(4, 1, 2)
                             getLogsMenuItem.Enabled = lvLine.Entry.HostInfo.AgentVersion >= New Version(4, 0, 5)
                             Exit For
                         End If

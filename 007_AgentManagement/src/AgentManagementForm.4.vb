@@ -38,13 +38,13 @@ Partial Public Class AgentManagementForm
 
     Private Sub HandleShiftKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles lvData.KeyDown
         If e.KeyValue = Keys.ShiftKey Then
-            lvData.IsLoaded = True
+            lvData.IsShiftDown = True
         End If
     End Sub
 
     Private Sub HandleShiftKeyUp(ByVal sender As Object, ByVal e As KeyEventArgs) Handles lvData.KeyUp
         If e.KeyValue = Keys.ShiftKey Then
-            lvData.IsLoaded = False
+            lvData.IsShiftDown = False
         End If
     End Sub
 
@@ -124,14 +124,14 @@ Partial Public Class AgentManagementForm
                 End Try
             End If
         Else
-            Dim configError As New LocalAgentConfigForm
-            If Not configError.Created OrElse configError.IsDisposed Then
-                RemoveHandler configError.ConfigurationsSaved, AddressOf HandleConfigureCompleted
-                configError = New LocalAgentConfigForm
-                AddHandler configError.ConfigurationsSaved, AddressOf HandleConfigureCompleted
-                configError.Show()
+            Dim configForm As New LocalAgentConfigForm
+            If Not configForm.Created OrElse configForm.IsDisposed Then
+                RemoveHandler configForm.ConfigurationsSaved, AddressOf HandleConfigureCompleted
+                configForm = New LocalAgentConfigForm
+                AddHandler configForm.ConfigurationsSaved, AddressOf HandleConfigureCompleted
+                configForm.Show()
             End If
-            configError.LoadConfiguration(ipAddress, data)
+            configForm.LoadConfiguration(ipAddress, data)
         End If
     End Sub
 

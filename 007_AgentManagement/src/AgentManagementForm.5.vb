@@ -223,27 +223,27 @@ Partial Public Class AgentManagementForm
             End If
 
             ' Every fragment is kept, and the whole log is rebuilt and reloaded on each call.
-            _pendingHosts.Add(devicesXml)
+            _deviceXmlParts.Add(devicesXml)
             Dim header As String = "<?xml version=""1.0"" encoding=""utf-16""?>" & vbNewLine & "<Devices>"
             Dim footer As String = vbNewLine & "</Devices>"
             Dim combinedXml As String = devicesXml
-            If _pendingHosts IsNot Nothing Then
+            If _deviceXmlParts IsNot Nothing Then
                 ' For two fragments, each a header, its devices and a footer, the result is one
                 ' header, both fragments' devices and one footer.
-                If _pendingHosts.Count > 1 Then
+                If _deviceXmlParts.Count > 1 Then
                     ' The first fragment keeps its header but loses its footer; the list entry is
                     ' rewritten in place, so later passes find nothing to strip.
-                    _pendingHosts(0) = _pendingHosts(0).Replace(footer, "")
-                    combinedXml = _pendingHosts(0)
+                    _deviceXmlParts(0) = _deviceXmlParts(0).Replace(footer, "")
+                    combinedXml = _deviceXmlParts(0)
 
-                    For i As Integer = 1 To _pendingHosts.Count - 1
+                    For i As Integer = 1 To _deviceXmlParts.Count - 1
                         ' Only fragments carrying the exact header are stripped; an empty fragment
                         ' is appended as is.
-                        If _pendingHosts(i).Contains(header) Then
-                            _pendingHosts(i) = _pendingHosts(i).Replace(header, "")
-                            _pendingHosts(i) = _pendingHosts(i).Replace(footer, "")
+                        If _deviceXmlParts(i).Contains(header) Then
+                            _deviceXmlParts(i) = _deviceXmlParts(i).Replace(header, "")
+                            _deviceXmlParts(i) = _deviceXmlParts(i).Replace(footer, "")
                         End If
-                        combinedXml += _pendingHosts(i)
+                        combinedXml += _deviceXmlParts(i)
                     Next
                     combinedXml += footer
                 End If

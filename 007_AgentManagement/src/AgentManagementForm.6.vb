@@ -59,7 +59,7 @@ Partial Public Class AgentManagementForm
 
         Dim devList As New List(Of AgentScanner.AgentInfo)
 
-        _pendingHosts = New List(Of String)
+        _deviceXmlParts = New List(Of String)
 
         ' Only entries that are located and report at least one device are sent to locateDevices.
         ' Located hosts with no devices get a warning in the list. Entries without DeviceInfo, or
@@ -230,9 +230,9 @@ Partial Public Class AgentManagementForm
         Using dlgBrowse As New OpenFileDialog
             ' Static keeps this folder across calls on the same form. It starts at the data
             ' directory's support folder when that exists, otherwise at the data directory itself.
-            Static _cachedTitle As String = CStr(IIf(Not IO.Directory.Exists(AppPaths.GetDataDirectory() & "\support"), AppPaths.GetDataDirectory(), AppPaths.GetDataDirectory() & "\support"))
+            Static lastFolder As String = CStr(IIf(Not IO.Directory.Exists(AppPaths.GetDataDirectory() & "\support"), AppPaths.GetDataDirectory(), AppPaths.GetDataDirectory() & "\support"))
 
-            dlgBrowse.InitialDirectory = _cachedTitle
+            dlgBrowse.InitialDirectory = lastFolder
             dlgBrowse.Filter = "Local Print Agent MSI (*.MSI)|*.MSI"
             dlgBrowse.FileName = "Local Print Agent.MSI"
             dlgBrowse.DefaultExt = ".MSI"
@@ -250,7 +250,7 @@ Partial Public Class AgentManagementForm
                     End If
                 End If
                 ' The folder of the chosen file becomes the starting folder for the next browse.
-                _cachedTitle = dlgBrowse.FileName.Remove(dlgBrowse.FileName.LastIndexOf("\"))
+                lastFolder = dlgBrowse.FileName.Remove(dlgBrowse.FileName.LastIndexOf("\"))
 
                 Return dlgBrowse.FileName
             End If

@@ -446,7 +446,7 @@ Partial Public Class AgentManagementForm
     Partial Public Class AgentListView
         Inherits System.Windows.Forms.ListView
 
-        Public IsLoaded As Boolean = False
+        Public IsShiftDown As Boolean = False
         Public _selectedItem As ListViewItem = New ListViewItem()
 
         Dim _queuedItems As List(Of AgentListItem) = New List(Of AgentListItem)

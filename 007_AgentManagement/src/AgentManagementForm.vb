@@ -72,7 +72,7 @@ Partial Public Class AgentManagementForm
     Private _installerPath As String
     Private _allowEdit As Boolean
     Private _cancelRequested As Boolean
-    Private _pendingHosts As List(Of String)
+    Private _deviceXmlParts As List(Of String)
 
 #End Region
 
