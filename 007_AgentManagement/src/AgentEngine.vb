@@ -36,11 +36,11 @@ Public Class AgentEngine
 
     Public Event FoundPrintDevice As AgentScanner.LocateHandler
     Public Event IPScanFailed As AgentScanner.LocateHandler
-    Public Event gotMAC As AgentScanner.HostNameHandler
-    Public Event GoingToGetSnmpDescription As AgentScanner.OsInfoHandler
+    Public Event HostnameResolved As AgentScanner.HostNameHandler
+    Public Event OsInfoResolved As AgentScanner.OsInfoHandler
     Public Event FrameworkResolved As AgentScanner.DisableHandler
-    Public Event ConfigureSucceeded As AgentScanner.ConfigurationSaveHandler
-    Public Event ConfigureFailed As AgentScanner.ConfigurationHandler
+    Public Event ConfigurationSaved As AgentScanner.ConfigurationSaveHandler
+    Public Event ConfigurationReceived As AgentScanner.ConfigurationHandler
     Public Event LogInformationReceived As AgentScanner.AgentLogHandler
     Public Event LocalAgentDone As AgentScanner.PrinterDataHandler
     Public Event ResolvingHostnames As AgentScanner.ReadyHandler
@@ -132,9 +132,9 @@ Public Class AgentEngine
         _scanner.ProcessRequest(agent, timeout)
         Select Case agent.Commands
             Case AgentScanner.AgentCommands.GetConfigure
-                RaiseEvent ConfigureFailed(address, agent.Configuration)
+                RaiseEvent ConfigurationReceived(address, agent.Configuration)
             Case AgentScanner.AgentCommands.SetConfigure
-                RaiseEvent ConfigureSucceeded(address, agent.Configuration)
+                RaiseEvent ConfigurationSaved(address, agent.Configuration)
             Case AgentScanner.AgentCommands.GetLog
                 RaiseEvent LogInformationReceived(address, agent.LogInformation)
             Case AgentScanner.AgentCommands.Scan
@@ -158,13 +158,13 @@ Public Class AgentEngine
                 Catch ex As Exception
                     agent.Hostname2 = ""
                 End Try
-                RaiseEvent gotMAC(address, agent.Hostname2)
+                RaiseEvent HostnameResolved(address, agent.Hostname2)
                 RaiseEvent GoingToGetFrameworkName()
                 _scanner.InvokeScanWithTimeout(agent, address, account.UserName, account.Password, account.Domain, timeout)
                 RaiseEvent FrameworkResolved(address, agent.Result)
                 RaiseEvent GoingToGetDescriptionFromFramework()
                 _scanner.InvokeLocalWithTimeout(agent, timeout, account)
-                RaiseEvent GoingToGetSnmpDescription(address, agent.Device)
+                RaiseEvent OsInfoResolved(address, agent.Device)
         End Select
     End Sub
 

@@ -87,7 +87,7 @@ Partial Public Class AgentManagementForm
     End Sub
 
     Private Sub ShowConfigureResult(ByVal ipAddress As String, ByVal data As AgentConfiguration) Handles _
-        engine.ConfigureSucceeded
+        engine.ConfigurationSaved
         If Me.lvData.InvokeRequired Then
             If Not Me.IsDisposed Then
                 Dim de As New AgentConfigHandler(AddressOf Me.ShowConfigureResult)
@@ -113,7 +113,7 @@ Partial Public Class AgentManagementForm
     End Sub
 
     Private Sub ConfigureAgent(ByVal ipAddress As String, ByVal data As AgentConfiguration) Handles _
-        engine.ConfigureFailed
+        engine.ConfigurationReceived
         If Me.lvData.InvokeRequired Then
             If Not Me.IsDisposed Then
                 Dim de As New AgentConfigHandler(AddressOf Me.ConfigureAgent)
@@ -239,7 +239,7 @@ Partial Public Class AgentManagementForm
     End Sub
 
     Private Sub UpdateHostnameProgress(ByVal m_ipAddress As String, ByVal m_hostname As String) Handles _
-        engine.gotMAC
+        engine.HostnameResolved
         If Me.lvData.InvokeRequired Then
             If Not Me.IsDisposed Then
                 Dim de As New MessageHandler(AddressOf Me.CallUpdateHostnameProgress)
@@ -269,7 +269,7 @@ Partial Public Class AgentManagementForm
     End Sub
 
     Private Sub UpdateDeviceDetails(ByVal ipAddress As String, ByVal d As DeviceDetails) Handles _
-        engine.GoingToGetSnmpDescription
+        engine.OsInfoResolved
         If Me.lvData.InvokeRequired Then
             If Not Me.IsDisposed Then
                 Dim de As New MessageHandler(AddressOf Me.CallUpdateDeviceDetails)
