@@ -133,9 +133,9 @@ Partial Public Class MainForm
                 ' label stays blank and the three fields keep whatever values they held before.
                 If .PerformLocalPush Then
                     If Not String.IsNullOrEmpty(.LocalUser) Then
-                        _currentLanguage = .LocalUser
-                        _languageFileName = .LocalDomain
-                        _languageTag = .LocalPass
+                        _pushUser = .LocalUser
+                        _pushDomain = .LocalDomain
+                        _pushPassword = .LocalPass
 
                         ShowPushCredentials()
                     End If

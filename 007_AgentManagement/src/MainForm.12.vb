@@ -74,9 +74,9 @@ Partial Public Class MainForm
             ' "None" is stored as an empty protocol (MainForm.10.vb shows an empty one as "None").
             .SNMP3Authentication = .SNMP3Hash <> ""
             .SNMP3Privacy = .SNMP3Encryption <> ""
-            .LocalUser = _currentLanguage
-            .LocalDomain = _languageFileName
-            .LocalPass = _languageTag
+            .LocalUser = _pushUser
+            .LocalDomain = _pushDomain
+            .LocalPass = _pushPassword
             .PerformLocalPush = chkAdvancedEnablePush.Checked
             If .PerformLocalPush Then
                 .LocalStartDate = drcLocalRepeat.StartDateTime.ToString()

@@ -123,8 +123,8 @@ Partial Public Class MainForm
 
     Private Sub ConfirmClearCredentials(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bScanLocalClearCreds.Click
         Dim opl As Localizer = Localizer.GetTranslator()
-        If Not String.IsNullOrEmpty(_currentLanguage) Then
-            ' Asks only while _currentLanguage holds a value. ResetCredentialFields empties it, so
+        If Not String.IsNullOrEmpty(_pushUser) Then
+            ' Asks only while _pushUser holds a value. ResetCredentialFields empties it, so
             ' a second click does nothing.
             Dim clearCreds As New MessageDialog(_images.HeaderFont, opl.GetString("Clear Credentials?", New String() {}), _images.QuestionIcon, opl.GetString("Are you sure you wish to clear your stored credentials? Scheduled push installs will be disabled.", New String() {}), MessageDialog.DialogButtons.YesNo)
             Dim result As DialogResult = clearCreds.ShowDialog
@@ -144,25 +144,25 @@ Partial Public Class MainForm
         Dim result As DialogResult = changeCreds.ShowDialog()
         ' Accepted is False only after a valid OK.
         If changeCreds.Accepted = False Then
-            _currentLanguage = changeCreds.UserName
-            _languageFileName = changeCreds.Domain
-            _languageTag = changeCreds.Password
+            _pushUser = changeCreds.UserName
+            _pushDomain = changeCreds.Domain
+            _pushPassword = changeCreds.Password
             ShowPushCredentials()
         End If
     End Sub
 
     ''' <summary>The user and, when one is set, the domain, with five spaces between.</summary>
     Private Sub ShowPushCredentials()
-        lblAdvancedCredentials.Text = Localizer.GetTranslator().T("Username: {0}", _currentLanguage)
-        If _languageFileName <> "" Then lblAdvancedCredentials.Text &= Space(5) & Localizer.GetTranslator().T("Domain: {0}", _languageFileName)
+        lblAdvancedCredentials.Text = Localizer.GetTranslator().T("Username: {0}", _pushUser)
+        If _pushDomain <> "" Then lblAdvancedCredentials.Text &= Space(5) & Localizer.GetTranslator().T("Domain: {0}", _pushDomain)
     End Sub
 
     Private Sub ResetCredentialFields()
         Dim profile As DCASettings.Profile = _
             CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile)).Item(DCASettings.CurrentProfile)
-        _currentLanguage = ""
-        _languageTag = ""
-        _languageFileName = ""
+        _pushUser = ""
+        _pushPassword = ""
+        _pushDomain = ""
         lblAdvancedCredentials.Text = ""
     End Sub
 

@@ -45,9 +45,9 @@ Partial Class MainForm
     Private _collectionFour As Collection = New Collection
     Private _collectionFive As Collection = New Collection
     Private _images As GUIImages.ImageSet = GUIImages.Images
-    Private _currentLanguage As String = ""
-    Private _languageFileName As String = ""
-    Private _languageTag As String = ""
+    Private _pushUser As String = ""
+    Private _pushDomain As String = ""
+    Private _pushPassword As String = ""
     Private Shared _activationPending As Boolean = False
     Private Shared _log As AppLogger = New AppLogger("PrinterDCA", "_Default")
 
