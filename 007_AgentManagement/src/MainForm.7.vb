@@ -6,7 +6,7 @@ Partial Public Class MainForm
     Inherits Form
     Implements IMainView
 
-    Private Sub ToggleReadOnlyMode(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOptionsReadonlyPassword.Click
+    Private Sub ChangeReadOnlyPassword(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOptionsReadonlyPassword.Click
         Dim settings As DCASettings = DCASettings.GetInstance()
         Dim locRM As Localizer = Localizer.GetTranslator()
 
@@ -100,7 +100,7 @@ Partial Public Class MainForm
         Return dcaService
     End Function
 
-    Private Sub SwitchProfile(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuToolsLocalAgent.Click
+    Private Sub OpenLocalAgentManagement(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuToolsLocalAgent.Click
         If Not DCASettings.GetInstance.DCAReadOnly Then
             'Save config edit changes
             SaveConfigChanges(False)
@@ -316,7 +316,7 @@ Partial Public Class MainForm
         End If
     End Sub
 
-    Private Sub RequestForceScan(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFileConfigBackup.Click
+    Private Sub OnConfigBackupClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFileConfigBackup.Click
         BackupConfig()
     End Sub
 
