@@ -319,8 +319,8 @@ Partial Public Class MainForm
                 blnForceScan = False
         End Select
 
-        ' While _flagOne is set, the force-scan button keeps its current state.
-        If Not _flagOne Then
+        ' While _scanActive is set, the force-scan button keeps its current state.
+        If Not _scanActive Then
             tsMainForceScan.Enabled = blnForceScan
         End If
     End Sub
@@ -425,11 +425,11 @@ Partial Public Class MainForm
     ''' Resets the pfc and reloads all of the profiles from memory.
     ''' </summary>
     Private Sub ReloadDefaultProfile()
-        ' While _flagTwo is True, ValidateServerUrl returns True without checking, so repopulating
+        ' While _isLoading is True, ValidateServerUrl returns True without checking, so repopulating
         ' txtCommunicationServer raises no protocol prompt. Settings are cleared and scan settings
         ' loaded before "Default" is loaded and pushed into the form; the profile is then selected
         ' and saved.
-        _flagTwo = True
+        _isLoading = True
         DCASettings.ClearSettings()
         LoadScanSettings()
         DCASettings.LoadProfile("Default")
@@ -437,7 +437,7 @@ Partial Public Class MainForm
         PopulateStatusTree()
         pcScan.SelectedProfile = DCASettings.CurrentProfile
         SaveSettings(True)
-        _flagTwo = False
+        _isLoading = False
     End Sub
 
     ''' <summary>
@@ -510,7 +510,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Function ValidateServerUrl() As Boolean
-        If Not _flagTwo Then
+        If Not _isLoading Then
             Dim Lang As Localizer = Localizer.GetTranslator()
 
             'Just validate the protocol, the rest will be tested if a successful

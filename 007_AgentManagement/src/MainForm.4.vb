@@ -98,7 +98,7 @@ Partial Class MainForm
       _progressText = translator.Translate("Reading settings.")
       ' This stays True until RefreshCommunicationStatus has run with it, then is reset to
       ' False.
-      _flagTwo = True
+      _isLoading = True
       ' The progress value only rises through this method: 15, 20, 30, 35, 70, 75, 80, 85, 90,
       ' 95, 100. A new step should take a value between its neighbours.
       _numericDefault = New Decimal(15)
@@ -183,9 +183,9 @@ Partial Class MainForm
       _progressText = translator.Translate("Testing communication.")
       _numericDefault = New Decimal(75)
 
-      RefreshCommunicationStatus(_flagTwo)
+      RefreshCommunicationStatus(_isLoading)
       SetLoadingFormComplete(True)
-      _flagTwo = False
+      _isLoading = False
 
       tmrServiceCheck.Start()
 
@@ -272,14 +272,14 @@ Partial Class MainForm
 
    ''' <summary>
    ''' The profile reload is attempted even when the server can't be reached. Its errors are
-   ''' logged rather than thrown, so _flagTwo is always reset to False.
+   ''' logged rather than thrown, so _isLoading is always reset to False.
    ''' </summary>
    Private Sub CheckServerAndLoadConfig()
       If Not ServiceRestarter.SyncRemoteConfig() Then
          Dim result As MsgBoxResult = MsgBox(Localizer.GetTranslator().Translate("Failed to communicate with PFO server.  DCA settings may be out of date."), MsgBoxStyle.OkOnly)
       End If
 
-      _flagTwo = True
+      _isLoading = True
 
       Try
          ReloadDefaultProfile()
@@ -287,7 +287,7 @@ Partial Class MainForm
          _log.WriteError("Error [LoadConfigOnGuiStart] {0}.", exx)
       End Try
 
-      _flagTwo = False
+      _isLoading = False
    End Sub
 
 #End Region

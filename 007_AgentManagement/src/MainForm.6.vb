@@ -91,9 +91,9 @@ Partial Public Class MainForm
 
         Catch
             Dim T As Localizer = Localizer.GetTranslator()
-            ' _flagTwo is True while a profile is being added or deleted, which suppresses this
+            ' _isLoading is True while a profile is being added or deleted, which suppresses this
             ' prompt.
-            If Not _flagTwo Then
+            If Not _isLoading Then
                 If WindowsServiceHelper.GetServiceStatus(WindowsServiceHelper.ServiceName) = ServiceControllerStatus.Running Then
                     Dim om As New MessageDialog(_images.ExclamationImage, T.Translate("Save Settings?"), _
                                                 _images.ExclamationLargeImage, _
@@ -134,7 +134,7 @@ Partial Public Class MainForm
 
         ' Set before SelectedProfile changes so that SwitchProfile skips its save prompt and
         ' RestartServiceIfNeeded skips its restart prompt.
-        _flagTwo = True
+        _isLoading = True
         If cloneCurrent Then
             ' Cloning copies CurrentProfile, so this must run before the new profile is selected.
             CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile).Clone(profileName)
@@ -148,11 +148,11 @@ Partial Public Class MainForm
         pcScan.SelectedProfile = profileName
         SaveFormSettings(True)
         LogSettings()
-        _flagTwo = False
+        _isLoading = False
     End Sub
 
     Private Sub SwitchProfile(ByVal sender As ProfileControl, ByVal profileName As String) Handles pcScan.ProfileSelected
-        If Not _flagTwo Then
+        If Not _isLoading Then
             SaveFormSettings(False)
             If DCASettings.ChangesMade() Then
                 _log.LogLine("Profile change detected.")
@@ -176,31 +176,31 @@ Partial Public Class MainForm
         DCASettings.LoadProfile(profileName)
         ' Restored rather than cleared because AddProfile may already have set the flag and clears
         ' it itself.
-        Dim oldlog As Boolean = _flagTwo
-        _flagTwo = True
-        ' With the flag raised, code guarded by _flagTwo does not prompt while the form controls
+        Dim oldlog As Boolean = _isLoading
+        _isLoading = True
+        ' With the flag raised, code guarded by _isLoading does not prompt while the form controls
         ' are refilled from the loaded profile.
         LoadProfileIntoForm()
-        _flagTwo = oldlog
+        _isLoading = oldlog
         PopulateStatusTree()
         pcScan.SelectedProfile = DCASettings.CurrentProfile
     End Sub
 
 #Region "UpdateProfileLists"
     Private Sub DeleteCurrentProfile() Handles pcScan.ProfileDeleted
-        _flagTwo = True
+        _isLoading = True
         DCASettings.DeleteProfile(DCASettings.CurrentProfile)
 
         pcScan.RemoveProfile(DCASettings.CurrentProfile)
         pcScan.LoadProfiles(DCASettings.ProfileNameList)
 
-        ' _flagTwo is still True, so the ProfileChanged handler loads "Default" without a save
+        ' _isLoading is still True, so the ProfileChanged handler loads "Default" without a save
         ' prompt.
         pcScan.SelectedProfile = "Default"
         ' The commit runs after the deletion and the switch to "Default".
         Dim i As Boolean = DCASettings.Commit
         RestartServiceIfNeeded()
-        _flagTwo = False
+        _isLoading = False
     End Sub
 
     Private Sub UpdateScanTimeEstimate() Handles networkTransmissionControl.ScanCompleted

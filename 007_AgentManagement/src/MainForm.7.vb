@@ -198,28 +198,28 @@ Partial Public Class MainForm
 
             If scanTimerState.ScanState = ProgressState.Inactive Then
                 lblStatusScanProgress.Text = ""
-                _flagOne = False
+                _scanActive = False
             Else
                 lblStatusScanProgress.Text = Localizer.GetTranslator().GetString("Profile: {0}", New String() {scanTimerState.Profile}) & vbCrLf
                 If scanTimerState.ScanState = ProgressState.Failed Then
-                    _flagOne = False
+                    _scanActive = False
                     lblStatusScanProgress.Text &= Localizer.GetTranslator().GetString("Scan: Failed @ {0}", New String() {scanTimerState.ScanStateUpdateTime.ToString("g", CultureInfo.CurrentCulture)})
                 ElseIf scanTimerState.ScanState = ProgressState.Active Then
                     ' The flag is true only while a scan is active, and it disables Force Scan so
                     ' a second scan cannot be requested during one.
-                    _flagOne = True
+                    _scanActive = True
                     If Not scanTimerState.CURRENTIP Is Nothing Then
                         lblStatusScanProgress.Text &= Localizer.GetTranslator().GetString("Scan: {0} ({1}/{2})", New String() {scanTimerState.CURRENTIP.ToString, scanTimerState.INDEXIP, scanTimerState.TOTALIP})
                     Else
                         lblStatusScanProgress.Text &= Localizer.GetTranslator().GetString("Scan: ({0}/{1})", New String() {scanTimerState.INDEXIP, scanTimerState.TOTALIP})
                     End If
                 ElseIf scanTimerState.ScanState = ProgressState.Completed Then
-                    _flagOne = False
+                    _scanActive = False
                     lblStatusScanProgress.Text &= Localizer.GetTranslator().GetString("Scan: Success @ {0}", New String() {scanTimerState.ScanStateUpdateTime.ToString("g", CultureInfo.CurrentCulture) & vbCrLf})
                 End If
             End If
 
-            Me.tsMainForceScan.Enabled = Not (_flagOne)
+            Me.tsMainForceScan.Enabled = Not (_scanActive)
             scanTimerState = Nothing
 
         Catch ex As Exception
@@ -244,10 +244,10 @@ Partial Public Class MainForm
             ElseIf transTimerState.TransmissionState = ProgressState.Failed Then
                 ' This clears the same flag the scan watcher sets, so Force Scan is enabled again
                 ' on its next tick once a transmission ends.
-                _flagOne = False
+                _scanActive = False
                 Me.lblTransProgress.Text = Localizer.GetTranslator().GetString("Transmission: Failed @ {0}", New String() {transTimerState.TransmissionStateUpdateTime.ToString("g", CultureInfo.CurrentCulture) & vbCrLf})
             ElseIf transTimerState.TransmissionState = ProgressState.Completed Then
-                _flagOne = False
+                _scanActive = False
                 Me.lblTransProgress.Text = Localizer.GetTranslator().GetString("Transmission: Success @ {0}", New String() {transTimerState.TransmissionStateUpdateTime.ToString("g", CultureInfo.CurrentCulture) & vbCrLf})
             End If
             ' The cleanup of the state reference mirrors the scan watcher above.

@@ -20,7 +20,7 @@ Partial Public Class MainForm
             ValidateAllComponentsForEnable(False)
             Dim lang As Localizer = Localizer.GetTranslator
             'Will only do the save check if the form is not initializing, so that test does not run without the rest of the form loaded
-            If Not _flagTwo Then
+            If Not _isLoading Then
                 'Will check if save is required, and if so, prompt with save dialog
                 If DCASettings.ChangesMade Then
                     _log.WriteToTraceLog("Performing save check.")
@@ -194,12 +194,12 @@ Partial Public Class MainForm
     End Sub
 
     ''' <summary>
-    ''' _flagTwo is passed as nosave. While it is True, the save check is skipped and the test
+    ''' _isLoading is passed as nosave. While it is True, the save check is skipped and the test
     ''' runs without dialogs, updating only the icons.
     ''' </summary>
     Private Sub OnRefreshCommunicationClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bCommunicationTest.Click
         'Make a thread before call to avoid lock up of the GUI
-        RefreshCommunicationStatus(_flagTwo)
+        RefreshCommunicationStatus(_isLoading)
     End Sub
 
     Private Sub OnIPRangeRadioChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdoNetworkIPRange.CheckedChanged

@@ -59,7 +59,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub ScheduleThreadWarning(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nudAdvancedThreads.ValueChanged
-        If Not _flagTwo AndAlso IsHandleCreated Then
+        If Not _isLoading AndAlso IsHandleCreated Then
             ' Deferred with BeginInvoke so the dialog opens after ValueChanged has finished, not
             ' in the middle of the spinner's update. BeginInvoke needs a window handle, hence the
             ' IsHandleCreated check.
@@ -77,7 +77,7 @@ Partial Public Class MainForm
         ' open.
         networkTransmissionControl.ScanMultiplier = nudAdvancedThreads.Value
         Dim opl As Localizer = Localizer.GetTranslator()
-        If Not _flagTwo Then
+        If Not _isLoading Then
             If nudAdvancedThreads.Value > DCASettings.MemorySignature AndAlso lastCheckedValueOk Then
                 Dim Warning As New MessageDialog(_images.AccentFont, opl.GetString("Warning", New String() {}), _images.WarningIcon, opl.GetString("Warning: You have set the maximum number of threads higher than the number of recommended threads for your system. Doing this can result in slower scan times decreased {0} efficiency. Are you sure you wish to do this?", New String() {DalmeBex.DCA.GUI.DCABranding.GetInstance().DCAName}), MessageDialog.DialogButtons.YesNo)
                 Dim result As DialogResult = Warning.ShowDialog
@@ -101,7 +101,7 @@ Partial Public Class MainForm
     ''' the event once more. That second pass stops because the box is then checked.
     ''' </summary>
     Private Sub EnforceScanModeSelection(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkNetworkNetworkScan.CheckedChanged, chkNetworkLocalScan.CheckedChanged
-        If Not _flagTwo Then
+        If Not _isLoading Then
             Dim checkedBox As CheckBox = CType(sender, CheckBox)
             If checkedBox.Equals(chkNetworkLocalScan) Then
                 If checkedBox.Checked = False Then
@@ -177,14 +177,14 @@ Partial Public Class MainForm
             If fInfo IsNot Nothing Then
                 LoadSelectedFile(fInfo)
             End If
-            _flagThree = False
+            _followLogDate = False
         Catch
             'do nothing
         End Try
     End Sub
 
     Private Sub OnTroubleshootingDateClicked(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles dtpTroubleshootingOpenLogDate.CloseUp
-        _flagThree = True
+        _followLogDate = True
         OpenTroubleshootingLog()
     End Sub
 
@@ -192,7 +192,7 @@ Partial Public Class MainForm
         ' Only the date-picker handlers and OpenLogArchive set this to True. Opening the archive
         ' or the queue sets it to False, so a later date event does not replace that file in the
         ' viewer.
-        If _flagThree Then
+        If _followLogDate Then
             Dim date_time As Date = dtpTroubleshootingOpenLogDate.Value
             ' Builds yyyyMMdd.log by zero-padding month and day. For example, month 3 and day 12
             ' give "0312".
@@ -207,7 +207,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub OnOpenLogClicked(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles dtpTroubleshootingOpenLogDate.ValueChanged
-        _flagThree = True
+        _followLogDate = True
         OpenTroubleshootingLog()
     End Sub
 
@@ -221,7 +221,7 @@ Partial Public Class MainForm
             If fInfo IsNot Nothing Then
                 LoadSelectedFile(fInfo)
             End If
-            _flagThree = True
+            _followLogDate = True
         Catch
             'do nothing
         End Try
@@ -263,7 +263,7 @@ Partial Public Class MainForm
             If FInfo IsNot Nothing Then
                 LoadSelectedFile(FInfo)
             End If
-            _flagThree = False
+            _followLogDate = False
         Catch
             'do nothing
         End Try

@@ -143,9 +143,9 @@ Partial Public Class MainForm
     ''' <summary>
     ''' Boolean fields start as False until assigned.
     ''' </summary>
-    Private _flagOne As Boolean
-    Private _flagTwo As Boolean
-    Private _flagThree As Boolean
+    Private _scanActive As Boolean
+    Private _isLoading As Boolean
+    Private _followLogDate As Boolean
     ''' <summary>
     ''' One ToolTip instance can hold a separate text for each control through SetToolTip.
     ''' </summary>
