@@ -263,10 +263,10 @@ Partial Public Class MainForm
 
                 ' FindMenuItemByTag returns Nothing for a missing tag, so the menu must hold items
                 ' tagged Install, Uninstall, Start and Stop, or .Enabled throws.
-                FindMenuItemByTag(_contextMenuDevices, "Install").Enabled = True
-                FindMenuItemByTag(_contextMenuDevices, "Uninstall").Enabled = False
-                FindMenuItemByTag(_contextMenuDevices, "Start").Enabled = False
-                FindMenuItemByTag(_contextMenuDevices, "Stop").Enabled = False
+                FindMenuItemByTag(_serviceMenu, "Install").Enabled = True
+                FindMenuItemByTag(_serviceMenu, "Uninstall").Enabled = False
+                FindMenuItemByTag(_serviceMenu, "Start").Enabled = False
+                FindMenuItemByTag(_serviceMenu, "Stop").Enabled = False
 
                 lblStatusScanProgress.Text = ""
                 lblTransProgress.Text = ""
@@ -294,10 +294,10 @@ Partial Public Class MainForm
                     blnForceScan = False
                 End If
 
-                FindMenuItemByTag(_contextMenuDevices, "Install").Enabled = False
-                FindMenuItemByTag(_contextMenuDevices, "Uninstall").Enabled = True
-                FindMenuItemByTag(_contextMenuDevices, "Start").Enabled = False
-                FindMenuItemByTag(_contextMenuDevices, "Stop").Enabled = True
+                FindMenuItemByTag(_serviceMenu, "Install").Enabled = False
+                FindMenuItemByTag(_serviceMenu, "Uninstall").Enabled = True
+                FindMenuItemByTag(_serviceMenu, "Start").Enabled = False
+                FindMenuItemByTag(_serviceMenu, "Stop").Enabled = True
 
                 System.Threading.Thread.Sleep(20)
 
@@ -308,10 +308,10 @@ Partial Public Class MainForm
                 tmrScanWatcher.Stop()
                 tmrTransmissionWatcher.Stop()
 
-                FindMenuItemByTag(_contextMenuDevices, "Install").Enabled = False
-                FindMenuItemByTag(_contextMenuDevices, "Uninstall").Enabled = True
-                FindMenuItemByTag(_contextMenuDevices, "Start").Enabled = True
-                FindMenuItemByTag(_contextMenuDevices, "Stop").Enabled = False
+                FindMenuItemByTag(_serviceMenu, "Install").Enabled = False
+                FindMenuItemByTag(_serviceMenu, "Uninstall").Enabled = True
+                FindMenuItemByTag(_serviceMenu, "Start").Enabled = True
+                FindMenuItemByTag(_serviceMenu, "Stop").Enabled = False
 
                 lblStatusScanProgress.Text = ""
                 lblTransProgress.Text = ""

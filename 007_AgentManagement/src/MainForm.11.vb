@@ -76,7 +76,7 @@ Partial Public Class MainForm
         End If
 
         With cachedObjects
-            .Add(_contextMenuDevices)
+            .Add(_serviceMenu)
             .Add(_contextMenuSecond)
         End With
 

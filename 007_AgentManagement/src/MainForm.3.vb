@@ -9,17 +9,17 @@ Partial Public Class MainForm
     Private Sub OnProgressDoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
         Dim frmProgress As SplashForm
         frmProgress = e.Argument
-        If Not _activationPending Then
+        If Not _hideProgress Then
             frmProgress.Show()
         End If
         Do
             ' Convert.ToInt32 rounds half to even, so 2.5 becomes 2. The result must lie within
             ' the bar's Minimum..Maximum or setting Value throws.
-            frmProgress.ProgressBar.Value = Convert.ToInt32(_numericDefault)
+            frmProgress.ProgressBar.Value = Convert.ToInt32(_progressValue)
             frmProgress.ProgressLabel.Text = _progressText
             ' The window is re-synced on every pass, so one left unshown above still appears once
             ' the flag is cleared.
-            frmProgress.Visible = Not _activationPending
+            frmProgress.Visible = Not _hideProgress
             ' Pumps this thread's messages so the window can repaint. The loop test comes after
             ' the body, so at least one update runs even if cancellation was already requested.
             Application.DoEvents()
@@ -33,11 +33,11 @@ Partial Public Class MainForm
     ''' Hides the window without closing it, taking effect on the loop's next pass.
     ''' </summary>
     Private Sub SuppressProgress()
-        _activationPending = True
+        _hideProgress = True
     End Sub
 
     Private Sub ResumeProgress()
-        _activationPending = False
+        _hideProgress = False
     End Sub
 
 End Class

@@ -66,7 +66,7 @@ Partial Class MainForm
       ' instance.
       dcaSetting.ReadSettings(AppPaths.GetDataDirectory() & "\DCAService.ini")
 
-      _numericDefault = New Decimal
+      _progressValue = New Decimal
       _progressText = ""
 
 
@@ -101,7 +101,7 @@ Partial Class MainForm
       _isLoading = True
       ' The progress value only rises through this method: 15, 20, 30, 35, 70, 75, 80, 85, 90,
       ' 95, 100. A new step should take a value between its neighbours.
-      _numericDefault = New Decimal(15)
+      _progressValue = New Decimal(15)
 
       If activation.ShouldActivate Then
          _progressText = translator.Translate("Activating DCA.")
@@ -133,7 +133,7 @@ Partial Class MainForm
       ApplyToolbarImages()
 
       ' Start Getting app ready for user
-      _numericDefault = New Decimal(20)
+      _progressValue = New Decimal(20)
       _progressText = translator.Translate("Checking activation.")
 
       ' Check Activation
@@ -145,7 +145,7 @@ Partial Class MainForm
          Dim userTmp As New ActivationDialog(translator.Translate("Your {0} has not yet been activated. Please input your activation credentials. You may close this window if you wish to skip activation", DCABranding.GetInstance().DCAName))
          AddHandler userTmp.OnCloseForm, AddressOf SuppressProgress
          Dim userTmpResult As DialogResult = userTmp.ShowDialog
-         _activationPending = False
+         _hideProgress = False
       ElseIf String.IsNullOrEmpty(dcaSetting.EncryptionKey.Trim) OrElse String.IsNullOrEmpty(dcaSetting.WebServiceURL.Trim) Then
          Using tmpFrmActivateCredentials As New SetupWizardForm
             credentialsForm = tmpFrmActivateCredentials
@@ -167,21 +167,21 @@ Partial Class MainForm
             End If
             credentialsForm = Nothing
          End Using
-         _activationPending = False
+         _hideProgress = False
       End If
 
-      _numericDefault = New Decimal(30)
+      _progressValue = New Decimal(30)
       ApplyBranding()
 
-      _numericDefault = New Decimal(35)
+      _progressValue = New Decimal(35)
       PopulateControls()
 
       _progressText = translator.Translate("Applying settings.")
-      _numericDefault = New Decimal(70)
+      _progressValue = New Decimal(70)
       LoadScanSettings()
 
       _progressText = translator.Translate("Testing communication.")
-      _numericDefault = New Decimal(75)
+      _progressValue = New Decimal(75)
 
       RefreshCommunicationStatus(_isLoading)
       SetLoadingFormComplete(True)
@@ -190,7 +190,7 @@ Partial Class MainForm
       tmrServiceCheck.Start()
 
       _progressText = translator.Translate("Checking for background service.")
-      _numericDefault = New Decimal(80)
+      _progressValue = New Decimal(80)
 
       ' The start offer only appears when install wasn't already chosen, the agent is Activated
       ' and the service isn't Running.
@@ -203,7 +203,7 @@ Partial Class MainForm
                                   MessageDialog.DialogButtons.YesNo)
                AddHandler tmpActivateServiceAI.OnCloseForm, AddressOf SuppressProgress
                Dim tempDialogResult As DialogResult = tmpActivateServiceAI.ShowDialog()
-               _activationPending = False
+               _hideProgress = False
                If tmpActivateServiceAI.Result = MessageDialog.ConfirmResult.Confirmed Then
                   installService = True
                End If
@@ -211,7 +211,7 @@ Partial Class MainForm
          End If
       End If
 
-      _numericDefault = New Decimal(85)
+      _progressValue = New Decimal(85)
       ' Check if service needs to be installed
       If installService Then
          _progressText = translator.Translate("Installing service")
@@ -233,10 +233,10 @@ Partial Class MainForm
          End Select
       End If
 
-      _numericDefault = New Decimal(90)
+      _progressValue = New Decimal(90)
       _progressText = translator.Translate("Attempting to sync configuration")
       CheckServerAndLoadConfig()
-      _numericDefault = New Decimal(95)
+      _progressValue = New Decimal(95)
       _progressText = translator.Translate("Finalizing")
 
       ' Set language to the current User Culture
@@ -263,7 +263,7 @@ Partial Class MainForm
          mnuLanguageWindowsDefault.Checked = True
       End If
 
-      _numericDefault = New Decimal(100)
+      _progressValue = New Decimal(100)
       _progressText = translator.Translate("Complete.")
       bwProgressWindow.CancelAsync()
       ApplyLocalization()
@@ -318,8 +318,8 @@ Partial Class MainForm
 
    Private Sub ApplyBranding()
       Dim branding As DCABranding = DCABranding.GetInstance()
-      _pendingText = branding.DCAName & " v. " & New AppVersion().Version.ToString()
-      Me.Text = _pendingText
+      _titleText = branding.DCAName & " v. " & New AppVersion().Version.ToString()
+      Me.Text = _titleText
       Me.Icon = branding.MainIcon
       tsMainMsg.ForeColor = Color.FromArgb(250, 250, 250)
       BuildStatusMenu()

@@ -17,7 +17,7 @@ Partial Public Class MainForm
         Dim lang As Translator = Translator.GetTranslator()
 
         ' Remove old tooltips
-        _controlTags = New Dictionary(Of Control, String)()
+        _toolTipTexts = New Dictionary(Of Control, String)()
         ' The tag map is replaced just above, before any SetToolTip call, so ApplyTexts can run
         ' again (for example after a language change) without duplicate-key errors. RemoveAll
         ' drops the texts still shown from the earlier run.
@@ -185,7 +185,7 @@ Partial Public Class MainForm
         ' Dictionary.Add throws ArgumentException if the control already has an entry, so each
         ' control may get a tooltip only once per ApplyTexts run, whether set singly or through a
         ' collection.
-        _controlTags.Add(control, text)
+        _toolTipTexts.Add(control, text)
         _toolTip.SetToolTip(control, text)
     End Sub
 

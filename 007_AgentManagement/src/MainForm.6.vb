@@ -42,9 +42,9 @@ Partial Public Class MainForm
         Dim dt As Localizer = Localizer.GetTranslator
 
         'Service menu items
-        _contextMenuDevices = New ContextMenuStrip
+        _serviceMenu = New ContextMenuStrip
 
-        With _contextMenuDevices
+        With _serviceMenu
             .Items.Add(CreateMenuLabel("Install", dt.Translate("Install"), New EventHandler(AddressOf SrvInstall)))
 
             .Items.Add(CreateMenuLabel("Uninstall", dt.Translate("Uninstall"), _

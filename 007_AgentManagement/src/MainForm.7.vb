@@ -323,11 +323,11 @@ Partial Public Class MainForm
     Private Sub ShowStatusContextMenu(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles bDCAStatus.MouseUp
         ' The menu is named after the control that opened it, so its item handlers can tell where
         ' they were invoked from.
-        Me._contextMenuDevices.Name = sender.name
+        Me._serviceMenu.Name = sender.name
         If sender.name = "bDCAStatus" Then
             ' The menu opens at two-thirds of the button's size. For a 90x30 button that is point
             ' (60, 20) inside the button.
-            Me._contextMenuDevices.Show(bDCAStatus, CInt(bDCAStatus.Width / 3 * 2), CInt(bDCAStatus.Height / 3 * 2))
+            Me._serviceMenu.Show(bDCAStatus, CInt(bDCAStatus.Width / 3 * 2), CInt(bDCAStatus.Height / 3 * 2))
         End If
     End Sub
 

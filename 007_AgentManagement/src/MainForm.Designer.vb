@@ -48,7 +48,7 @@ Partial Class MainForm
     Private _pushUser As String = ""
     Private _pushDomain As String = ""
     Private _pushPassword As String = ""
-    Private Shared _activationPending As Boolean = False
+    Private Shared _hideProgress As Boolean = False
     Private Shared _log As AppLogger = New AppLogger("PrinterDCA", "_Default")
 
 End Class

@@ -109,14 +109,14 @@ Partial Public Class MainForm
     ''' Name are separate keys. An entry keeps its control reachable until it is removed, even after
     ''' the control is disposed.
     ''' </summary>
-    Private _controlTags As Dictionary(Of Control, String)
+    Private _toolTipTexts As Dictionary(Of Control, String)
     Private _stringList As List(Of String)
     ''' <summary>
     ''' A String field starts as Nothing, not as an empty string. String.IsNullOrEmpty treats both
     ''' the same, but calling a member on Nothing throws NullReferenceException.
     ''' </summary>
-    Private _pendingText As String
-    Private _contextMenuDevices As ContextMenuStrip
+    Private _titleText As String
+    Private _serviceMenu As ContextMenuStrip
     Private _contextMenuSecond As ContextMenuStrip
     Private _contextMenuThird As ContextMenuStrip
     ''' <summary>
@@ -135,7 +135,7 @@ Partial Public Class MainForm
     ''' Shared, so one value serves every MainForm instance. It is Decimal to match
     ''' NumericUpDown.Value, which lets it be assigned without conversion.
     ''' </summary>
-    Private Shared _numericDefault As Decimal
+    Private Shared _progressValue As Decimal
     ''' <summary>
     ''' Shared, so every MainForm instance reads and writes this same string.
     ''' </summary>
