@@ -50,7 +50,7 @@ Partial Public Class AgentManagementForm
             Dim devList As List(Of AgentScanner.AgentInfo) = _
                     engine.getDeviceList(AgentScanner.AgentCommands.Locate, _
                     iplist, configData, _
-                    CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile).LocalAgentTimeout, _
+                    DCASettings.GetInstance().Profiles(DCASettings.CurrentProfile).LocalAgentTimeout, _
                     _maxThreads, True)
         End If
     End Sub
@@ -83,7 +83,7 @@ Partial Public Class AgentManagementForm
             End If
         Next
 
-        Dim CurrentProfile As DCASettings.Profile = CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile)
+        Dim CurrentProfile As DCASettings.Profile = DCASettings.GetInstance().Profiles(DCASettings.CurrentProfile)
         Dim devResult As List(Of AgentScanner.AgentInfo) = _
                         engine.locateDevices(devList, _
                         CurrentProfile.LocalAgentTimeout, _
@@ -114,7 +114,7 @@ Partial Public Class AgentManagementForm
             Dim devicelist As List(Of AgentScanner.AgentInfo) = _
                     engine.getDeviceList(AgentScanner.AgentCommands.GetConfigure, _
                     iplist, New AgentEngine.ScanOptions(), _
-                    CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile).LocalAgentTimeout, _
+                    DCASettings.GetInstance().Profiles(DCASettings.CurrentProfile).LocalAgentTimeout, _
                     _maxThreads, True)
         End If
     End Sub
@@ -150,7 +150,7 @@ Partial Public Class AgentManagementForm
             RemoveHandler lvData.ItemChecked, AddressOf HandleItemChecked
             Dim devicelist As List(Of AgentScanner.AgentInfo) = _
                     engine.setDeviceList(listItems, _
-                    CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile).LocalAgentTimeout, _
+                    DCASettings.GetInstance().Profiles(DCASettings.CurrentProfile).LocalAgentTimeout, _
                     _maxThreads)
         End If
     End Sub
@@ -220,7 +220,7 @@ Partial Public Class AgentManagementForm
             Dim devListing As List(Of AgentScanner.AgentInfo) = _
                 engine.getDeviceList(AgentScanner.AgentCommands.GetLog, devList, _
                 New AgentEngine.ScanOptions(), _
-                CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile).LocalAgentTimeout, _
+                DCASettings.GetInstance().Profiles(DCASettings.CurrentProfile).LocalAgentTimeout, _
                 _maxThreads, True)
         End If
     End Sub
@@ -299,7 +299,7 @@ Partial Public Class AgentManagementForm
     End Function
 
     Private Sub LoadCredentials()
-        Dim profile As DCASettings.Profile = CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile)
+        Dim profile As DCASettings.Profile = DCASettings.GetInstance().Profiles(DCASettings.CurrentProfile)
         ' Stored profile credentials are used only when both user and password are non-empty. The
         ' domain may be empty.
         If Not String.IsNullOrEmpty(profile.LocalPass) AndAlso _

@@ -300,7 +300,7 @@ Partial Class MainForm
    ''' </summary>
    Private Sub LoadProfileSchedule(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
       PopulateStatusTree()
-      Dim dcaSettingsProfile As DCASettings.Profile = CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile)
+      Dim dcaSettingsProfile As DCASettings.Profile = DCASettings.GetInstance().Profiles(DCASettings.CurrentProfile)
 
       Try
          ' An empty start date leaves the control's own start date. Parse or assignment errors
@@ -413,7 +413,7 @@ Partial Class MainForm
       Dim dcasetting As DCASettings = DCASettings.GetInstance()
       dcasetting.ReadSettings(filepath)
       Dim listprofile As New List(Of String)
-      For Each profile As DCASettings.Profile In CType(dcasetting.Profiles, Dictionary(Of String, DCASettings.Profile)).Values
+      For Each profile As DCASettings.Profile In dcasetting.Profiles.Values
          ' Profiles with the same name are listed once, in first-seen order.
          If (listprofile.Contains(profile.Name)) Then Continue For
          listprofile.Add(profile.Name)

@@ -137,7 +137,7 @@ Partial Public Class MainForm
         _isLoading = True
         If cloneCurrent Then
             ' Cloning copies CurrentProfile, so this must run before the new profile is selected.
-            CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile))(DCASettings.CurrentProfile).Clone(profileName)
+            DCASettings.GetInstance().Profiles(DCASettings.CurrentProfile).Clone(profileName)
         Else
             DCASettings.AddProfile(profileName)
         End If

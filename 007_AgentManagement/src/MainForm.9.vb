@@ -55,7 +55,7 @@ Partial Public Class MainForm
     Private Sub SaveBroadcastSetting(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkNetworkBroadcast.CheckedChanged
         ' Writes straight into the current profile's entry. Item throws KeyNotFoundException if
         ' CurrentProfile is not a key, and this handler does not catch it.
-        CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile)).Item(DCASettings.CurrentProfile).Broadcast = chkNetworkBroadcast.Checked
+        DCASettings.GetInstance().Profiles.Item(DCASettings.CurrentProfile).Broadcast = chkNetworkBroadcast.Checked
     End Sub
 
     Private Sub ScheduleThreadWarning(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles nudAdvancedThreads.ValueChanged
@@ -159,7 +159,7 @@ Partial Public Class MainForm
 
     Private Sub ResetCredentialFields()
         Dim profile As DCASettings.Profile = _
-            CType(DCASettings.GetInstance().Profiles, Dictionary(Of String, DCASettings.Profile)).Item(DCASettings.CurrentProfile)
+            DCASettings.GetInstance().Profiles.Item(DCASettings.CurrentProfile)
         _pushUser = ""
         _pushPassword = ""
         _pushDomain = ""
