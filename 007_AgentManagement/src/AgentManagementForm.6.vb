@@ -420,10 +420,10 @@ Partial Public Class AgentManagementForm
         ' never throws.
         Try 'Attempt to update translations
             Dim controls As New List(Of Object)
-            controls.AddRange(CType(Localizer.getComponentsByType(Me.tsTop), List(Of Object)))
-            controls.AddRange(CType(Localizer.getComponentsByType(Me.tsBottom), List(Of Object)))
-            controls.AddRange(CType(Localizer.getComponentsByType(Me.tsProgress), List(Of Object)))
-            controls.AddRange(CType(Localizer.getComponentsByType(Me.tsSelect), List(Of Object)))
+            controls.AddRange(Localizer.getComponentsByType(Me.tsTop))
+            controls.AddRange(Localizer.getComponentsByType(Me.tsBottom))
+            controls.AddRange(Localizer.getComponentsByType(Me.tsProgress))
+            controls.AddRange(Localizer.getComponentsByType(Me.tsSelect))
 
             Localizer.GetTranslator().updateDCAStrings(controls, Me.Name, GetTopToolItems(), GetListColumns())
 

@@ -100,10 +100,10 @@ Public Class FileViewer
 
     Public Property WordWrapEnabled() As Boolean
         Get
-            Return CType(Me.txtTransmissionFile, TextBox).WordWrap
+            Return Me.txtTransmissionFile.WordWrap
         End Get
         Set(ByVal value As Boolean)
-            CType(Me.txtTransmissionFile, TextBox).WordWrap = value
+            Me.txtTransmissionFile.WordWrap = value
         End Set
     End Property
     Public Property TextTabTitle() As String
@@ -134,7 +134,7 @@ Public Class FileViewer
     End Sub
 
     Private Sub WordWrap_Click()
-        CType(txtTransmissionFile, TextBox).WordWrap = Not CType(txtTransmissionFile, TextBox).WordWrap
+        txtTransmissionFile.WordWrap = Not txtTransmissionFile.WordWrap
     End Sub
 
     ''' <summary>

@@ -155,7 +155,7 @@ Public Class LocalAgentConfigForm
     Public Sub SaveFormLayout() Implements IMainView.ApplyLocalization
         Try
             Dim dockableControls As New List(Of Object)
-            dockableControls.AddRange(DirectCast(Localizer.GetDockableControls(Me), List(Of Object)))
+            dockableControls.AddRange(Localizer.GetDockableControls(Me))
             Localizer.GetTranslator().SetDockableControls(dockableControls, Me.Name, Me.GetExcludedValues(), Me.GetColumnNames())
         Catch
         End Try

@@ -111,7 +111,7 @@ Public Class ProxySetupForm
         ' list.
         Dim skipList As List(Of Object) = proxyControls
         skipList.Add(Me.pxyMain)
-        For Each control As Object In DirectCast(Localizer.GetControls(Me.pxyMain), List(Of Object))
+        For Each control As Object In Localizer.GetControls(Me.pxyMain)
             skipList.Add(control)
         Next
 
@@ -146,8 +146,8 @@ Public Class ProxySetupForm
         ' Controls of the form and of the tool strip go into one list. It is passed to
         ' ApplyLanguage along with the proxy list and the extra list.
         Dim skipList As New List(Of Object)
-        skipList.AddRange(DirectCast(Localizer.GetControls(Me), List(Of Object)))
-        skipList.AddRange(DirectCast(Localizer.GetControls(Me.tsActivation), List(Of Object)))
+        skipList.AddRange(Localizer.GetControls(Me))
+        skipList.AddRange(Localizer.GetControls(Me.tsActivation))
 
         lm.ApplyLanguage(skipList, Me.Name, Me.GetProxyControls, Me.GetExtraControls)
         Me.pxyMain.LogControl()
