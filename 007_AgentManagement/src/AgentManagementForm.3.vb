@@ -193,7 +193,7 @@ Partial Public Class AgentManagementForm
                                                       Translator.GetTranslator.TranslateString("Change Push Install Credentials"), ImageResources.PasswordLarge, "")
         Dim dr As DialogResult
         dr = changeCreds.ShowDialog()
-        If changeCreds.Accepted = False Then
+        If changeCreds.Canceled = False Then
             Dim DCASettings As DCASettings = DCASettings.GetInstance()
             SetCredentials(changeCreds.UserName, changeCreds.Password, changeCreds.Domain)
             Dim validateCreds As New Thread(AddressOf RunCredentialValidation)

@@ -56,7 +56,7 @@ Partial Public Class CustomLoginForm
     ''' <summary>
     ''' Returns if the form was canceled.
     ''' </summary>
-    Public ReadOnly Property Accepted() As Boolean
+    Public ReadOnly Property Canceled() As Boolean
         Get
             Return mCanceled
         End Get
@@ -68,13 +68,13 @@ Partial Public Class CustomLoginForm
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bOk.Click
         ' On invalid syntax nothing is stored and the form stays open, so the user can correct the
         ' entry.
-        Dim uvt As New CredentialParser(txtUsername.Text)
-        If uvt.IsValidSyntax Then
-            mUserName = uvt.UsernameWithoutDomain
+        Dim credentials As New CredentialParser(txtUsername.Text)
+        If credentials.IsValidSyntax Then
+            mUserName = credentials.UsernameWithoutDomain
             ' When the typed name carries no domain, the default domain is used and the domain box
             ' is ignored; txtUsername_TextChanged disables that box in the same case.
-            If uvt.DomainIsMissing Then
-                mDomain = uvt.DefaultDomainIfDomainMissing
+            If credentials.DomainIsMissing Then
+                mDomain = credentials.DefaultDomainIfDomainMissing
             Else
                 mDomain = txtDomain.Text
             End If
@@ -115,8 +115,8 @@ Partial Public Class CustomLoginForm
     Private Sub txtUsername_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtUsername.TextChanged
         ' Reparsed on every change, so the domain box's enabled state always follows the name as
         ' typed.
-        Dim uvt As New CredentialParser(txtUsername.Text)
-        txtDomain.Enabled = Not uvt.DomainIsMissing
+        Dim credentials As New CredentialParser(txtUsername.Text)
+        txtDomain.Enabled = Not credentials.DomainIsMissing
     End Sub
 
 #Region "Language Localization Handler"

@@ -142,8 +142,8 @@ Partial Public Class MainForm
     Private Sub ChangePushCredentials(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bAdvancedCredChange.Click
         Dim changeCreds As New CustomLoginForm(ImageResources.PasswordNoSize, Localizer.GetTranslator().Translate("Change Push Install Credentials"), ImageResources.PasswordLarge, "")
         Dim result As DialogResult = changeCreds.ShowDialog()
-        ' Accepted is False only after a valid OK.
-        If changeCreds.Accepted = False Then
+        ' Canceled is False only after a valid OK.
+        If changeCreds.Canceled = False Then
             _pushUser = changeCreds.UserName
             _pushDomain = changeCreds.Domain
             _pushPassword = changeCreds.Password
