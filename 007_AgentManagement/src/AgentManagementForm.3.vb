@@ -452,13 +452,13 @@ Partial Public Class AgentManagementForm
             For Each objItm As AgentListItem In lvData.Items
                 objItm.Checked = False
             Next
-            ' "Not Installed" checks everything and then unchecks the failed and completed items.
+            ' "Not Installed" checks everything and then unchecks the installed and completed items.
             If sender.Equals(AllLinkLabel) OrElse sender.Equals(NotInstalledLinkLabel) Then
                 For Each objItm As AgentListItem In lvData.Items
                     objItm.Checked = True
                 Next
                 If sender.Equals(NotInstalledLinkLabel) Then
-                    For Each subItm As AgentListItem In lvData.GetFailedItems
+                    For Each subItm As AgentListItem In lvData.GetInstalledItems
                         subItm.Checked = False
                     Next
                     For Each subItm As AgentListItem In lvData.GetCompletedItems
@@ -466,7 +466,7 @@ Partial Public Class AgentManagementForm
                     Next
                 End If
             ElseIf sender.Equals(InstalledLinkLabel) Then
-                For Each subItm As AgentListItem In lvData.GetFailedItems
+                For Each subItm As AgentListItem In lvData.GetInstalledItems
                     subItm.Checked = True
                 Next
             End If

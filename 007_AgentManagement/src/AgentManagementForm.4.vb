@@ -208,7 +208,7 @@ Partial Public Class AgentManagementForm
                         Dim details As New AgentListItem(printDevice)
                         If Not printDevice.HostInfo Is Nothing AndAlso Not printDevice.HostInfo.AgentVersion Is Nothing Then
                             details.SecondaryText = .Translate("Installed ") + (printDevice.HostInfo.AgentVersion.ToString)
-                            lvData.AddFailedItem(details)
+                            lvData.AddInstalledItem(details)
                         Else
                             details.SecondaryText = .Translate("Not Installed")
                         End If

@@ -452,12 +452,12 @@ Partial Public Class AgentManagementForm
         Dim _queuedItems As List(Of AgentListItem) = New List(Of AgentListItem)
         Dim _runningItems As List(Of AgentListItem) = New List(Of AgentListItem)
         Dim _completedItems As List(Of AgentListItem) = New List(Of AgentListItem)
-        Dim _failedItems As List(Of AgentListItem) = New List(Of AgentListItem)
+        Dim _installedItems As List(Of AgentListItem) = New List(Of AgentListItem)
 
         Public Sub New()
             ' Double buffering reduces flicker when many rows are redrawn.
             Me.DoubleBuffered = True
-            _failedItems.Clear()
+            _installedItems.Clear()
             _queuedItems.Clear()
             _runningItems.Clear()
             _completedItems.Clear()

@@ -37,16 +37,16 @@ Partial Public Class AgentManagementForm
         Public Function IsCompleted(ByRef item As AgentListItem) As Boolean
             Return _completedItems.Contains(item)
         End Function
-        Public Function GetFailedItems() As List(Of AgentListItem)
-            Return _failedItems
+        Public Function GetInstalledItems() As List(Of AgentListItem)
+            Return _installedItems
         End Function
 
-        Public Sub AddFailedItem(ByRef item As AgentListItem)
-            _failedItems.Add(item)
+        Public Sub AddInstalledItem(ByRef item As AgentListItem)
+            _installedItems.Add(item)
         End Sub
 
-        Public Function IsFailed(ByRef item As AgentListItem) As Boolean
-            Return _failedItems.Contains(item)
+        Public Function IsInstalled(ByRef item As AgentListItem) As Boolean
+            Return _installedItems.Contains(item)
         End Function
     End Class
 End Class
