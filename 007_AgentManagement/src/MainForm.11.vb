@@ -229,7 +229,7 @@ Partial Public Class MainForm
 
     Private Structure CommunicationWorkArgs
         Public NoSave As Boolean
-        Public SEList As ServiceRestarter.TransferResult
+        Public Result As ServiceRestarter.TransferResult
         Public CommunicationURL As String
     End Structure
 

@@ -114,7 +114,7 @@ Partial Public Class MainForm
             ' the message.
             sE = New ServiceRestarter.TransferResult(DalmeBex.Common.DCAResponse.TransferResultStatus.Denied, String.Format("Transmission error: {0}", xcp.Message))
         End Try
-        args.SEList = sE
+        args.Result = sE
         e.Result = args
     End Sub
 
@@ -125,7 +125,7 @@ Partial Public Class MainForm
         Dim settings As DCASettings = DCASettings.GetInstance
         Dim lang As Localizer = Localizer.GetTranslator
         Dim args As CommunicationWorkArgs = CType(e.Result, CommunicationWorkArgs)
-        Dim sE As ServiceRestarter.TransferResult = args.SEList
+        Dim sE As ServiceRestarter.TransferResult = args.Result
         Dim nosave As Boolean = args.NoSave
 
         lblCommunicationUsingURL.Text = args.CommunicationURL
