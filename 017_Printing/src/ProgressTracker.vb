@@ -59,7 +59,7 @@ Public Class ProgressTracker
         Total = totalValue
 
         ' Unlike the digits overload, this result is not rounded.
-        Percent = CDbl((CDbl(count) / CDbl(totalValue)) * 100)
+        Percent = (CDbl(count) / CDbl(totalValue)) * 100
     End Sub
 
     Public Sub New(ByVal nameValue As String, ByVal percentValue As Double)

@@ -68,7 +68,7 @@ Partial Public Class ReportBuilder2
                     ' Success maps indexes to error labels and Failure maps them to option
                     ' labels. Any other kind adds nothing and keeps looping. The stored value
                     ' is always token 4 of the reply.
-                    Select Case CType(iMibFileType, ResultKind)
+                    Select Case iMibFileType
                         Case ResultKind.Success
                             ' Dictionary.Add throws on a repeated key, so two values giving
                             ' the same label reset the whole result.

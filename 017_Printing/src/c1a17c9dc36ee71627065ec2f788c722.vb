@@ -225,7 +225,7 @@ Public Class PercentageReport
 				              (ValueKinds.[Enum].NotSupported, Nothing))
 			Else
 				If dctColorKey Is Nothing Then
-					Entries.Add(CType(Nothing, String), _
+					Entries.Add(Nothing, _
 					            CacheEntry.cdfaa81ddf495cf2107d542da566add2a _
 					              (ValueKinds.[Enum].NotSupported, Math.Round(Decimal.Parse(level), 1)))
 				Else
