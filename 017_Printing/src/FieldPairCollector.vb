@@ -26,7 +26,7 @@ Public Class FieldPairCollector
             True, _
             False, _
             False, _
-            CType(0, ValueKinds.Enum))
+            ValueKinds.Enum.None)
 
         ' Maps the raw reply to Yes, No or a table text. The third case maps to empty, which
         ' suppresses the cache entry below.
@@ -52,7 +52,7 @@ Public Class FieldPairCollector
             False, _
             True, _
             False, _
-            CType(0, ValueKinds.Enum))
+            ValueKinds.Enum.None)
 
         ' Both parts must be non-empty. An empty description would leave only the prefix as
         ' key, and an empty status has nothing to report.

@@ -113,28 +113,28 @@ Partial Public Class PageFetcher
     ''' </summary>
     Public Sub ComputeRemainingValues(ByVal pageText As String, ByRef totalValue As String, ByRef firstPartValue As String, ByRef secondPartValue As String, ByRef otherValue1 As String, ByRef otherValue2 As String, ByRef otherValue3 As String, ByRef otherValue4 As String, ByRef otherValue5 As String)
         Try
-            totalValue = CStr(FindMatchingValue(101, pageText))
-            firstPartValue = CStr(FindMatchingValue(108, pageText))
-            secondPartValue = CStr(FindMatchingValue(125, pageText))
+            totalValue = CStr(FindMatchingValue(PrimaryLimit, pageText))
+            firstPartValue = CStr(FindMatchingValue(SecondaryLimit, pageText))
+            secondPartValue = CStr(FindMatchingValue(TertiaryLimit, pageText))
             ' Each fallback lookup runs only while the counter is still blank or equal to the
             ' sentinel from string 4414.
             If totalValue.Trim = "" Or totalValue.Trim = StringTable.GetString(4414) Then
-                totalValue = CStr(APSY(101, pageText))
+                totalValue = CStr(APSY(PrimaryLimit, pageText))
             End If
             If firstPartValue.Trim = "" Or firstPartValue.Trim = StringTable.GetString(4414) Then
-                firstPartValue = CStr(APSY(108, pageText))
+                firstPartValue = CStr(APSY(SecondaryLimit, pageText))
             End If
             If secondPartValue.Trim = "" Or secondPartValue.Trim = StringTable.GetString(4414) Then
-                secondPartValue = CStr(APSY(125, pageText))
+                secondPartValue = CStr(APSY(TertiaryLimit, pageText))
             End If
             If totalValue.Trim = "" Or totalValue.Trim = StringTable.GetString(4414) Then
-                totalValue = CStr(APSZ(101, pageText))
+                totalValue = CStr(APSZ(PrimaryLimit, pageText))
             End If
             If firstPartValue.Trim = "" Or firstPartValue.Trim = StringTable.GetString(4414) Then
-                firstPartValue = CStr(APSZ(108, pageText))
+                firstPartValue = CStr(APSZ(SecondaryLimit, pageText))
             End If
             If secondPartValue.Trim = "" Or secondPartValue.Trim = StringTable.GetString(4414) Then
-                secondPartValue = CStr(APSZ(125, pageText))
+                secondPartValue = CStr(APSZ(TertiaryLimit, pageText))
             End If
             If (totalValue.Trim = "" Or totalValue.Trim = StringTable.GetString(4414)) And (firstPartValue.Trim <> "" And firstPartValue.Trim <> StringTable.GetString(4414)) And (secondPartValue.Trim <> "" And secondPartValue.Trim <> StringTable.GetString(4414)) Then
                 ' Val treats non-numeric text as 0 in these sums.

@@ -24,7 +24,7 @@ Public Class ParameterResolver
             True, _
             False, _
             False, _
-            CType(0, ValueKinds.Enum))
+            ValueKinds.Enum.None)
     End Sub
 
 #End Region

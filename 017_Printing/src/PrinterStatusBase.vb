@@ -82,7 +82,7 @@ Public Class PrinterStatusBase
                     True, _
                     False, _
                     False, _
-                    CType(0, ValueKinds.Enum))
+                    ValueKinds.Enum.None)
 
                 Dim width As Integer? = _
                     resolver.ce1fda039adb546ca37c54a9b02b5fb55 _
@@ -94,7 +94,7 @@ Public Class PrinterStatusBase
                     False, _
                     True, _
                     False, _
-                    CType(0, ValueKinds.Enum))
+                    ValueKinds.Enum.None)
 
                 Dim length As Integer? = _
                     resolver.ce1fda039adb546ca37c54a9b02b5fb55 _
@@ -106,7 +106,7 @@ Public Class PrinterStatusBase
                     True, _
                     False, _
                     False, _
-                    CType(0, ValueKinds.Enum))
+                    ValueKinds.Enum.None)
 
                 ' Width and length are stored only together with a recognised unit. For
                 ' example, units 3 with width 100 and length 150 stores LabelDimensionUnits =
@@ -139,7 +139,7 @@ Public Class PrinterStatusBase
                     False, _
                     False, _
                     False, _
-                    CType(0, ValueKinds.Enum))
+                    ValueKinds.Enum.None)
 
                 Dim ribbonStatus As Integer? = _
                     resolver.ce1fda039adb546ca37c54a9b02b5fb55 _
@@ -151,7 +151,7 @@ Public Class PrinterStatusBase
                     False, _
                     False, _
                     False, _
-                    CType(0, ValueKinds.Enum))
+                    ValueKinds.Enum.None)
 
                 ' Both readings must be present, yet each name is checked and stored on its
                 ' own. A known transfer type is therefore kept even when the ribbon value has
@@ -186,7 +186,7 @@ Public Class PrinterStatusBase
                     False, _
                     False, _
                     False, _
-                    CType(0, ValueKinds.Enum))
+                    ValueKinds.Enum.None)
                 ' A stock type value outside 1 to 6 has no enum name and stores nothing.
                 If stockType.HasValue Then
                     Dim stockTypeName As String = _
@@ -237,7 +237,7 @@ Public Class PrinterStatusBase
            True, _
            False, _
            False, _
-           CType(0, ValueKinds.Enum))
+           ValueKinds.Enum.None)
 
             Dim counterValue As Integer? = _
             resolver.ce1fda039adb546ca37c54a9b02b5fb55 _
@@ -249,7 +249,7 @@ Public Class PrinterStatusBase
             False, _
             True, _
             False, _
-            CType(0, ValueKinds.Enum))
+            ValueKinds.Enum.None)
 
             ' The key carries the unit name in upper case. For example, a unit reply of 3 with
             ' a value of 1500 stores ThermalMediaUnit_METERS = 1500.

@@ -44,8 +44,8 @@ Partial Public Class ReportBuilder2
             ' When the resolved status is Partial, the timeout is raised to at least 60000 and
             ' a larger value is left alone. For example, 30000 becomes 60000 and 90000 stays
             ' 90000. Any other status returns the timeout exactly as passed in.
-            If timeout < 60000 Then
-                timeout = 60000
+            If timeout < StatusResolver.DefaultTimeoutMs Then
+                timeout = StatusResolver.DefaultTimeoutMs
             End If
         End If
 

@@ -43,7 +43,7 @@ Public Class ReportSectionBase
                 True, _
                 False, _
                 False, _
-                CType(0, ValueKinds.Enum))
+                ValueKinds.Enum.None)
             ' A missing or empty reply adds no key at all, so consumers see an absent label
             ' rather than a blank one.
             If Not String.IsNullOrEmpty(label) Then
@@ -75,7 +75,7 @@ Public Class ReportSectionBase
                 True, _
                 False, _
                 False, _
-                CType(0, ValueKinds.Enum))
+                ValueKinds.Enum.None)
             ' Same rule as the first label: nothing is stored for an empty reply.
             If Not String.IsNullOrEmpty(label) Then
                 Cache.Add( _
@@ -106,7 +106,7 @@ Public Class ReportSectionBase
                 True, _
                 False, _
                 False, _
-                CType(0, ValueKinds.Enum))
+                ValueKinds.Enum.None)
             ' Rounded up to whole kilobytes, so a partial kilobyte still counts. For example,
             ' 3000 gives 2.93 and is stored as 3, while 1024 stays 1. The stored value is the
             ' Double from Math.Ceiling.

@@ -66,7 +66,7 @@ Namespace Global.DalmeBex.DCA.ScanEngine.Network
             _DiscoverWaitTime = i_WaitTime
             ' Only discovery uses the caller's wait time. Every read after discovery starts from
             ' this fixed 60000 ms.
-            _WaitTime = 60000
+            _WaitTime = StatusResolver.DefaultTimeoutMs
 
             _DiscoverSNMPRetries = SNMPRetries
             ' Full reads retry once. The caller's retry count applies only to discovery.
