@@ -115,8 +115,8 @@ Public Class PrimaryPairSource
 
             ' On failure TryParse leaves 0, so an unreadable count is skipped by the positive
             ' checks below.
-            Dim result3 As Boolean = Int32.TryParse(Cache(StringTable.Lookup(32160)), doubleSidedScanCount)
-            Dim result4 As Boolean = Int32.TryParse(Cache(StringTable.Lookup(32294)), singleSidedScanCount)
+            Int32.TryParse(Cache(StringTable.Lookup(32160)), doubleSidedScanCount)
+            Int32.TryParse(Cache(StringTable.Lookup(32294)), singleSidedScanCount)
 
             ' A two-sided sheet counts as two pages. For example, 100 two-sided plus 50 one-sided
             ' gives 250.

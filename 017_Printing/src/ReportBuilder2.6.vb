@@ -36,9 +36,7 @@ Partial Public Class ReportBuilder2 : Implements IDisposable
         Try
             Dim macWithColons As String = _nameService.GetDeviceInfo(sIP)
 
-            Dim mac As String = _nameService.ExtractDelimitedField(macWithColons)
-
-            Return mac
+            Return _nameService.ExtractDelimitedField(macWithColons)
         Catch ex As Exception
             Return ""
         End Try
@@ -47,8 +45,7 @@ Partial Public Class ReportBuilder2 : Implements IDisposable
     Public Function ValidateInput(ByVal sIP As String) As String
         Try
             Dim macWithColons As String = _nameService.GetDeviceInfo(sIP)
-            Dim mac As String = ""
-            Return mac
+            Return ""
 
         Catch ex As Exception
             Return ""
@@ -76,9 +73,7 @@ Partial Public Class ReportBuilder2 : Implements IDisposable
         Try
             If InStr(sOID, StringTable.GetString(75768)) > 0 Then
                 Dim searchstring As String = StringTable.GetString(75768)
-                Dim OID As String = ExtractAfter(sOID, searchstring)
-
-                Return OID
+                Return ExtractAfter(sOID, searchstring)
             Else
                 Return ""
             End If
@@ -92,9 +87,7 @@ Partial Public Class ReportBuilder2 : Implements IDisposable
         Try
             If InStr(sOID, StringTable.GetString(75775)) > 0 Then
                 Dim searchstring As String = StringTable.GetString(75775)
-                Dim OID As String = ExtractAfter(sOID, searchstring)
-
-                Return OID
+                Return ExtractAfter(sOID, searchstring)
             Else
                 Return ""
             End If
@@ -119,9 +112,7 @@ Partial Public Class ReportBuilder2 : Implements IDisposable
             ' test.
             If intBubble > 0 Or intProcom > 0 Or intHP > 0 Or intEpson > 0 Then
                 Dim searchstring As String = StringTable.GetString(75782)
-                Dim OID As String = ExtractAfter(sOID, searchstring)
-
-                Return OID
+                Return ExtractAfter(sOID, searchstring)
             End If
 
             Return sOID

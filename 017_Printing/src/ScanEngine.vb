@@ -99,7 +99,7 @@ Public Class ErrorCodeParser2
             Dim firstOid As String = baseOid & StringTable.GetString(4409)
             ' When parsing fails, firstResult stays 0. No code maps 0, so nothing is added for
             ' this read.
-            Dim parsed As Boolean = Integer.TryParse(client.GetValue(address, firstOid, community, port, flag1, flag2, flag3, flag4, valueType), firstResult)
+            Integer.TryParse(client.GetValue(address, firstOid, community, port, flag1, flag2, flag3, flag4, valueType), firstResult)
             If (codeMap.ContainsKey(firstResult)) Then
                 Cache.Add(StringTable.GetString(10463), codeMap(firstResult))
             End If
@@ -112,7 +112,7 @@ Public Class ErrorCodeParser2
             flag3 = False
             valueType = Nothing
             Dim secondOid As String = baseOid & StringTable.GetString(4395)
-            Dim parsed2 As Boolean = Integer.TryParse(client.GetValue(address, secondOid, community, port, flag1, flag2, flag3, flag4, valueType), secondResult)
+            Integer.TryParse(client.GetValue(address, secondOid, community, port, flag1, flag2, flag3, flag4, valueType), secondResult)
             If (codeMap.ContainsKey(secondResult)) Then
                 Cache.Add(StringTable.GetString(10492), codeMap(secondResult))
             End If

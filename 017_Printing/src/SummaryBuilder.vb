@@ -56,7 +56,7 @@ Public Class SummaryBuilder
 	''' </summary>
 	Private Function ParseInt(ByVal Value As String) As Integer
 		Dim nResult As Integer = 0
-		Dim bParsed As Boolean = Integer.TryParse(Value, nResult)
+		Integer.TryParse(Value, nResult)
 		Return nResult
 	End Function
 

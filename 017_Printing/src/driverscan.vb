@@ -63,8 +63,7 @@ Public Class TokenParameterSet
     If value.Contains(StringTable.Get(35317)) Then
       ' Only the text between the first and second '=' is kept: "a=b=c" gives "b". Every
       ' occurrence of the second string-table text is then removed.
-      value = value.Split("="c)(1).Replace(StringTable.Get(35320), "")
-      Return value
+      Return value.Split("="c)(1).Replace(StringTable.Get(35320), "")
     Else
       Return value
     End If
