@@ -5,16 +5,16 @@ Public Class HeaderDefaults
     ''' </summary>
     Public Entries As New Dictionary(Of String, CacheEntry)(StringComparer.CurrentCultureIgnoreCase)
 
-    Public Sub New(ByVal snmpString As String, ByVal version As String, ByVal port As Integer, ByRef QueryClient As ValueResolver)
+    Public Sub New(ByVal address As String, ByVal community As String, ByVal port As Integer, ByRef QueryClient As ValueResolver)
 
-        AddFirstValue(StringTable.GetString(38015), QueryClient.GetSnmpTable(snmpString, StringTable.GetString(38038), version, port, True, False))
-        AddFirstValue(StringTable.GetString(38089), QueryClient.GetSnmpTable(snmpString, StringTable.GetString(38116), version, port, True, False))
-        AddFirstValue(StringTable.GetString(38167), QueryClient.GetSnmpTable(snmpString, StringTable.GetString(38196), version, port, True, False))
-        AddFirstValue(StringTable.GetString(38247), QueryClient.GetSnmpTable(snmpString, StringTable.GetString(38280), version, port, True, False))
-        AddFirstValue(StringTable.GetString(38331), QueryClient.GetSnmpTable(snmpString, StringTable.GetString(38336), version, port, True, False))
-        AddFirstValue(StringTable.GetString(26999), QueryClient.GetSnmpTable(snmpString, StringTable.GetString(38389), version, port, True, False))
-        AddFirstValue(StringTable.GetString(38440), QueryClient.GetSnmpTable(snmpString, StringTable.GetString(38449), version, port, True, False))
-        AddFirstValue(StringTable.GetString(38500), QueryClient.GetSnmpTable(snmpString, StringTable.GetString(38513), version, port, True, False))
+        AddFirstValue(StringTable.GetString(38015), QueryClient.GetSnmpTable(address, StringTable.GetString(38038), community, port, True, False))
+        AddFirstValue(StringTable.GetString(38089), QueryClient.GetSnmpTable(address, StringTable.GetString(38116), community, port, True, False))
+        AddFirstValue(StringTable.GetString(38167), QueryClient.GetSnmpTable(address, StringTable.GetString(38196), community, port, True, False))
+        AddFirstValue(StringTable.GetString(38247), QueryClient.GetSnmpTable(address, StringTable.GetString(38280), community, port, True, False))
+        AddFirstValue(StringTable.GetString(38331), QueryClient.GetSnmpTable(address, StringTable.GetString(38336), community, port, True, False))
+        AddFirstValue(StringTable.GetString(26999), QueryClient.GetSnmpTable(address, StringTable.GetString(38389), community, port, True, False))
+        AddFirstValue(StringTable.GetString(38440), QueryClient.GetSnmpTable(address, StringTable.GetString(38449), community, port, True, False))
+        AddFirstValue(StringTable.GetString(38500), QueryClient.GetSnmpTable(address, StringTable.GetString(38513), community, port, True, False))
     End Sub
 
     ''' <summary>

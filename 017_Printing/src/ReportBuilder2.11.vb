@@ -21,7 +21,7 @@ Partial Public Class ReportBuilder2
     ''' <param name="majorVersion">The combination of letter and number indicating the version of the OID set to use.</param>
     ''' <param name="useLongTimeout">Indicates whether a longer timeout should be used.</param>
     ''' <returns>A formatted string containing the MIB data resulting from the query.</returns>
-    Private Function BuildSummary(ByVal privateString As String, ByVal ipAddress As String, _
+    Private Function BuildSummary(ByVal ipAddress As String, ByVal privateString As String, _
         ByVal targetPort As Integer, ByVal majorVersion As String, ByVal useLongTimeout As Boolean) As String
 
         Dim result As String = ""
@@ -38,16 +38,16 @@ Partial Public Class ReportBuilder2
         ' inside the loop returns the lines appended up to that point.
         Try
             'Get black pages total. This is common to all OID sets.
-            Dim blackTotal = Parser.QueryValue(privateString, StringTable.GetString(82972), ipAddress, targetPort, False, True, False, False, Nothing)
+            Dim blackTotal = Parser.QueryValue(ipAddress, StringTable.GetString(82972), privateString, targetPort, False, True, False, False, Nothing)
             'Get production black pages total. This is common to all OID sets.
-            Dim productionBlackTotal = Parser.QueryValue(privateString, StringTable.GetString(40220), ipAddress, targetPort, False, True, False, False, Nothing)
+            Dim productionBlackTotal = Parser.QueryValue(ipAddress, StringTable.GetString(40220), privateString, targetPort, False, True, False, False, Nothing)
             'Get color pages total. Found under both older and newer OID sets, but in a different location.
-            Dim colorTotal = Parser.QueryValue(privateString, StringTable.GetString(83041), ipAddress, targetPort, False, True, False, False, Nothing)
+            Dim colorTotal = Parser.QueryValue(ipAddress, StringTable.GetString(83041), privateString, targetPort, False, True, False, False, Nothing)
             'Get production color pages total. Found under both older and newer OID sets, but in a different location.
-            Dim productionColorTotal = Parser.QueryValue(privateString, StringTable.GetString(83110), ipAddress, targetPort, False, True, False, False, Nothing)
+            Dim productionColorTotal = Parser.QueryValue(ipAddress, StringTable.GetString(83110), privateString, targetPort, False, True, False, False, Nothing)
 
             'Get optional color pages total.
-            Dim optionalColorTotal = Parser.QueryValue(privateString, StringTable.GetString(83179), ipAddress, targetPort, False, True, False, False, Nothing)
+            Dim optionalColorTotal = Parser.QueryValue(ipAddress, StringTable.GetString(83179), privateString, targetPort, False, True, False, False, Nothing)
 
             ' Readings are stored as returned, even when empty. The loop below filters them
             ' out.
@@ -73,7 +73,7 @@ Partial Public Class ReportBuilder2
                 values.Entry(prefix & StringTable.GetString(215)) = Val(colorTotal) + Val(optionalColorTotal)
             End If
             'Get total sheets.
-            values.Entry(StringTable.GetString(19600)) = Val(Parser.QueryValue(privateString, StringTable.GetString(17205), ipAddress, targetPort, False, False, False, False, Nothing))
+            values.Entry(StringTable.GetString(19600)) = Val(Parser.QueryValue(ipAddress, StringTable.GetString(17205), privateString, targetPort, False, False, False, False, Nothing))
 
             ' Entries that are empty or equal the placeholder value are left out. Total sheets
             ' passes through Val, so an empty reply still shows as 0.

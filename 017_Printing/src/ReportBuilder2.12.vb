@@ -6,7 +6,7 @@ Partial Public Class ReportBuilder2
     ''' <summary>
     ''' Gets device counts (SNMP)
     ''' </summary>
-    Private Function ReadCounters(ByVal _community_id As String, ByVal community As String, ByVal version As Integer, ByVal mfg As String, doCalculations As Boolean) As String
+    Private Function ReadCounters(ByVal ipAddress As String, ByVal community As String, ByVal version As Integer, ByVal mfg As String, doCalculations As Boolean) As String
         ' Returns the counters as one text list of key, separator, value and terminator
         ' entries. An empty string means nothing was read, or a failure happened before any
         ' entry was added.
@@ -26,31 +26,31 @@ Partial Public Class ReportBuilder2
             ' string. This branch reads a fixed set of counters directly and skips every
             ' derivation below.
             If mfg.Contains(StringTable.GetString(83378)) Then
-                temp_count.Value(StringTable.GetString(19600)) = Parser.GetValue(_community_id, StringTable.GetString(83403), community, version, False, True, False, False, ValueKinds.[Enum].None)
-                temp_count.Value(StringTable.GetString(19664)) = Parser.GetValue(_community_id, StringTable.GetString(83110), community, version, False, True, False, False, ValueKinds.[Enum].None)
-                temp_count.Value(StringTable.GetString(30900)) = Parser.GetValue(_community_id, StringTable.GetString(83179), community, version, False, True, False, False, ValueKinds.[Enum].None)
-                temp_count.Value(StringTable.GetString(21115)) = Parser.GetValue(_community_id, StringTable.GetString(82972), community, version, False, True, False, False, ValueKinds.[Enum].None)
-                temp_count.Value(StringTable.GetString(19631)) = Parser.GetValue(_community_id, StringTable.GetString(83041), community, version, False, True, False, False, ValueKinds.[Enum].None)
-                temp_count.Value(StringTable.GetString(83316)) = Parser.GetValue(_community_id, StringTable.GetString(83472), community, version, False, True, False, False, ValueKinds.[Enum].None)
-                temp_count.Value(StringTable.GetString(21211)) = Parser.GetValue(_community_id, StringTable.GetString(83541), community, version, False, True, False, False, ValueKinds.[Enum].None)
-                temp_count.Value(StringTable.GetString(83281)) = Parser.GetValue(_community_id, StringTable.GetString(83610), community, version, False, True, False, False, ValueKinds.[Enum].None)
-                temp_count.Value(StringTable.GetString(83248)) = Parser.GetValue(_community_id, StringTable.GetString(83679), community, version, False, True, False, False, ValueKinds.[Enum].None)
-                temp_count.Value(StringTable.GetString(21312)) = Parser.GetValue(_community_id, StringTable.GetString(83750), community, version, False, True, False, False, ValueKinds.[Enum].None)
-                temp_count.Value(StringTable.GetString(33762)) = Parser.GetValue(_community_id, StringTable.GetString(83821), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                temp_count.Value(StringTable.GetString(19600)) = Parser.GetValue(ipAddress, StringTable.GetString(83403), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                temp_count.Value(StringTable.GetString(19664)) = Parser.GetValue(ipAddress, StringTable.GetString(83110), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                temp_count.Value(StringTable.GetString(30900)) = Parser.GetValue(ipAddress, StringTable.GetString(83179), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                temp_count.Value(StringTable.GetString(21115)) = Parser.GetValue(ipAddress, StringTable.GetString(82972), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                temp_count.Value(StringTable.GetString(19631)) = Parser.GetValue(ipAddress, StringTable.GetString(83041), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                temp_count.Value(StringTable.GetString(83316)) = Parser.GetValue(ipAddress, StringTable.GetString(83472), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                temp_count.Value(StringTable.GetString(21211)) = Parser.GetValue(ipAddress, StringTable.GetString(83541), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                temp_count.Value(StringTable.GetString(83281)) = Parser.GetValue(ipAddress, StringTable.GetString(83610), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                temp_count.Value(StringTable.GetString(83248)) = Parser.GetValue(ipAddress, StringTable.GetString(83679), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                temp_count.Value(StringTable.GetString(21312)) = Parser.GetValue(ipAddress, StringTable.GetString(83750), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                temp_count.Value(StringTable.GetString(33762)) = Parser.GetValue(ipAddress, StringTable.GetString(83821), community, version, False, True, False, False, ValueKinds.[Enum].None)
             Else
                 If ExceptionLists.RicohExceptions IsNot Nothing Then
                     If ExceptionLists.RicohExceptions.Contains(mfg.Trim()) Then
                         ' Devices on this exception list return BuildSummary's text unchanged.
                         ' The readers, the derivations and the output loop below do not run
                         ' for them.
-                        Return BuildSummary(_community_id, community, version, mfg.Trim(), doCalculations)
+                        Return BuildSummary(ipAddress, community, version, mfg.Trim(), doCalculations)
                     End If
                 End If
 
                 ' Readers run in order, and a later reader replaces a key set by an earlier
                 ' one. Null and empty values are skipped, so a reader with no data never
                 ' clears a value already found.
-                For Each kvp As KeyValuePair(Of String, String) In New ReportLoader(_community_id, community, version, Parser).Cache
+                For Each kvp As KeyValuePair(Of String, String) In New ReportLoader(ipAddress, community, version, Parser).Cache
                     If kvp.Value IsNot Nothing Then
                         If kvp.Value <> "" Then
                             temp_count.Value(kvp.Key) = kvp.Value
@@ -58,7 +58,7 @@ Partial Public Class ReportBuilder2
                     End If
                 Next
 
-                For Each kvp As KeyValuePair(Of String, String) In New MetadataLoader(_community_id, community, version, Parser, mfg).Cache
+                For Each kvp As KeyValuePair(Of String, String) In New MetadataLoader(ipAddress, community, version, Parser, mfg).Cache
                     If kvp.Value IsNot Nothing Then
                         If kvp.Value <> "" Then
                             temp_count.Value(kvp.Key) = kvp.Value
@@ -70,7 +70,7 @@ Partial Public Class ReportBuilder2
                 ' counts as not on the list.
                 Dim isScanFax As Boolean = ExceptionLists.ScanFaxExceptions IsNot Nothing AndAlso ExceptionLists.ScanFaxExceptions.Contains(mfg.Trim())
 
-                For Each kvp As KeyValuePair(Of String, String) In New FaxCounterReader(_community_id, community, version, Parser, isScanFax).Results
+                For Each kvp As KeyValuePair(Of String, String) In New FaxCounterReader(ipAddress, community, version, Parser, isScanFax).Results
                     If kvp.Value IsNot Nothing Then
                         If kvp.Value <> "" Then
                             temp_count.Value(kvp.Key) = kvp.Value
@@ -78,7 +78,7 @@ Partial Public Class ReportBuilder2
                     End If
                 Next
 
-                For Each kvp As KeyValuePair(Of String, String) In New SummaryBuilder(_community_id, community, version, Parser).Results
+                For Each kvp As KeyValuePair(Of String, String) In New SummaryBuilder(ipAddress, community, version, Parser).Results
                     If kvp.Value IsNot Nothing Then
                         If kvp.Value <> "" Then
                             temp_count.Value(kvp.Key) = kvp.Value
@@ -88,24 +88,24 @@ Partial Public Class ReportBuilder2
 
                 ' This assignment always replaces any value the readers stored under this key,
                 ' even when the reply is empty.
-                temp_count.Value(StringTable.GetString(19600)) = Parser.GetValue(_community_id, StringTable.GetString(83892), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                temp_count.Value(StringTable.GetString(19600)) = Parser.GetValue(ipAddress, StringTable.GetString(83892), community, version, False, True, False, False, ValueKinds.[Enum].None)
                 If String.IsNullOrEmpty(temp_count.Value(StringTable.GetString(19600))) Then
                     ' Val keeps only the leading number of the reply, so "1234 pages" becomes
                     ' 1234 and non-numeric text becomes 0.
-                    temp_count.Value(StringTable.GetString(19600)) = Val(Parser.GetValue(_community_id, StringTable.GetString(17205), community, version, False, False, False, False, ValueKinds.[Enum].None))
+                    temp_count.Value(StringTable.GetString(19600)) = Val(Parser.GetValue(ipAddress, StringTable.GetString(17205), community, version, False, False, False, False, ValueKinds.[Enum].None))
                 End If
 
                 If ExceptionLists.ToshibaExceptions IsNot Nothing Then
                     If ExceptionLists.ToshibaExceptions.Contains(mfg.Trim()) Then
                         ' These direct reads replace reader values unconditionally. An empty
                         ' reply here clears what a reader found.
-                        temp_count.Value(StringTable.GetString(19664)) = Parser.GetValue(_community_id, StringTable.GetString(83959), community, version, False, True, False, False, ValueKinds.[Enum].None)
-                        temp_count.Value(StringTable.GetString(83316)) = Parser.GetValue(_community_id, StringTable.GetString(84040), community, version, False, True, False, False, ValueKinds.[Enum].None)
-                        temp_count.Value(StringTable.GetString(19631)) = Parser.GetValue(_community_id, StringTable.GetString(84121), community, version, False, True, False, False, ValueKinds.[Enum].None)
-                        temp_count.Value(StringTable.GetString(83248)) = Parser.GetValue(_community_id, StringTable.GetString(84202), community, version, False, True, False, False, ValueKinds.[Enum].None)
-                        temp_count.Value(StringTable.GetString(83281)) = Parser.GetValue(_community_id, StringTable.GetString(84283), community, version, False, True, False, False, ValueKinds.[Enum].None)
-                        Dim faxBlackValue As String = Parser.GetValue(_community_id, StringTable.GetString(84364), community, version, False, True, False, False, ValueKinds.[Enum].None)
-                        Dim blackLargeValue As String = Parser.GetValue(_community_id, StringTable.GetString(84441), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                        temp_count.Value(StringTable.GetString(19664)) = Parser.GetValue(ipAddress, StringTable.GetString(83959), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                        temp_count.Value(StringTable.GetString(83316)) = Parser.GetValue(ipAddress, StringTable.GetString(84040), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                        temp_count.Value(StringTable.GetString(19631)) = Parser.GetValue(ipAddress, StringTable.GetString(84121), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                        temp_count.Value(StringTable.GetString(83248)) = Parser.GetValue(ipAddress, StringTable.GetString(84202), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                        temp_count.Value(StringTable.GetString(83281)) = Parser.GetValue(ipAddress, StringTable.GetString(84283), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                        Dim faxBlackValue As String = Parser.GetValue(ipAddress, StringTable.GetString(84364), community, version, False, True, False, False, ValueKinds.[Enum].None)
+                        Dim blackLargeValue As String = Parser.GetValue(ipAddress, StringTable.GetString(84441), community, version, False, True, False, False, ValueKinds.[Enum].None)
                         temp_count.Value(StringTable.GetString(33762)) = faxBlackValue
                         temp_count.Value(StringTable.GetString(34013)) = blackLargeValue
                     End If

@@ -3,19 +3,19 @@ Partial Public Class ReportBuilder2
 
 
 #Region "Retrieve Device MIB Data"
-    Public Function CollectValues(ByVal snmpCommunity As String, ByVal addr As String, ByVal snmpPort As Integer, ByVal snmpVersion As String, ByVal displayValues As Boolean) As String
+    Public Function CollectValues(ByVal addr As String, ByVal snmpCommunity As String, ByVal snmpPort As Integer, ByVal snmpVersion As String, ByVal displayValues As Boolean) As String
 
         Dim retVal As String = ""
         Dim values As New PropertyBag(Of String)
 
         Try
 
-            values.Setting(StringTable.GetString(33675)) = Parser.GetValue(snmpCommunity, StringTable.GetString(30939), addr, snmpPort, False, True, False, False, ValueKinds.[Enum].VT_NONE)
-            values.Setting(StringTable.GetString(33586)) = Parser.GetValue(snmpCommunity, StringTable.GetString(30823), addr, snmpPort, False, True, False, False, ValueKinds.[Enum].VT_NONE)
-            values.Setting(StringTable.GetString(109952)) = Parser.GetValue(snmpCommunity, StringTable.GetString(110005), addr, snmpPort, False, True, False, False, ValueKinds.[Enum].VT_NONE)
-            values.Setting(StringTable.GetString(110082)) = Parser.GetValue(snmpCommunity, StringTable.GetString(110159), addr, snmpPort, False, True, False, False, ValueKinds.[Enum].VT_NONE)
-            values.Setting(StringTable.GetString(110236)) = Parser.GetValue(snmpCommunity, StringTable.GetString(110291), addr, snmpPort, False, True, False, False, ValueKinds.[Enum].VT_NONE)
-            values.Setting(StringTable.GetString(110368)) = Parser.GetValue(snmpCommunity, StringTable.GetString(110447), addr, snmpPort, False, True, False, False, ValueKinds.[Enum].VT_NONE)
+            values.Setting(StringTable.GetString(33675)) = Parser.GetValue(addr, StringTable.GetString(30939), snmpCommunity, snmpPort, False, True, False, False, ValueKinds.[Enum].VT_NONE)
+            values.Setting(StringTable.GetString(33586)) = Parser.GetValue(addr, StringTable.GetString(30823), snmpCommunity, snmpPort, False, True, False, False, ValueKinds.[Enum].VT_NONE)
+            values.Setting(StringTable.GetString(109952)) = Parser.GetValue(addr, StringTable.GetString(110005), snmpCommunity, snmpPort, False, True, False, False, ValueKinds.[Enum].VT_NONE)
+            values.Setting(StringTable.GetString(110082)) = Parser.GetValue(addr, StringTable.GetString(110159), snmpCommunity, snmpPort, False, True, False, False, ValueKinds.[Enum].VT_NONE)
+            values.Setting(StringTable.GetString(110236)) = Parser.GetValue(addr, StringTable.GetString(110291), snmpCommunity, snmpPort, False, True, False, False, ValueKinds.[Enum].VT_NONE)
+            values.Setting(StringTable.GetString(110368)) = Parser.GetValue(addr, StringTable.GetString(110447), snmpCommunity, snmpPort, False, True, False, False, ValueKinds.[Enum].VT_NONE)
 
             ' Only non-empty values that differ from the placeholder text are written, each as
             ' key, separator, value and terminator.
@@ -37,14 +37,14 @@ Partial Public Class ReportBuilder2
 #End Region
 
 #Region "Private Functions"
-    Private Function BuildEntries(ByVal snmpCommunity As String, ByVal addr As String, ByVal snmpPort As Integer) As String
+    Private Function BuildEntries(ByVal addr As String, ByVal snmpCommunity As String, ByVal snmpPort As Integer) As String
 
         Dim retVal As String = ""
         Dim entries As New Dictionary(Of String, CacheEntry)
 
         Try
 
-            For Each entry As KeyValuePair(Of String, CacheEntry) In New HeaderDefaults(snmpCommunity, addr, snmpPort, Parser).Entries
+            For Each entry As KeyValuePair(Of String, CacheEntry) In New HeaderDefaults(addr, snmpCommunity, snmpPort, Parser).Entries
                 ' Every header key gets the same prefix; a duplicate prefixed key throws and
                 ' empties the whole result.
                 entries.Add(StringTable.GetString(20550) & entry.Key, entry.Value)
@@ -53,7 +53,7 @@ Partial Public Class ReportBuilder2
             ' Queries the value directly when the header entry is absent, has no kind, or is zero
             ' or negative.
             If Not entries.ContainsKey(StringTable.GetString(19600)) OrElse entries(StringTable.GetString(19600)).Kind = ValueKinds.[Enum].VT_NONE OrElse entries(StringTable.GetString(19600)).Value <= 0 Then
-                entries(StringTable.GetString(19600)) = CacheEntry.Create(Parser.GetValue(snmpCommunity, StringTable.GetString(17205), addr, snmpPort, False, True, False, False, ValueKinds.[Enum].VT_NONE), False)
+                entries(StringTable.GetString(19600)) = CacheEntry.Create(Parser.GetValue(addr, StringTable.GetString(17205), snmpCommunity, snmpPort, False, True, False, False, ValueKinds.[Enum].VT_NONE), False)
             End If
 
             For Each item As KeyValuePair(Of String, CacheEntry) In entries

@@ -7,16 +7,16 @@ Public Class ReportLoader
 	Private m_Resolver As ValueResolver
 	Private m_DeviceIndex As Integer
 
-	Public Sub New(ByVal Community As String, ByVal IPAddress As String, ByVal Port As Integer, ByRef ProxyServer As ValueResolver)
-		MyBase.New(ProxyServer)
+	Public Sub New(ByVal IPAddress As String, ByVal Community As String, ByVal Port As Integer, ByRef Resolver As ValueResolver)
+		MyBase.New(Resolver)
 		m_Community = Community
 		m_IPAddress = IPAddress
 		m_Port = Port
-		m_Resolver = ProxyServer
+		m_Resolver = Resolver
 
 		' The device index is read once here. FindIndex compares table values against it, so
 		' it must be set before the two lookups below.
-		m_DeviceIndex = CInt(ProxyServer.GetValue(Community, StringTable.GetString(17205), IPAddress, Port, False, False, False, False, Nothing))
+		m_DeviceIndex = CInt(Resolver.GetValue(IPAddress, StringTable.GetString(17205), Community, Port, False, False, False, False, Nothing))
 
 		Dim strCombined As String = GetCombinedValue()
 		' Only non-empty results go into Cache, so a failed or unmatched lookup leaves its key
@@ -35,7 +35,7 @@ Public Class ReportLoader
 		Dim strOID As String = BaseOID
 		While strOID.Contains(BaseOID)
 			Dim nValue As Integer
-			Dim values As List(Of String) = New List(Of String)(Reader.GetValue(m_Community, strOID, m_IPAddress, m_Port, False, False, True, False, Nothing).Split(ControlChars.Tab))
+			Dim values As List(Of String) = New List(Of String)(Reader.GetValue(m_IPAddress, strOID, m_Community, m_Port, False, False, True, False, Nothing).Split(ControlChars.Tab))
 			' Only the last tab-separated field of the reply is compared. Replies that are not
 			' numeric are passed over.
 			If Integer.TryParse(values(values.Count - 1), nValue) Then
@@ -57,8 +57,8 @@ Public Class ReportLoader
 			' nIndex equals the device index on a match, so a device index of zero or less
 			' also yields an empty result.
 			If nIndex > 0 Then
-				Dim strFirst As String = Reader.GetValue(m_Community, StringTable.GetString(16952) & strIndex, m_IPAddress, m_Port, False, False, False, False, Nothing)
-				strSecond = Reader.GetValue(m_Community, StringTable.GetString(17015) & strIndex, m_IPAddress, m_Port, False, False, False, False, Nothing)
+				Dim strFirst As String = Reader.GetValue(m_IPAddress, StringTable.GetString(16952) & strIndex, m_Community, m_Port, False, False, False, False, Nothing)
+				strSecond = Reader.GetValue(m_IPAddress, StringTable.GetString(17015) & strIndex, m_Community, m_Port, False, False, False, False, Nothing)
 				Return strFirst & StringTable.GetString(17078) & strSecond
 			End If
 		Catch
@@ -72,7 +72,7 @@ Public Class ReportLoader
 			Dim nIndex As Integer = FindIndex(StringTable.GetString(17081), strIndex)
 			Dim strValue As String = ""
 			If nIndex > 0 Then
-				strValue = Reader.GetValue(m_Community, StringTable.GetString(17142) & strIndex, m_IPAddress, m_Port, False, False, False, False, Nothing)
+				strValue = Reader.GetValue(m_IPAddress, StringTable.GetString(17142) & strIndex, m_Community, m_Port, False, False, False, False, Nothing)
 			End If
 			Return strValue
 		Catch

@@ -9,17 +9,17 @@ Public Class SummaryBuilder
 
 #Region "Constructors"
 
-	Public Sub New(ByVal Community As String, ByVal IPAddress As String, ByVal Port As Integer, ByRef ProxySrv As ValueResolver)
+	Public Sub New(ByVal IPAddress As String, ByVal Community As String, ByVal Port As Integer, ByRef Resolver As ValueResolver)
 		Results = New Dictionary(Of String, String)
 
 		' Keys are added with Add, so all nine key strings must be distinct. A repeated key
 		' throws ArgumentException.
-		Results.Add(StringTable.GetString(17316), ProxySrv.GetValue(Community, StringTable.GetString(17379), IPAddress, Port, False, True, False, False, Nothing))
-		Results.Add(StringTable.GetString(17446), ProxySrv.GetValue(Community, StringTable.GetString(17509), IPAddress, Port, False, True, False, False, Nothing))
-		Results.Add(StringTable.GetString(17576), ProxySrv.GetValue(Community, StringTable.GetString(17639), IPAddress, Port, False, True, False, False, Nothing))
-		Results.Add(StringTable.GetString(17706), ProxySrv.GetValue(Community, StringTable.GetString(17771), IPAddress, Port, False, True, False, False, Nothing))
-		Results.Add(StringTable.GetString(17838), ProxySrv.GetValue(Community, StringTable.GetString(17903), IPAddress, Port, False, True, False, False, Nothing))
-		Results.Add(StringTable.GetString(17970), ProxySrv.GetValue(Community, StringTable.GetString(18035), IPAddress, Port, False, True, False, False, Nothing))
+		Results.Add(StringTable.GetString(17316), Resolver.GetValue(IPAddress, StringTable.GetString(17379), Community, Port, False, True, False, False, Nothing))
+		Results.Add(StringTable.GetString(17446), Resolver.GetValue(IPAddress, StringTable.GetString(17509), Community, Port, False, True, False, False, Nothing))
+		Results.Add(StringTable.GetString(17576), Resolver.GetValue(IPAddress, StringTable.GetString(17639), Community, Port, False, True, False, False, Nothing))
+		Results.Add(StringTable.GetString(17706), Resolver.GetValue(IPAddress, StringTable.GetString(17771), Community, Port, False, True, False, False, Nothing))
+		Results.Add(StringTable.GetString(17838), Resolver.GetValue(IPAddress, StringTable.GetString(17903), Community, Port, False, True, False, False, Nothing))
+		Results.Add(StringTable.GetString(17970), Resolver.GetValue(IPAddress, StringTable.GetString(18035), Community, Port, False, True, False, False, Nothing))
 
 		' Each total is added only when both of its counters are non-null. The pairs are first
 		' with fourth, second with fifth, and third with sixth.

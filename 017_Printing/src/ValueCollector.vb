@@ -5,15 +5,15 @@ Public Class ValueCollector
     ''' </summary>
     Public Entries As New Dictionary(Of String, CacheEntry)(StringComparer.CurrentCultureIgnoreCase)
 
-    Public Sub New(ByVal snmpString As String, ByVal version As String, ByVal port As Integer, ByRef QueryClient As ValueResolver)
+    Public Sub New(ByVal address As String, ByVal community As String, ByVal port As Integer, ByRef QueryClient As ValueResolver)
 
-        AddValue(StringTable.GetString(30096), QueryClient.GetSnmpValue(snmpString, StringTable.GetString(37772), version, port, False, True, False, False, ValueKinds.[Enum].None))
+        AddValue(StringTable.GetString(30096), QueryClient.GetSnmpValue(address, StringTable.GetString(37772), community, port, False, True, False, False, ValueKinds.[Enum].None))
 
-        AddValue(StringTable.GetString(37823), QueryClient.GetSnmpValue(snmpString, StringTable.GetString(37836), version, port, False, True, False, False, ValueKinds.[Enum].None))
+        AddValue(StringTable.GetString(37823), QueryClient.GetSnmpValue(address, StringTable.GetString(37836), community, port, False, True, False, False, ValueKinds.[Enum].None))
 
-        AddValue(StringTable.GetString(37887), QueryClient.GetSnmpValue(snmpString, StringTable.GetString(37896), version, port, False, True, False, False, ValueKinds.[Enum].None))
+        AddValue(StringTable.GetString(37887), QueryClient.GetSnmpValue(address, StringTable.GetString(37896), community, port, False, True, False, False, ValueKinds.[Enum].None))
 
-        AddValue(StringTable.GetString(37949), QueryClient.GetSnmpValue(snmpString, StringTable.GetString(37962), version, port, False, True, False, False, ValueKinds.[Enum].None))
+        AddValue(StringTable.GetString(37949), QueryClient.GetSnmpValue(address, StringTable.GetString(37962), community, port, False, True, False, False, ValueKinds.[Enum].None))
     End Sub
 
     ''' <summary>
