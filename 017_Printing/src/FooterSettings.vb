@@ -5,19 +5,19 @@
 Public Class FooterSettings
     Inherits RecordParser
 
-    Sub New(ByVal startIndex As String, ByVal cultureCode As String, ByVal counterLimit As Integer, ByRef walker As ValueResolver)
+    Sub New(ByVal address As String, ByVal community As String, ByVal port As Integer, ByRef resolver As ValueResolver)
 
-        MyBase.New(walker)
+        MyBase.New(resolver)
 
-        Cache.Add(StringTable.GetString(42035), walker.getValue(startIndex, StringTable.GetString(42070), cultureCode, counterLimit, False, False, False, False, Nothing))
-        Cache.Add(StringTable.GetString(42129), walker.getValue(startIndex, StringTable.GetString(42166), cultureCode, counterLimit, False, False, False, False, Nothing))
+        Cache.Add(StringTable.GetString(42035), resolver.getValue(address, StringTable.GetString(42070), community, port, False, False, False, False, Nothing))
+        Cache.Add(StringTable.GetString(42129), resolver.getValue(address, StringTable.GetString(42166), community, port, False, False, False, False, Nothing))
 
-        Cache.Add(StringTable.GetString(42225), walker.getValue(startIndex, StringTable.GetString(42246), cultureCode, counterLimit, False, False, False, False, Nothing))
-        Cache.Add(StringTable.GetString(42305), walker.getValue(startIndex, StringTable.GetString(42346), cultureCode, counterLimit, False, False, False, False, Nothing))
-        Cache.Add(StringTable.GetString(42405), walker.getValue(startIndex, StringTable.GetString(42444), cultureCode, counterLimit, False, False, False, False, Nothing))
+        Cache.Add(StringTable.GetString(42225), resolver.getValue(address, StringTable.GetString(42246), community, port, False, False, False, False, Nothing))
+        Cache.Add(StringTable.GetString(42305), resolver.getValue(address, StringTable.GetString(42346), community, port, False, False, False, False, Nothing))
+        Cache.Add(StringTable.GetString(42405), resolver.getValue(address, StringTable.GetString(42444), community, port, False, False, False, False, Nothing))
 
-        Cache.Add(StringTable.GetString(42503), walker.getValue(startIndex, StringTable.GetString(42540), cultureCode, counterLimit, False, False, False, False, Nothing))
-        Cache.Add(StringTable.GetString(42599), walker.getValue(startIndex, StringTable.GetString(42636), cultureCode, counterLimit, False, False, False, False, Nothing))
+        Cache.Add(StringTable.GetString(42503), resolver.getValue(address, StringTable.GetString(42540), community, port, False, False, False, False, Nothing))
+        Cache.Add(StringTable.GetString(42599), resolver.getValue(address, StringTable.GetString(42636), community, port, False, False, False, False, Nothing))
 
     End Sub
 

@@ -4,12 +4,12 @@
 Public Class HeaderSettings
     Inherits RecordParser
 
-    Sub New(ByVal startIndex As String, ByVal cultureCode As String, ByVal counterLimit As Integer, ByRef walker As ValueResolver)
+    Sub New(ByVal address As String, ByVal community As String, ByVal port As Integer, ByRef resolver As ValueResolver)
 
-        MyBase.New(walker)
+        MyBase.New(resolver)
 
-        Cache.Add(StringTable.GetString(40625), walker.getValue(startIndex, StringTable.GetString(41921), cultureCode, counterLimit, False, False, False, False, Nothing))
-        Cache.Add(StringTable.GetString(2982), walker.getValue(startIndex, StringTable.GetString(41978), cultureCode, counterLimit, False, False, False, False, Nothing))
+        Cache.Add(StringTable.GetString(40625), resolver.getValue(address, StringTable.GetString(41921), community, port, False, False, False, False, Nothing))
+        Cache.Add(StringTable.GetString(2982), resolver.getValue(address, StringTable.GetString(41978), community, port, False, False, False, False, Nothing))
 
     End Sub
 

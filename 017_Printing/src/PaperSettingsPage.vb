@@ -4,19 +4,19 @@
 Public Class PaperSettingsPage
     Inherits RecordParser
 
-    Private _startIndex As String
-    Private _cultureCode As String
-    Private _counterLimit As Integer
+    Private _address As String
+    Private _community As String
+    Private _port As Integer
 
-    Sub New(ByVal startIndex As String, ByVal cultureCode As String, ByVal counterLimit As Integer, ByRef walker As ValueResolver)
+    Sub New(ByVal address As String, ByVal community As String, ByVal port As Integer, ByRef resolver As ValueResolver)
 
-        MyBase.New(walker)
+        MyBase.New(resolver)
 
-        _startIndex = startIndex
-        _cultureCode = cultureCode
-        _counterLimit = counterLimit
+        _address = address
+        _community = community
+        _port = port
 
-        Cache.Add(StringTable.GetString(169), walker.getValue(startIndex, StringTable.GetString(41479), cultureCode, counterLimit, False, False, False, False, Nothing))
+        Cache.Add(StringTable.GetString(169), resolver.getValue(address, StringTable.GetString(41479), community, port, False, False, False, False, Nothing))
 
         LoadPaperCounts()
 
@@ -24,7 +24,7 @@ Public Class PaperSettingsPage
 
     Private Sub LoadPaperCounts()
 
-        Dim table As Dictionary(Of String, String) = Reader.getTableEx(_startIndex, StringTable.GetString(41395), _cultureCode, _counterLimit, False, False)
+        Dim table As Dictionary(Of String, String) = Reader.getTableEx(_address, StringTable.GetString(41395), _community, _port, False, False)
 
         Dim i As Integer
 

@@ -4,18 +4,18 @@ Partial Public Class ReportBuilder2
 
 #Region "Private Functions"
 
-    Private Function ResolveByType(ByVal strValue As String, ByVal lngAgent As Long, ByVal strIP As String, ByVal strOIDCode As String, ByVal intTimeOut As Integer) As String
+    Private Function ResolveByType(ByVal strValue As String, ByVal lngAgent As Long, ByVal strIP As String, ByVal strCommunity As String, ByVal intTimeOut As Integer) As String
         ResolveByType = ""
         Try
             If strValue.ToUpper.IndexOf(StringTable.GetMsg(68215)) >= 0 Then
                 Return ExtractExtension(strValue)
             End If
             If lngAgent = 253 Then
-                ResolveByType = Parser.strSNMPDataLookupString(strIP, StringTable.GetMsg(72720), strOIDCode, intTimeOut, False, False, False, False, ValueKinds.[Enum].enNone)
+                ResolveByType = Parser.strSNMPDataLookupString(strIP, StringTable.GetMsg(72720), strCommunity, intTimeOut, False, False, False, False, ValueKinds.[Enum].enNone)
             ElseIf lngAgent = 23 Then
-                ResolveByType = Parser.strSNMPDataLookupString(strIP, StringTable.GetMsg(72781), strOIDCode, intTimeOut, False, False, False, False, ValueKinds.[Enum].enNone)
+                ResolveByType = Parser.strSNMPDataLookupString(strIP, StringTable.GetMsg(72781), strCommunity, intTimeOut, False, False, False, False, ValueKinds.[Enum].enNone)
             ElseIf lngAgent = 236 Then
-                ResolveByType = Parser.strSNMPDataLookupString(strIP, StringTable.GetMsg(72781), strOIDCode, intTimeOut, False, False, False, False, ValueKinds.[Enum].enNone)
+                ResolveByType = Parser.strSNMPDataLookupString(strIP, StringTable.GetMsg(72781), strCommunity, intTimeOut, False, False, False, False, ValueKinds.[Enum].enNone)
             End If
         Catch
             ResolveByType = ""
@@ -23,10 +23,10 @@ Partial Public Class ReportBuilder2
 
     End Function
 
-    Private Function ValidateFileName(ByVal strIP As String, ByVal strOIDCode As String, ByVal intTimeOut As Integer) As String
+    Private Function ValidateFileName(ByVal strIP As String, ByVal strCommunity As String, ByVal intTimeOut As Integer) As String
         Dim strResult As String = ""
         Try
-            strResult = Parser.strSNMPDataLookupString(strIP, StringTable.GetMsg(72842), strOIDCode, intTimeOut, False, False, False, False, ValueKinds.[Enum].enNone)
+            strResult = Parser.strSNMPDataLookupString(strIP, StringTable.GetMsg(72842), strCommunity, intTimeOut, False, False, False, False, ValueKinds.[Enum].enNone)
             For k As Integer = 0 To strResult.Length - 1
 
                 ' Only codes 48 to 90 are kept, which are digits, some punctuation and uppercase
@@ -102,12 +102,12 @@ Partial Public Class ReportBuilder2
         Return strResult.TrimEnd(";"c)
     End Function
 
-    Public Function ReadNumericValue(ByVal strByteOrder As String, ByVal strOIDCode As String) As String
+    Public Function ReadNumericValue(ByVal strByteOrder As String, ByVal strCommunity As String) As String
         ReadNumericValue = ""
         Try
             Dim objWalkItems As ResultItem
             'read SNMP bytes
-            objWalkItems = Parser.objSnmpGetBytes(StringTable.GetMsg(73019), strOIDCode)
+            objWalkItems = Parser.objSnmpGetBytes(StringTable.GetMsg(73019), strCommunity)
             Dim lngInteger As Long = 0
             Dim bytValues As Byte() = objWalkItems.bytSnmpBytes
 

@@ -8,7 +8,7 @@ Partial Public Class ReportBuilder2
     ''' discards everything built so far and returns empty text. Entries already added to Statuses
     ''' are not removed.
     ''' </summary>
-    Public Function RenderReport(ByVal candidateAddress As String, ByVal candidateDeviceType As String, ByVal candidateHid As String, _
+    Public Function RenderReport(ByVal candidateAddress As String, ByVal candidateDeviceType As String, ByVal candidateCommunity As String, _
            ByVal candidatePort As Integer, ByVal candidateModel As String, ByVal candidateSysDescr As String, _
            ByVal candidateConnectionType As String) As String
 
@@ -98,78 +98,78 @@ Partial Public Class ReportBuilder2
                 End If
             End If
             'Assign
-            Dim lResultVendorModel As String = GetResultVendorAndModel(candidateAddress, candidateHid, candidatePort, candidateDeviceType)
+            Dim lResultVendorModel As String = GetResultVendorAndModel(candidateAddress, candidateCommunity, candidatePort, candidateDeviceType)
             xResultXML &= StringTable.GetString(76331) & lResultVendorModel.Trim & StringTable.GetString(23677)
             xResultXML &= StringTable.GetString(76384) & Channel.HostName & StringTable.GetString(23677)
             ' This is read before the branch because the 43287 branch may replace it, and the
             ' value is appended after the branch.
-            Dim lModelName As String = Parser.ReadValue(candidateAddress, StringTable.GetString(76443), candidateHid, candidatePort, False, False, False, False, ValueKinds.[Enum].Default)
+            Dim lModelName As String = Parser.ReadValue(candidateAddress, StringTable.GetString(76443), candidateCommunity, candidatePort, False, False, False, False, ValueKinds.[Enum].Default)
             ' Case labels are compared against the trimmed, upper-cased type, so they must be
             ' stored that way. A type with no matching label adds no vendor block, but the common
             ' fragments below are still appended.
             Select Case Trim(UCase(candidateDeviceType))
                 Case StringTable.GetString(68199)
-                    xResultXML &= BuildReportText(candidateAddress, candidateHid, candidatePort, candidateModel, lIsNetworkPrinter)
-                    xResultXML &= BuildValueSummary(candidateHid)
-                    xResultXML &= CollectEntries(candidateAddress, candidateHid, candidatePort)
+                    xResultXML &= BuildReportText(candidateAddress, candidateCommunity, candidatePort, candidateModel, lIsNetworkPrinter)
+                    xResultXML &= BuildValueSummary(candidateCommunity)
+                    xResultXML &= CollectEntries(candidateAddress, candidateCommunity, candidatePort)
                 Case StringTable.GetString(67512)
-                    xResultXML &= StringTable.GetString(76491) & GetOwnVendorXML(candidateAddress, candidateHid, candidatePort) & StringTable.GetString(23677)
-                    xResultXML &= Get_BackupPrinterStatusXML(candidateAddress, _port, lIsNetworkPrinter, candidateHid, candidatePort)
-                    xResultXML &= StringTable.GetString(76526) & DeviceTypeResolver.GetDeviceTypeName(candidateAddress, candidateHid, candidatePort, Parser) & StringTable.GetString(23677)
+                    xResultXML &= StringTable.GetString(76491) & GetOwnVendorXML(candidateAddress, candidateCommunity, candidatePort) & StringTable.GetString(23677)
+                    xResultXML &= Get_BackupPrinterStatusXML(candidateAddress, _port, lIsNetworkPrinter, candidateCommunity, candidatePort)
+                    xResultXML &= StringTable.GetString(76526) & DeviceTypeResolver.GetDeviceTypeName(candidateAddress, candidateCommunity, candidatePort, Parser) & StringTable.GetString(23677)
                 Case StringTable.GetString(70891)
-                    xResultXML &= GetVendorXeroxXML(candidateAddress, candidateHid, candidatePort)
+                    xResultXML &= GetVendorXeroxXML(candidateAddress, candidateCommunity, candidatePort)
                 Case StringTable.GetString(70155)
-                    xResultXML &= ReadCounters(candidateAddress, candidateHid, candidatePort, candidateModel, lIsNetworkPrinter)
+                    xResultXML &= ReadCounters(candidateAddress, candidateCommunity, candidatePort, candidateModel, lIsNetworkPrinter)
                 Case StringTable.GetString(68545)
-                    xResultXML &= BuildMeterReport(candidateAddress, candidateHid, candidatePort, candidateModel, lIsNetworkPrinter)
-                    xResultXML &= GetExtraCountersXML(candidateAddress, candidateHid, candidatePort)
+                    xResultXML &= BuildMeterReport(candidateAddress, candidateCommunity, candidatePort, candidateModel, lIsNetworkPrinter)
+                    xResultXML &= GetExtraCountersXML(candidateAddress, candidateCommunity, candidatePort)
                 Case StringTable.GetString(68204), StringTable.GetString(68215)
-                    xResultXML &= FindFirstMatch(candidateAddress, candidateHid, Nothing)
-                    xResultXML &= BuildPatternReport(candidateAddress, candidateHid, candidatePort)
+                    xResultXML &= FindFirstMatch(candidateAddress, candidateCommunity, Nothing)
+                    xResultXML &= BuildPatternReport(candidateAddress, candidateCommunity, candidatePort)
                 Case StringTable.GetString(73101)
-                    Dim lSerialXml As String = ResolveValue(candidateAddress, candidateHid, candidatePort)
+                    Dim lSerialXml As String = ResolveValue(candidateAddress, candidateCommunity, candidatePort)
                     If Not lSerialXml.Trim = "" Then
                         xResultXML &= StringTable.GetString(76581) & lSerialXml & StringTable.GetString(23677)
                     End If
-                    xResultXML &= GetVendorOkiXML(candidateAddress, candidateHid, candidatePort, candidateModel)
+                    xResultXML &= GetVendorOkiXML(candidateAddress, candidateCommunity, candidatePort, candidateModel)
                 Case StringTable.GetString(70861)
                     ' Models the validator accepts use MeterSummary. All others fall back to
                     ' BuildSummary. FlattenPairs runs in both cases.
                     Dim summary As MeterSummary
                     If TextValidator.IsSupportedModel(candidateModel) Then
-                        summary = New MeterSummary(_isExtended, candidateModel, lIsNetworkPrinter, Parser, candidateHid)
+                        summary = New MeterSummary(_isExtended, candidateModel, lIsNetworkPrinter, Parser, candidateCommunity)
                         xResultXML &= summary.BuildReport()
                     Else
-                        xResultXML &= BuildSummary(candidateAddress, candidateHid, candidatePort, candidateDeviceType, candidateModel, lIsNetworkPrinter)
+                        xResultXML &= BuildSummary(candidateAddress, candidateCommunity, candidatePort, candidateDeviceType, candidateModel, lIsNetworkPrinter)
                     End If
-                    xResultXML &= FlattenPairs(candidateAddress, candidateHid, candidatePort)
+                    xResultXML &= FlattenPairs(candidateAddress, candidateCommunity, candidatePort)
                 Case StringTable.GetString(69995), StringTable.GetString(73110)
-                    Dim printer As New LinePrinter(_isExtended, candidateModel, lIsNetworkPrinter, candidateAddress, _commandRunner, Parser, candidateHid)
+                    Dim printer As New LinePrinter(_isExtended, candidateModel, lIsNetworkPrinter, candidateAddress, _commandRunner, Parser, candidateCommunity)
                     xResultXML &= printer.BuildReport()
                 Case StringTable.GetString(70140)
-                    xResultXML &= BuildSummary(candidateAddress, candidateHid, candidatePort, candidateModel)
+                    xResultXML &= BuildSummary(candidateAddress, candidateCommunity, candidatePort, candidateModel)
                     If lIsClusterContainer Then
-                        xResultXML &= CollectValues(candidateAddress, candidateHid, candidatePort, candidateModel, lIsNetworkPrinter)
+                        xResultXML &= CollectValues(candidateAddress, candidateCommunity, candidatePort, candidateModel, lIsNetworkPrinter)
                     End If
                 Case StringTable.GetString(68587)
-                    xResultXML &= GetVendorOkiXML(candidateAddress, candidateHid, candidatePort, candidateModel)
+                    xResultXML &= GetVendorOkiXML(candidateAddress, candidateCommunity, candidatePort, candidateModel)
                 Case StringTable.GetString(73132)
-                    xResultXML &= BuildSummary2(candidateAddress, candidateHid, candidatePort, candidateModel, lIsNetworkPrinter)
+                    xResultXML &= BuildSummary2(candidateAddress, candidateCommunity, candidatePort, candidateModel, lIsNetworkPrinter)
                 Case StringTable.GetString(72650)
-                    xResultXML &= BuildReport(candidateAddress, candidateHid, candidatePort, candidateModel, lIsNetworkPrinter, lResultVendorModel)
+                    xResultXML &= BuildReport(candidateAddress, candidateCommunity, candidatePort, candidateModel, lIsNetworkPrinter, lResultVendorModel)
                 Case StringTable.GetString(68082)
-                    xResultXML &= BuildSettingsString(candidateAddress, candidateHid, candidatePort, candidateModel, lIsNetworkPrinter)
+                    xResultXML &= BuildSettingsString(candidateAddress, candidateCommunity, candidatePort, candidateModel, lIsNetworkPrinter)
                 Case StringTable.GetString(70906)
-                    xResultXML &= GetAlternateVendorXML(candidateAddress, candidateHid, candidatePort, candidateModel)
+                    xResultXML &= GetAlternateVendorXML(candidateAddress, candidateCommunity, candidatePort, candidateModel)
                 Case StringTable.GetString(70170)
-                    xResultXML &= GetVendorXML_OCE(candidateAddress, candidateHid, candidatePort, candidateModel)
+                    xResultXML &= GetVendorXML_OCE(candidateAddress, candidateCommunity, candidatePort, candidateModel)
                 Case StringTable.GetString(26844)
-                    xResultXML &= BuildSettings(candidateAddress, candidateHid, candidatePort, candidateModel, lIsNetworkPrinter, lIsDedicatedNetworkPrinter)
-                    xResultXML &= BuildParameterText(candidateAddress, candidateHid, candidatePort)
+                    xResultXML &= BuildSettings(candidateAddress, candidateCommunity, candidatePort, candidateModel, lIsNetworkPrinter, lIsDedicatedNetworkPrinter)
+                    xResultXML &= BuildParameterText(candidateAddress, candidateCommunity, candidatePort)
                 Case StringTable.GetString(68574)
-                    xResultXML &= CollectFields(candidateAddress, candidateHid, candidatePort, candidateModel)
-                    xResultXML &= CollectCookies(candidateAddress, candidateHid, candidatePort)
-                    Dim lResult As String = Parser.ReadValue(candidateAddress, StringTable.GetString(76604), candidateHid, candidatePort, False, True, False, False, ValueKinds.[Enum].Default)
+                    xResultXML &= CollectFields(candidateAddress, candidateCommunity, candidatePort, candidateModel)
+                    xResultXML &= CollectCookies(candidateAddress, candidateCommunity, candidatePort)
+                    Dim lResult As String = Parser.ReadValue(candidateAddress, StringTable.GetString(76604), candidateCommunity, candidatePort, False, True, False, False, ValueKinds.[Enum].Default)
                     ' The status is recorded only when the value was actually read, keeping
                     ' Statuses in step with the emitted fragment.
                     If Not String.IsNullOrEmpty(lResult) Then
@@ -177,19 +177,19 @@ Partial Public Class ReportBuilder2
                         Statuses.Add(StringTable.GetString(76740), ValueKinds.[Enum].Alternate)
                     End If
                 Case StringTable.GetString(76478)
-                    xResultXML &= CollectSettings(candidateAddress, candidateHid, candidatePort, candidateModel)
+                    xResultXML &= CollectSettings(candidateAddress, candidateCommunity, candidatePort, candidateModel)
                 Case StringTable.GetString(43287)
-                    xResultXML &= CollectHeaders(candidateAddress, candidateHid, candidatePort)
+                    xResultXML &= CollectHeaders(candidateAddress, candidateCommunity, candidatePort)
                     ' The alternate read is tried only when the first model name needs a retry and
                     ' the model supports it. It replaces the value appended after the branch.
                     If ValueChecks.NeedsRetry(lModelName) Then
                         If FileChecks.SupportsAlternateModel(candidateModel) Then
-                            lModelName = Parser.ReadValue(candidateAddress, StringTable.GetString(76811), candidateHid, candidatePort, False, False, False, False, ValueKinds.[Enum].Default)
+                            lModelName = Parser.ReadValue(candidateAddress, StringTable.GetString(76811), candidateCommunity, candidatePort, False, False, False, False, ValueKinds.[Enum].Default)
                         End If
                     End If
                     Dim lIsExtendedModel As Boolean = FileChecks.IsExtendedModel(candidateModel)
                     If lIsExtendedModel OrElse FileChecks.IsBasicModel(candidateModel) Then
-                        Dim records As New Global.Printing.PageRequest(candidateModel, lIsExtendedModel, New ReaderCallbacks.ValueGetter(AddressOf Parser.GetValue), New ReaderCallbacks.CountGetter(AddressOf Parser.GetCount), candidateHid)
+                        Dim records As New Global.Printing.PageRequest(candidateModel, lIsExtendedModel, New ReaderCallbacks.ValueGetter(AddressOf Parser.GetValue), New ReaderCallbacks.CountGetter(AddressOf Parser.GetCount), candidateCommunity)
                         For Each item As ReportItem In records.GetItems()
                             ' Each item must be both a FieldEntry and a Reading(Of String). Any
                             ' other item throws InvalidCastException, and the whole report becomes
@@ -199,11 +199,11 @@ Partial Public Class ReportBuilder2
                         Next
                     End If
                 Case StringTable.GetString(70915)
-                    xResultXML &= BuildEntries(candidateAddress, candidateHid, candidatePort)
+                    xResultXML &= BuildEntries(candidateAddress, candidateCommunity, candidatePort)
             End Select
 
             ' The trailing readers receive the corrected device type, not the one passed in.
-            Dim lSerialNbr As String = ReadPrinterValue(candidateAddress, candidateDeviceType, candidateHid, candidatePort)
+            Dim lSerialNbr As String = ReadPrinterValue(candidateAddress, candidateDeviceType, candidateCommunity, candidatePort)
             If Not (lSerialNbr Is Nothing) Then
                 If Not lSerialNbr.Trim = "" Then
                     xResultXML &= StringTable.GetString(76874) & lSerialNbr & StringTable.GetString(23677)
@@ -211,7 +211,7 @@ Partial Public Class ReportBuilder2
             End If
             ' CInt on a Boolean gives -1 for True and 0 for False, so the callee receives -1 or 0,
             ' not 1 or 0.
-            Dim lOEMCode As String = RunQuery(candidateAddress, candidateDeviceType, candidateHid, candidatePort, CInt(lIsNetworkPrinter))
+            Dim lOEMCode As String = RunQuery(candidateAddress, candidateDeviceType, candidateCommunity, candidatePort, CInt(lIsNetworkPrinter))
             If Not lOEMCode Is Nothing Then
                 If Not lOEMCode.Trim = "" Then
                     ' This fragment is appended exactly as returned, without the prefix and suffix
@@ -233,55 +233,55 @@ Partial Public Class ReportBuilder2
             ' The arguments are ordered (address, hid, port, type), while the later call uses
             ' (address, type, hid, port). The overload is chosen by parameter types, so swapping
             ' hid and type binds to the other method.
-            Dim lLeasedIP As String = ResolveValue(candidateAddress, candidateHid, candidatePort, candidateDeviceType)
+            Dim lLeasedIP As String = ResolveValue(candidateAddress, candidateCommunity, candidatePort, candidateDeviceType)
             If Not lLeasedIP Is Nothing Then
                 If Not lLeasedIP.Trim = "" Then
                     xResultXML &= StringTable.GetString(76969) & lLeasedIP.Trim & StringTable.GetString(23677)
                 End If
             End If
-            Dim lFaxIP As String = FormatRecords(candidateAddress, candidateDeviceType, candidateHid, candidatePort)
+            Dim lFaxIP As String = FormatRecords(candidateAddress, candidateDeviceType, candidateCommunity, candidatePort)
             If Not lFaxIP Is Nothing Then
                 If Not lFaxIP.Trim = "" Then
                     xResultXML &= lFaxIP
                 End If
             End If
 
-            Dim lMediaXml As String = BuildMediaSummary(candidateAddress, candidateHid, candidatePort, candidateDeviceType)
+            Dim lMediaXml As String = BuildMediaSummary(candidateAddress, candidateCommunity, candidatePort, candidateDeviceType)
             If Not lMediaXml Is Nothing Then
                 If Not lMediaXml.Trim = "" Then
                     xResultXML &= lMediaXml
                 End If
             End If
 
-            Dim lStatusXml As String = GetDeviceStatusXML(candidateAddress, candidateDeviceType, lIsNetworkPrinter, candidateHid, candidateModel, candidatePort)
+            Dim lStatusXml As String = GetDeviceStatusXML(candidateAddress, candidateDeviceType, lIsNetworkPrinter, candidateCommunity, candidateModel, candidatePort)
             If Not lStatusXml Is Nothing Then
                 If Not lStatusXml.Trim = "" Then
                     xResultXML &= lStatusXml
                 End If
             End If
 
-            Dim lDetailsXml As String = GetDeviceDetailsXML(candidateAddress, candidateDeviceType, candidateHid, candidateModel, candidatePort)
+            Dim lDetailsXml As String = GetDeviceDetailsXML(candidateAddress, candidateDeviceType, candidateCommunity, candidateModel, candidatePort)
             If Not lDetailsXml Is Nothing Then
                 If Not lDetailsXml.Trim = "" Then
                     xResultXML &= lDetailsXml
                 End If
             End If
 
-            Dim lFormattedXml As String = FormatValue(candidateAddress, candidateDeviceType, candidateHid, candidateModel, candidatePort)
+            Dim lFormattedXml As String = FormatValue(candidateAddress, candidateDeviceType, candidateCommunity, candidateModel, candidatePort)
             If Not lFormattedXml Is Nothing Then
                 If Not lFormattedXml.Trim = "" Then
                     xResultXML &= lFormattedXml
                 End If
             End If
 
-            Dim lResolvedXml As String = ResolveValue(candidateAddress, candidateDeviceType, candidateHid, candidatePort)
+            Dim lResolvedXml As String = ResolveValue(candidateAddress, candidateDeviceType, candidateCommunity, candidatePort)
             If Not lResolvedXml Is Nothing Then
                 If Not lResolvedXml.Trim = "" Then
                     xResultXML &= lResolvedXml
                 End If
             End If
 
-            Dim lUID As CacheEntry = RequestHandler.HandleRequest(candidateAddress, candidateHid, candidatePort, Parser)
+            Dim lUID As CacheEntry = RequestHandler.HandleRequest(candidateAddress, candidateCommunity, candidatePort, Parser)
             ' The status is recorded before the fragment, and both are added only when the entry
             ' has text.
             If Not String.IsNullOrEmpty(CacheEntry.GetText(lUID)) Then

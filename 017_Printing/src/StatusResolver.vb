@@ -17,7 +17,7 @@ Public Class StatusResolver
     ''' gives Failed/Missing, and the three known replies give Failed with Empty, Valid or
     ''' Partial. Any other reply gives Success/Invalid.
     ''' </summary>
-    Public Shared Function ResolveStatus(ByVal ipaddress As String, ByVal subnetmask As String, ByVal networkTimeout As Integer, ByRef scan As ValueResolver) As CacheEntry
+    Public Shared Function ResolveStatus(ByVal ipaddress As String, ByVal community As String, ByVal networkTimeout As Integer, ByRef scan As ValueResolver) As CacheEntry
 
         Dim sStatus As String
         Dim result As CacheEntry
@@ -28,7 +28,7 @@ Public Class StatusResolver
         Dim status1 As Boolean = False
         Dim status2 As Boolean = False
         Dim connecterror As ValueKinds.[Enum] = ValueKinds.[Enum].Success
-        sStatus = scan.IsInService(ipaddress, status, subnetmask, networkTimeout, cancel, connectTo, status1, status2, connecterror)
+        sStatus = scan.IsInService(ipaddress, status, community, networkTimeout, cancel, connectTo, status1, status2, connecterror)
 
         ' With status2 forced to True, each test below amounts to its own condition, whatever
         ' IsInService set it to.
