@@ -29,7 +29,7 @@ Partial Public Class ReportBuilder2
                         End If
                     Next
                     If found Then
-                        _pageCached = True
+                        _isHPSNMPProxy = True
                         result = New PageFetcher.ParseResult(Parser.GetValue(host, StringTable.GetString(70083), community, port, False, False, False, False, Nothing)).Text
                         kind = ""
                     End If

@@ -143,7 +143,7 @@ Partial Public Class ReportBuilder2
         Dim addresses() As String = {StringTable.GetString(8596) & host & StringTable.GetString(92646)}
         Try
             For Each address As String In addresses
-                result = _commandRunner.DownloadTextWithHeaders(address, True)
+                result = _pageFetcher.DownloadTextWithHeaders(address, True)
                 If result.Trim() <> "" Then
                     Exit For
                 End If

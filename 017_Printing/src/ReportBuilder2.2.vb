@@ -83,19 +83,19 @@ Partial Public Class ReportBuilder2
                     ' The status pages are fetched only when the table produced no attributes.
                     ' Both pages append to the same result, the first page before the second.
                     If (attributes.Count = 0) Then
-                        page = _commandRunner.DownloadText(StringTable.GetString(8596) & ipAddress & StringTable.GetString(68409))
+                        page = _pageFetcher.DownloadText(StringTable.GetString(8596) & ipAddress & StringTable.GetString(68409))
                         If (page.Trim() <> "") Then
-                            _commandRunner.ParseRecords(page, Nothing, Nothing, result)
+                            _pageFetcher.ParseRecords(page, Nothing, Nothing, result)
                         End If
-                        page = _commandRunner.DownloadText(StringTable.GetString(8596) & ipAddress & StringTable.GetString(68516))
+                        page = _pageFetcher.DownloadText(StringTable.GetString(8596) & ipAddress & StringTable.GetString(68516))
                         If (page.Trim() <> "") Then
-                            _commandRunner.ParseLegacyRecords(page, Nothing, Nothing, result)
+                            _pageFetcher.ParseLegacyRecords(page, Nothing, Nothing, result)
                         End If
                     End If
                 Case StringTable.GetString(68545)
-                    page = _commandRunner.DownloadText(StringTable.GetString(8596) & ipAddress & StringTable.GetString(69402))
+                    page = _pageFetcher.DownloadText(StringTable.GetString(8596) & ipAddress & StringTable.GetString(69402))
                     If (page.Trim() <> "") Then
-                        _commandRunner.ParseStatus(page, result)
+                        _pageFetcher.ParseStatus(page, result)
                     End If
                 Case StringTable.GetString(68574)
                     attributes = New Dictionary(Of String, String)

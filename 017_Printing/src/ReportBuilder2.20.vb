@@ -202,21 +202,21 @@ Partial Public Class ReportBuilder2
                 ' Both pages are fetched in order. Each fill step re-checks its value, so the
                 ' second page is used only for values still empty or the sentinel after the first.
                 For Each url In pageUrls
-                    pageText = _commandRunner.DownloadText(url)
+                    pageText = _pageFetcher.DownloadText(url)
                     If values.Item(StringTable.GetString(19600)) = "" Then
                         If Not pageText.Trim = "" Then
-                            _commandRunner.ComputeDifference(pageText, values.Item(StringTable.GetString(19600)), Nothing, Nothing, Nothing)
+                            _pageFetcher.ComputeDifference(pageText, values.Item(StringTable.GetString(19600)), Nothing, Nothing, Nothing)
                         End If
                     End If
                     If values.Item(StringTable.GetString(30900)) = "" Or values.Item(StringTable.GetString(30900)) = StringTable.GetString(4414) Then
                         If Not pageText.Trim = "" Then
-                            _commandRunner.ComputeDifference(pageText, Nothing,
+                            _pageFetcher.ComputeDifference(pageText, Nothing,
                                     values.Item(StringTable.GetString(30900)), Nothing, Nothing)
                         End If
                     End If
                     If includeDuplex Then
                         If values.Item(StringTable.GetString(19664)) = "" OrElse IsNothing(values.Item(StringTable.GetString(19664))) Then
-                            If Not pageText.Trim = "" Then _commandRunner.ComputeDifference(pageText, Nothing, Nothing, values.Item(StringTable.GetString(19664)), Nothing)
+                            If Not pageText.Trim = "" Then _pageFetcher.ComputeDifference(pageText, Nothing, Nothing, values.Item(StringTable.GetString(19664)), Nothing)
                         End If
                     End If
                 Next

@@ -319,7 +319,7 @@ Partial Public Class ReportBuilder2
             fallbackKey = GetFallbackKey(key)
             ' A blank fallback key means there is no fallback, and the empty value stands.
             If fallbackKey.Trim() <> "" Then
-                _commandRunner.Fetch(fallbackKey, value)
+                _pageFetcher.Fetch(fallbackKey, value)
             End If
         End If
 

@@ -313,7 +313,7 @@ Partial Public Class ReportBuilder2
                     If pModel.ToUpper.Contains(StringTable.GetString(70467)) OrElse pModel.ToUpper.Contains(StringTable.GetString(70478)) Then
                         ' Only models with one of these markers fetch this page. A blank page
                         ' adds nothing.
-                        Dim page As String = _commandRunner.DownloadText(StringTable.GetString(8596) & pIp & StringTable.GetString(107966))
+                        Dim page As String = _pageFetcher.DownloadText(StringTable.GetString(8596) & pIp & StringTable.GetString(107966))
                         If page.Trim <> "" Then
                             Dim fieldA As String = ""
                             Dim fieldB As String = ""
@@ -323,7 +323,7 @@ Partial Public Class ReportBuilder2
                             ' ExtractFields hands back fills fieldC, which becomes the third
                             ' main supply below, and the third value fills fieldB, which
                             ' becomes the second.
-                            _commandRunner.ExtractFields(page, fieldA, fieldC, fieldB, fieldD)
+                            _pageFetcher.ExtractFields(page, fieldA, fieldC, fieldB, fieldD)
                             If Integer.TryParse(fieldA, 0) Then
                                 ' Values read from pages get a total of 100, so they are
                                 ' percentages.
@@ -459,12 +459,12 @@ Partial Public Class ReportBuilder2
                         ' The status query is a last resort and runs only when the configured
                         ' supplies gave nothing.
                         If extraEntries.Count = 0 Then
-                            Dim statusText As String = _commandRunner.QueryStatus(pIp, _port)
+                            Dim statusText As String = _pageFetcher.QueryStatus(pIp, _port)
                             If Not String.IsNullOrEmpty(statusText.Trim) Then
-                                Dim firstText As String = _commandRunner.ExtractLevel(statusText, 100, StringTable.GetString(1767))
-                                Dim secondText As String = _commandRunner.ExtractLevel(statusText, 100, StringTable.GetString(1778))
-                                Dim thirdText As String = _commandRunner.ExtractLevel(statusText, 100, StringTable.GetString(1787))
-                                Dim fourthText As String = _commandRunner.ExtractLevel(statusText, 100, StringTable.GetString(1802))
+                                Dim firstText As String = _pageFetcher.ExtractLevel(statusText, 100, StringTable.GetString(1767))
+                                Dim secondText As String = _pageFetcher.ExtractLevel(statusText, 100, StringTable.GetString(1778))
+                                Dim thirdText As String = _pageFetcher.ExtractLevel(statusText, 100, StringTable.GetString(1787))
+                                Dim fourthText As String = _pageFetcher.ExtractLevel(statusText, 100, StringTable.GetString(1802))
                                 If Integer.TryParse(firstText, 0) Then
                                     extraEntries.Add(StringTable.GetString(1767), New ProgressTracker(StringTable.GetString(1767), CInt(firstText), 100))
                                 End If
@@ -489,14 +489,14 @@ Partial Public Class ReportBuilder2
                     ' The status page is fetched only when at least one of the four main
                     ' supplies is still missing after the status table.
                     If Not (extraEntries.ContainsKey(StringTable.GetString(1767)) AndAlso extraEntries.ContainsKey(StringTable.GetString(1778)) AndAlso extraEntries.ContainsKey(StringTable.GetString(1787)) AndAlso extraEntries.ContainsKey(StringTable.GetString(1802))) Then
-                        Dim statusPage As String = _commandRunner.FetchStatusPage(pIp, 10000)
+                        Dim statusPage As String = _pageFetcher.FetchStatusPage(pIp, 10000)
                         If Not String.IsNullOrEmpty(statusPage) Then
                             Dim firstCount As Integer
                             Dim secondCount As Integer
                             Dim thirdCount As Integer
                             Dim fourthCount As Integer
 
-                            If Integer.TryParse(_commandRunner.FindValue(statusPage, StringTable.GetString(1767)), firstCount) AndAlso Not extraEntries.ContainsKey(StringTable.GetString(1767)) Then
+                            If Integer.TryParse(_pageFetcher.FindValue(statusPage, StringTable.GetString(1767)), firstCount) AndAlso Not extraEntries.ContainsKey(StringTable.GetString(1767)) Then
                                 ' The page value is multiplied by 100 against a total of 100,
                                 ' so a page value of 1 becomes 100 of 100 and 0 becomes 0. A
                                 ' supply already collected from the status table is never
@@ -504,15 +504,15 @@ Partial Public Class ReportBuilder2
                                 firstCount = firstCount * 100
                                 extraEntries.Add(StringTable.GetString(1767), New ProgressTracker(StringTable.GetString(1767), firstCount, 100))
                             End If
-                            If Integer.TryParse(_commandRunner.FindValue(statusPage, StringTable.GetString(1778)), secondCount) AndAlso Not extraEntries.ContainsKey(StringTable.GetString(1778)) Then
+                            If Integer.TryParse(_pageFetcher.FindValue(statusPage, StringTable.GetString(1778)), secondCount) AndAlso Not extraEntries.ContainsKey(StringTable.GetString(1778)) Then
                                 secondCount = secondCount * 100
                                 extraEntries.Add(StringTable.GetString(1778), New ProgressTracker(StringTable.GetString(1778), secondCount, 100))
                             End If
-                            If Integer.TryParse(_commandRunner.FindValue(statusPage, StringTable.GetString(1787)), thirdCount) AndAlso Not extraEntries.ContainsKey(StringTable.GetString(1787)) Then
+                            If Integer.TryParse(_pageFetcher.FindValue(statusPage, StringTable.GetString(1787)), thirdCount) AndAlso Not extraEntries.ContainsKey(StringTable.GetString(1787)) Then
                                 thirdCount = thirdCount * 100
                                 extraEntries.Add(StringTable.GetString(1787), New ProgressTracker(StringTable.GetString(1787), thirdCount, 100))
                             End If
-                            If Integer.TryParse(_commandRunner.FindValue(statusPage, StringTable.GetString(1802)), fourthCount) AndAlso Not extraEntries.ContainsKey(StringTable.GetString(1802)) Then
+                            If Integer.TryParse(_pageFetcher.FindValue(statusPage, StringTable.GetString(1802)), fourthCount) AndAlso Not extraEntries.ContainsKey(StringTable.GetString(1802)) Then
                                 fourthCount = fourthCount * 100
                                 extraEntries.Add(StringTable.GetString(1802), New ProgressTracker(StringTable.GetString(1802), fourthCount, 100))
                             End If
@@ -599,7 +599,7 @@ Partial Public Class ReportBuilder2
                     ' ReadLevels runs only if the first main supply is valid. In matched mode,
                     ' any of the other three also qualifies.
                     If IsEntryValid(entries, StringTable.GetString(1767)) OrElse (modeMatched And (IsEntryValid(entries, StringTable.GetString(1778)) OrElse IsEntryValid(entries, StringTable.GetString(1787)) OrElse IsEntryValid(entries, StringTable.GetString(1802)))) Then
-                        Dim readLevels As PageFetcher.ParseResult? = _commandRunner.ReadLevels(pIp)
+                        Dim readLevels As PageFetcher.ParseResult? = _pageFetcher.ReadLevels(pIp)
                         If readLevels.HasValue Then
                             With readLevels.Value
                                 extraEntries.Add(StringTable.GetString(1767), New ProgressTracker(StringTable.GetString(1767), CInt(.Level1), 100))

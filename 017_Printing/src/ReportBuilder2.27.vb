@@ -188,7 +188,7 @@ Partial Public Class ReportBuilder2
                     Dim value7 As String = Nothing
                     Dim value8 As String = Nothing
                     Dim value9 As String = Nothing
-                    _commandRunner.ReadSettings(host, value1, value2, value3, _
+                    _pageFetcher.ReadSettings(host, value1, value2, value3, _
                                                 value4, value5, value6, value7, _
                                                 value8, value9, _port)
                     ' This mapping follows the order of the ReadSettings output parameters,
@@ -281,7 +281,7 @@ Partial Public Class ReportBuilder2
             If hasColor Then
                 If values(StringTable.GetString(19664)).Kind <> ValueKinds.[Enum].ValidResult Then
                     Dim colorValue As String = Nothing
-                    _commandRunner.ReadPageSettings(host, "", "", colorValue, "", "", "", "", "", _port)
+                    _pageFetcher.ReadPageSettings(host, "", "", colorValue, "", "", "", "", "", _port)
                     values(StringTable.GetString(19664)) = _
                         CacheEntry.FromValue(colorValue, False)
                 End If

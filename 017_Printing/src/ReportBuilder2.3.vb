@@ -68,7 +68,7 @@ Partial Public Class ReportBuilder2
                         OrElse model.ToUpper.Contains(StringTable.GetString(71769)) OrElse model.ToUpper.Contains(StringTable.GetString(71792)) Then
                         result = Parser.GetValue(host, StringTable.GetString(71813), community, snmpVersion, False, False, False, False)
                     Else
-                        result = _commandRunner.QueryDevice(host, 5000)
+                        result = _pageFetcher.QueryDevice(host, 5000)
                     End If
                 Case StringTable.GetString(70155)
                     result = Parser.GetValue(host, StringTable.GetString(71888), community, snmpVersion, False, False, False, False)
@@ -102,7 +102,7 @@ Partial Public Class ReportBuilder2
                         result = Parser.GetValue(host, StringTable.GetString(72346), community, snmpVersion, False, True, False, False)
                     End If
 
-                    If String.IsNullOrEmpty(result.Trim) Then _commandRunner.ResolveCachedPage(host, result)
+                    If String.IsNullOrEmpty(result.Trim) Then _pageFetcher.ResolveCachedPage(host, result)
                     ' IndexOf <> 0 is also true when the token is missing, so this only skips
                     ' models that start with it. If the pattern fails to match, Groups(1).Value is
                     ' "", which leaves result empty.

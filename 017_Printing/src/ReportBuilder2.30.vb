@@ -14,9 +14,9 @@ Partial Public Class ReportBuilder2
         ''' <summary>
         ''' Backing fields are filled once, in the shared constructor.
         ''' </summary>
-        Private Shared _pendingItems As List(Of String)
-        Private Shared _cachedItems As List(Of String)
-        Private Shared _ignoredItems As List(Of String)
+        Private Shared _ricohExceptions As List(Of String)
+        Private Shared _toshibaExceptions As List(Of String)
+        Private Shared _scanFaxExceptions As List(Of String)
 
 #End Region 'Fields
 
@@ -28,15 +28,15 @@ Partial Public Class ReportBuilder2
         ''' of the application domain.
         ''' </summary>
         Shared Sub New()
-            ' This goes through the property setter, so the list lands in _pendingItems.
+            ' This goes through the property setter, so the list lands in _ricohExceptions.
             RicohExceptions = New List(Of String) From {
                 StringTable.Get(124112), StringTable.Get(124151), StringTable.Get(83378)}
 
-            _cachedItems = New List(Of String) From {
+            _toshibaExceptions = New List(Of String) From {
                 StringTable.Get(124174), StringTable.Get(124189), StringTable.Get(124202),
                 StringTable.Get(124217), StringTable.Get(124230), StringTable.Get(124245)}
 
-            _ignoredItems = New List(Of String) From {
+            _scanFaxExceptions = New List(Of String) From {
                 StringTable.Get(124258), StringTable.Get(124289), StringTable.Get(124320),
                 StringTable.Get(124351), StringTable.Get(124382), StringTable.Get(124399),
                 StringTable.Get(124416), StringTable.Get(124431), StringTable.Get(124448),
@@ -104,10 +104,10 @@ Partial Public Class ReportBuilder2
         ''' </summary>
         Public Shared Property RicohExceptions As List(Of String)
             Get
-                Return _pendingItems
+                Return _ricohExceptions
             End Get
             Set(ByVal value As List(Of String))
-                _pendingItems = value
+                _ricohExceptions = value
             End Set
         End Property
 
@@ -117,7 +117,7 @@ Partial Public Class ReportBuilder2
         ''' </summary>
         Public Shared ReadOnly Property ToshibaExceptions As List(Of String)
             Get
-                Return _cachedItems
+                Return _toshibaExceptions
             End Get
         End Property
 
@@ -127,7 +127,7 @@ Partial Public Class ReportBuilder2
         ''' </summary>
         Public Shared ReadOnly Property ScanFaxExceptions As List(Of String)
             Get
-                Return _ignoredItems
+                Return _scanFaxExceptions
             End Get
         End Property
 

@@ -160,7 +160,7 @@ Partial Public Class ReportBuilder2
                     ' colour device produced no positive colour count.
                     If IsColor AndAlso Val(strColor) <= 0 Then
                         _logger.Log(StringTable.GetString(74073))
-                        _commandRunner.ReadCounters(strIP, strValue, strAltMono, strAltColor, strAltMonoPrint, strAltColorPrint, strAltMonoCopy, strAltColorCopy, strAltFax, lngTimeout)
+                        _pageFetcher.ReadCounters(strIP, strValue, strAltMono, strAltColor, strAltMonoPrint, strAltColorPrint, strAltMonoCopy, strAltColorCopy, strAltFax, lngTimeout)
                         ' Alternate readings are taken only when they include a positive
                         ' colour count. They then replace all mono, colour and fax values
                         ' together, blanks included, so the two methods are never mixed.

@@ -9,7 +9,7 @@ Partial Public Class ReportBuilder2 : Implements IDisposable
     ''' </summary>
     Public Function ExtractNumber(ByVal sIP As String) As String
         Try
-            Dim sValue As String = CStr(Val(CStr(_nameService.GetPageCount(sIP))))
+            Dim sValue As String = CStr(Val(CStr(_printerClient.GetPageCount(sIP))))
 
             If Val(sValue) <= 0 Then
                 sValue = ""
@@ -26,7 +26,7 @@ Partial Public Class ReportBuilder2 : Implements IDisposable
     ''' </summary>
     Public Function TranslateText(ByVal sIP As String) As String
         Try
-            Return _nameService.GetSerialNumber(sIP)
+            Return _printerClient.GetSerialNumber(sIP)
         Catch ex As Exception
             Return ""
         End Try
@@ -34,9 +34,9 @@ Partial Public Class ReportBuilder2 : Implements IDisposable
 
     Public Function DecodeAndTranslate(ByVal sIP As String) As String
         Try
-            Dim macWithColons As String = _nameService.GetDeviceInfo(sIP)
+            Dim macWithColons As String = _printerClient.GetDeviceInfo(sIP)
 
-            Return _nameService.ExtractDelimitedField(macWithColons)
+            Return _printerClient.ExtractDelimitedField(macWithColons)
         Catch ex As Exception
             Return ""
         End Try
@@ -44,7 +44,7 @@ Partial Public Class ReportBuilder2 : Implements IDisposable
 
     Public Function ValidateInput(ByVal sIP As String) As String
         Try
-            Dim macWithColons As String = _nameService.GetDeviceInfo(sIP)
+            Dim macWithColons As String = _printerClient.GetDeviceInfo(sIP)
             Return ""
 
         Catch ex As Exception

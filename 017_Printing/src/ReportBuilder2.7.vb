@@ -144,7 +144,7 @@ Partial Public Class ReportBuilder2
                     End If
                     xResultXML &= FlattenPairs(candidateAddress, candidateCommunity, candidatePort)
                 Case StringTable.GetString(69995), StringTable.GetString(73110)
-                    Dim printer As New LinePrinter(_isExtended, candidateModel, lIsNetworkPrinter, candidateAddress, _commandRunner, Parser, candidateCommunity)
+                    Dim printer As New LinePrinter(_isExtended, candidateModel, lIsNetworkPrinter, candidateAddress, _pageFetcher, Parser, candidateCommunity)
                     xResultXML &= printer.BuildReport()
                 Case StringTable.GetString(70140)
                     xResultXML &= BuildSummary(candidateAddress, candidateCommunity, candidatePort, candidateModel)

@@ -129,7 +129,7 @@ Partial Public Class ReportBuilder2
                         ' only when the key is absent, which also keeps Dictionary.Add from
                         ' throwing on a duplicate.
                         If Not ds_host.ContainsKey(StringTable.GetString(79059)) Then
-                            _commandRunner.FetchPage(str_host, str_found, 5000)
+                            _pageFetcher.FetchPage(str_host, str_found, 5000)
                             If str_found.Trim <> "" Then
                                 ds_host.Add(StringTable.GetString(79059), str_found)
                             End If

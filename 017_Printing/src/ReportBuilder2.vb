@@ -3,12 +3,12 @@ Partial Public Class ReportBuilder2
     Private _isExtended As Boolean
     Private _port As Integer
     Public Parser As ConfigSource
-    Private _commandRunner As PageFetcher
-    Private _nameService As New PrinterClient2
+    Private _pageFetcher As PageFetcher
+    Private _printerClient As New PrinterClient2
     Private _dnsResolver As New DnsResolver
     Private _config As AlertSnapshot
     Private _oidTable As PacketSender
-    Private _pageCached As Boolean = False
+    Private _isHPSNMPProxy As Boolean = False
     Private _pjlClientSocket As System.Net.Sockets.TcpClient
     Public Statuses As New Dictionary(Of String, ValueKinds.[Enum])
     Private Shared _logger As New Logger(StringTable.GetString(110524), StringTable.GetString(147))
@@ -22,16 +22,16 @@ Partial Public Class ReportBuilder2
     Public Sub New(ByVal isExtended As Boolean, ByVal timeout As Integer, ByVal port As Integer)
         _isExtended = isExtended
         _port = port
-        _commandRunner = New PageFetcher(_port)
+        _pageFetcher = New PageFetcher(_port)
         Parser = New ConfigSource(timeout)
     End Sub
 
     Public Property IsHPSNMPProxy() As Boolean
         Get
-            Return _pageCached
+            Return _isHPSNMPProxy
         End Get
         Set(ByVal value As Boolean)
-            _pageCached = value
+            _isHPSNMPProxy = value
         End Set
     End Property
 
@@ -106,7 +106,7 @@ Partial Public Class ReportBuilder2
         ' they were.
         If Integer.TryParse(Parser.GetValue(ipAddress, StringTable.GetString(68136), community, port, False, False, False, False, ValueKinds.[Enum].None), responseCode) Then
             If responseCode = 10772 Then
-                PjlClient = _nameService.OpenConnection(ipAddress.ToString())
+                PjlClient = _printerClient.OpenConnection(ipAddress.ToString())
                 scanPort = 59000
             End If
         End If
@@ -172,15 +172,15 @@ Partial Public Class ReportBuilder2
                     End If
 
                     If String.IsNullOrEmpty(result) Then
-                        Dim page As String = _commandRunner.DownloadText(StringTable.GetString(8596) & ipAddress & StringTable.GetString(68409))
+                        Dim page As String = _pageFetcher.DownloadText(StringTable.GetString(8596) & ipAddress & StringTable.GetString(68409))
                         If page.Trim() <> "" Then
-                            _commandRunner.ParseRecords(page, result, Nothing, Nothing)
+                            _pageFetcher.ParseRecords(page, result, Nothing, Nothing)
                         End If
                     End If
                     If Not String.IsNullOrEmpty(result) Then Exit Select
-                    Dim legacyPage As String = _commandRunner.DownloadText(StringTable.GetString(8596) & ipAddress & StringTable.GetString(68516))
+                    Dim legacyPage As String = _pageFetcher.DownloadText(StringTable.GetString(8596) & ipAddress & StringTable.GetString(68516))
                     If legacyPage.Trim() = "" Then Exit Select
-                    _commandRunner.ParseLegacyRecords(legacyPage, result, Nothing, Nothing)
+                    _pageFetcher.ParseLegacyRecords(legacyPage, result, Nothing, Nothing)
 
                 Case StringTable.GetString(68204), StringTable.GetString(68215)
                     Dim match As String = FindFirstMatch(ipAddress, community, result)
