@@ -7,20 +7,20 @@ Public Class ConfigLoader
     Inherits RecordParser
     Public Loaded As Boolean = False
 
-    Public Sub New(ByVal sAddress As String, ByVal sCommunityString As String, ByVal iVersion As Integer, ByRef oConvertor As ValueResolver)
-        MyBase.New(oConvertor)
+    Public Sub New(ByVal sAddress As String, ByVal sCommunityString As String, ByVal iVersion As Integer, ByRef oResolver As ValueResolver)
+        MyBase.New(oResolver)
         Try
 
             ' Codes 10, 400, 300 and 200 map to these same four names. The walk never replaces
             ' an existing entry, so these direct reads win.
-            Cache.Add(StringTable.Lookup(169), oConvertor._GetValue(sAddress, StringTable.Lookup(40098), sCommunityString, iVersion, False, True, False, False, ValueKinds.[Enum].STRING))
-            Cache.Add(StringTable.Lookup(8528), oConvertor._GetValue(sAddress, StringTable.Lookup(40159), sCommunityString, iVersion, False, True, False, False, ValueKinds.[Enum].STRING))
-            Cache.Add(StringTable.Lookup(24233), oConvertor._GetValue(sAddress, StringTable.Lookup(40220), sCommunityString, iVersion, False, True, False, False, ValueKinds.[Enum].STRING))
-            Cache.Add(StringTable.Lookup(24162), oConvertor._GetValue(sAddress, StringTable.Lookup(40281), sCommunityString, iVersion, False, True, False, False, ValueKinds.[Enum].STRING))
+            Cache.Add(StringTable.Lookup(169), oResolver._GetValue(sAddress, StringTable.Lookup(40098), sCommunityString, iVersion, False, True, False, False, ValueKinds.[Enum].STRING))
+            Cache.Add(StringTable.Lookup(8528), oResolver._GetValue(sAddress, StringTable.Lookup(40159), sCommunityString, iVersion, False, True, False, False, ValueKinds.[Enum].STRING))
+            Cache.Add(StringTable.Lookup(24233), oResolver._GetValue(sAddress, StringTable.Lookup(40220), sCommunityString, iVersion, False, True, False, False, ValueKinds.[Enum].STRING))
+            Cache.Add(StringTable.Lookup(24162), oResolver._GetValue(sAddress, StringTable.Lookup(40281), sCommunityString, iVersion, False, True, False, False, ValueKinds.[Enum].STRING))
 
             ' Must run before the sums, because most of the summed names are only filled in by
             ' the walk.
-            Loaded = ConnectionIsValid(sAddress, sCommunityString, iVersion, oConvertor)
+            Loaded = LoadCounterTable(sAddress, sCommunityString, iVersion, oResolver)
 
             ' Example: parts "120" and "30" with the other two absent give a total of 150.
             SumCounters(StringTable.Lookup(188), StringTable.Lookup(8456), StringTable.Lookup(13355), StringTable.Lookup(8494), StringTable.Lookup(39923))
@@ -56,7 +56,7 @@ Public Class ConfigLoader
     ''' Returns True only when the walk steps past the table prefix. It returns False when the
     ''' walk ends empty or a row cannot be parsed; the exception path leaves the default False.
     ''' </summary>
-    Private Function ConnectionIsValid(ByVal sAddress As String, ByVal sCommunityString As String, ByVal iVersion As Integer, ByRef oConvertor As ValueResolver) As Boolean
+    Private Function LoadCounterTable(ByVal sAddress As String, ByVal sCommunityString As String, ByVal iVersion As Integer, ByRef oResolver As ValueResolver) As Boolean
         Dim sOid As String = ""
         Dim sResult As String = ""
         Try
@@ -64,7 +64,7 @@ Public Class ConfigLoader
             ' sOid is passed to _GetValue and assigned nowhere else in this loop. The walk
             ' ends only if that call makes it empty or moves it outside the prefix.
             While sOid <> ""
-                sResult = oConvertor._GetValue(sAddress, sOid, sCommunityString, iVersion, False, False, True, False, ValueKinds.[Enum].STRING)
+                sResult = oResolver._GetValue(sAddress, sOid, sCommunityString, iVersion, False, False, True, False, ValueKinds.[Enum].STRING)
                 If sOid = "" Then
                     Return False
                 End If
@@ -79,7 +79,7 @@ Public Class ConfigLoader
                     Dim sName As String
                     ' The value is read from a second column at the same row index, which is
                     ' sOid with the prefix removed.
-                    sValue = oConvertor._GetValue(sAddress, StringTable.Lookup(38631) & sOid.Replace(StringTable.Lookup(38566), ""), sCommunityString, iVersion, False, True, False, False, ValueKinds.[Enum].STRING)
+                    sValue = oResolver._GetValue(sAddress, StringTable.Lookup(38631) & sOid.Replace(StringTable.Lookup(38566), ""), sCommunityString, iVersion, False, True, False, False, ValueKinds.[Enum].STRING)
                     sName = GetCounterName(iCode)
                     ' Codes without a name are skipped.
                     If sName.Trim() <> "" Then
@@ -92,7 +92,7 @@ Public Class ConfigLoader
                 End If
             End While
             If sOid = "" Then
-                ConnectionIsValid = False
+                LoadCounterTable = False
             End If
         Catch ex As Exception
             Console.Write(ex.Message)

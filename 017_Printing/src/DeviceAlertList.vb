@@ -56,7 +56,7 @@ Public Class DeviceAlertList
     ''' <summary>
     ''' An absent key yields String.Empty rather than Nothing or an exception.
     ''' </summary>
-    Private Shared Function Lookup(ByRef ins As Dictionary(Of String, String), ByVal out As String) As String
-        Return If(ins.ContainsKey(out), ins(out), String.Empty)
+    Private Shared Function Lookup(ByRef table As Dictionary(Of String, String), ByVal key As String) As String
+        Return If(table.ContainsKey(key), table(key), String.Empty)
     End Function
 End Class

@@ -8,7 +8,7 @@ Public Class EntryFilter
         ByVal Address As String, _
         ByVal Community As String, _
         ByVal UDPPort As Integer, _
-        ByRef AuthoritativeEngineID As ValueResolver) _
+        ByRef Resolver As ValueResolver) _
     As Dictionary(Of String, CacheEntry)
         Dim map As New Dictionary(Of String, String())
         ' Keys must be distinct, because Dictionary.Add throws on a duplicate key.
@@ -61,7 +61,7 @@ Public Class EntryFilter
                 Address, _
                 Community, _
                 UDPPort, _
-                AuthoritativeEngineID)
+                Resolver)
             For Each cr As CacheEntry In kvp.Value
                 If cr.Status = ValueKinds.Success Then
                     ' IsNullOrEmpty treats a missing value and an empty string alike, so neither

@@ -19,64 +19,64 @@ Public Class LimitLoader
         MyBase.New(resolver)
 
         ' Local Attributes
-        Dim e As New List(Of String)
-        Dim i As New List(Of String)
-        Dim j As New List(Of String)
-        Dim k As New List(Of String)
+        Dim sizes As New List(Of String)
+        Dim mediaTypes As New List(Of String)
+        Dim levels As New List(Of String)
+        Dim maximums As New List(Of String)
 
-        For Each l As KeyValuePair(Of String, String) In resolver.GetTable(address, StringTable.GetString(24882), community, version, True, False)
-            e.Add(l.Value)
+        For Each entry As KeyValuePair(Of String, String) In resolver.GetTable(address, StringTable.GetString(24882), community, version, True, False)
+            sizes.Add(entry.Value)
         Next
 
-        For Each l As KeyValuePair(Of String, String) In resolver.GetTable(address, StringTable.GetString(24937), community, version, True, False)
-            i.Add(l.Value)
+        For Each entry As KeyValuePair(Of String, String) In resolver.GetTable(address, StringTable.GetString(24937), community, version, True, False)
+            mediaTypes.Add(entry.Value)
         Next
 
-        For Each l As KeyValuePair(Of String, String) In resolver.GetTable(address, StringTable.GetString(24992), community, version, True, False)
-            j.Add(l.Value)
+        For Each entry As KeyValuePair(Of String, String) In resolver.GetTable(address, StringTable.GetString(24992), community, version, True, False)
+            levels.Add(entry.Value)
         Next
 
-        For Each l As KeyValuePair(Of String, String) In resolver.GetTable(address, StringTable.GetString(25047), community, version, True, False)
-            k.Add(l.Value)
+        For Each entry As KeyValuePair(Of String, String) In resolver.GetTable(address, StringTable.GetString(25047), community, version, True, False)
+            maximums.Add(entry.Value)
         Next
 
         ' A missing answer takes precedence over a length mismatch. The rows below are processed
         ' in either case.
-        If e.Contains(Nothing) OrElse _
-                 i.Contains(Nothing) OrElse _
-                 j.Contains(Nothing) OrElse _
-                 k.Contains(Nothing) Then
+        If sizes.Contains(Nothing) OrElse _
+                 mediaTypes.Contains(Nothing) OrElse _
+                 levels.Contains(Nothing) OrElse _
+                 maximums.Contains(Nothing) Then
             Status = ValueKinds.Enum.NoResponse
-        ElseIf i.Count <> e.Count OrElse _
-                 i.Count <> j.Count OrElse _
-                 i.Count <> k.Count Then
+        ElseIf mediaTypes.Count <> sizes.Count OrElse _
+                 mediaTypes.Count <> levels.Count OrElse _
+                 mediaTypes.Count <> maximums.Count Then
             Status = ValueKinds.Enum.InvalidData
         End If
 
         ' Rows are indexed by the type list, so a shorter level, maximum or kind list makes the
         ' indexer throw, and the catch sets InvalidData.
-        For u As Integer = 0 To i.Count - 1
+        For row As Integer = 0 To mediaTypes.Count - 1
 
             Try
                 Dim supplyLevel As Integer? = Nothing
                 Dim maxCapacity As Integer? = Nothing
 
-                Dim levelStr As String = j(u)
+                Dim levelStr As String = levels(row)
                 Dim levelInt As Integer = 0
                 ' A level or maximum that is not an integer is stored as Nothing; the supply is
                 ' still added.
                 If Integer.TryParse(levelStr, levelInt) Then
-                    supplyLevel = CType(j(u), Integer)
+                    supplyLevel = CType(levels(row), Integer)
                 End If
 
-                Dim maxStr As String = k(u)
+                Dim maxStr As String = maximums(row)
                 levelInt = 0
                 If Integer.TryParse(maxStr, levelInt) Then
-                    maxCapacity = CType(k(u), Integer)
+                    maxCapacity = CType(maximums(row), Integer)
                 End If
 
-                Dim supplyCommon As PaperSizes.Enum = CType([Enum].Parse(GetType(PaperSizes.Enum), e(u)), PaperSizes.Enum)
-                Dim supplyType As Integer = CType([Enum].Parse(GetType(MediaTypeNames.Enum), i(u)), Integer)
+                Dim supplyCommon As PaperSizes.Enum = CType([Enum].Parse(GetType(PaperSizes.Enum), sizes(row)), PaperSizes.Enum)
+                Dim supplyType As Integer = CType([Enum].Parse(GetType(MediaTypeNames.Enum), mediaTypes(row)), Integer)
 
                 Dim typeStr As String = PaperSizes.GetDisplayName(supplyCommon)
                 Dim descriptionStr As String = MediaTypeNames.GetMediaTypeName(CType(supplyType, MediaTypeNames.Enum))
@@ -84,7 +84,7 @@ Public Class LimitLoader
                 ' When either name lookup returns Nothing, the row is logged and skipped, and
                 ' Status is left as it was.
                 If typeStr Is Nothing OrElse descriptionStr Is Nothing Then
-                    Logger.Write(String.Format(StringTable.GetString(25102), e(u), i(u)))
+                    Logger.Write(String.Format(StringTable.GetString(25102), sizes(row), mediaTypes(row)))
                     Continue For
                 End If
 

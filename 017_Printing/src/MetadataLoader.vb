@@ -4,7 +4,7 @@ Public Class MetadataLoader : Inherits RecordParser
     ''' Only supported models are read. Every value is stored under two prefixed keys. A
     ''' combined total is added only when the read was complete and no total key came back.
     ''' </summary>
-    Public Sub New(ByVal ipaddress As String, ByVal community As String, ByVal wake As Integer, ByRef scan As ValueResolver, ByVal agURL As String)
+    Public Sub New(ByVal ipaddress As String, ByVal community As String, ByVal wake As Integer, ByRef scan As ValueResolver, ByVal model As String)
         MyBase.New(scan)
 
         Dim keys As String()
@@ -12,7 +12,7 @@ Public Class MetadataLoader : Inherits RecordParser
         Dim hasTotal As Boolean
         Dim firstCount As Integer, secondCount As Integer
 
-        If IsSupportedModel(agURL) Then
+        If IsSupportedModel(model) Then
             keys = New String() {StringTable.GetString(19451)}
             groups = ReadGroups(ipaddress, community, wake, StringTable.GetString(19514), keys)
             If groups IsNot Nothing Then
@@ -81,7 +81,7 @@ Public Class MetadataLoader : Inherits RecordParser
     ''' This is an exact, case-sensitive match against the listed names, and the list is rebuilt
     ''' on every call.
     ''' </summary>
-    Private Function IsSupportedModel(ByVal agURL As String) As Boolean
+    Private Function IsSupportedModel(ByVal model As String) As Boolean
         Dim models As New List(Of String)
 
         With models
@@ -131,7 +131,7 @@ Public Class MetadataLoader : Inherits RecordParser
             .Add(StringTable.GetString(19430))
         End With
 
-        Return models.Contains(agURL)
+        Return models.Contains(model)
     End Function
 
 End Class

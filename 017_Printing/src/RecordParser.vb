@@ -12,15 +12,15 @@ Public Class RecordParser
     Friend Function ReadMap(ByVal baseOid As String, ByVal valueOid As String, ByVal host As String, ByVal community As String, ByVal port As Integer, Optional ByVal extended As Boolean = False) As Dictionary(Of String, String)
         Dim List As New Dictionary(Of String, String)
         Dim StartOID As String = ""
-        Dim AuthOID As String = ""
+        Dim response As String = ""
         Try
             StartOID = baseOid
             While StartOID <> ""
-                AuthOID = Me.Reader.readOID(host, StartOID, community, port, False, extended, True, False, ValueKinds.[Enum].None)
+                response = Me.Reader.readOID(host, StartOID, community, port, False, extended, True, False, ValueKinds.[Enum].None)
                 If Left(StartOID, baseOid.Length) <> baseOid Then Exit While
                 If StartOID <> "" Then
-                    Dim index As String = AuthOID.Split(ControlChars.Tab)(1).Replace(baseOid & StringTable.GetString(88), "").Replace(StringTable.GetString(91), "")
-                    List.Add(AuthOID.Split(ControlChars.Tab)(3).Replace(StringTable.GetString(96), StringTable.GetString(99)), _
+                    Dim index As String = response.Split(ControlChars.Tab)(1).Replace(baseOid & StringTable.GetString(88), "").Replace(StringTable.GetString(91), "")
+                    List.Add(response.Split(ControlChars.Tab)(3).Replace(StringTable.GetString(96), StringTable.GetString(99)), _
                              Me.Reader.readOID(host, valueOid & StringTable.GetString(88) & index, _
                                                community, port, extended, False, False, False, ValueKinds.[Enum].None))
                 End If

@@ -17,7 +17,7 @@ Partial Public Class ReportBuilder2
     ''' </summary>
     Private Function ReadEntries(ByVal strSnmpId As String, ByVal strCommunityStr As String, ByVal strSnmpIpAddress As String, ByVal iSnmpPort As Integer, Optional ByVal iMibFileType As ResultKind = ResultKind.Success) As Dictionary(Of String, String)
 
-        Dim x As New Dictionary(Of String, String)
+        Dim entries As New Dictionary(Of String, String)
         Dim strSnmpOid As String = ""
         Dim result As String = ""
 
@@ -32,7 +32,7 @@ Partial Public Class ReportBuilder2
                     ' A null reply is recorded as the same empty-key, Nothing-value entry that
                     ' the failure path returns, so callers can check one shape. The walk then
                     ' stops with the earlier entries kept.
-                    x.Add("", Nothing)
+                    entries.Add("", Nothing)
                     Exit Do
                 End If
 
@@ -72,9 +72,9 @@ Partial Public Class ReportBuilder2
                         Case ResultKind.Success
                             ' Dictionary.Add throws on a repeated key, so two values giving
                             ' the same label reset the whole result.
-                            x.Add(GetErrorText(iType).ToUpper, GetToken(result, 4, StringTable.GetString(45256)))
+                            entries.Add(GetErrorText(iType).ToUpper, GetToken(result, 4, StringTable.GetString(45256)))
                         Case ResultKind.Failure
-                            x.Add(GetOptionText(iType).ToUpper, GetToken(result, 4, StringTable.GetString(45256)))
+                            entries.Add(GetOptionText(iType).ToUpper, GetToken(result, 4, StringTable.GetString(45256)))
                     End Select
 
                 End If
@@ -82,11 +82,11 @@ Partial Public Class ReportBuilder2
             Loop
 
         Catch
-            x = New Dictionary(Of String, String)
-            x.Add("", Nothing)
+            entries = New Dictionary(Of String, String)
+            entries.Add("", Nothing)
         End Try
 
-        Return x
+        Return entries
 
     End Function
 

@@ -5,10 +5,10 @@ Partial Public Class ReportBuilder2 : Implements IDisposable
     ''' <summary>
     ''' Returns the identification text in normalized form. Branches are tried in order and the
     ''' first match wins, so moving a branch changes results for inputs matching more than one
-    ''' marker. The default version of 0 matches none of the version checks, and modelSTR is read
-    ''' only when version is 367.
+    ''' marker. The default enterpriseNumber of 0 matches none of the enterpriseNumber checks, and
+    ''' modelSTR is read only when enterpriseNumber is 367.
     ''' </summary>
-    Public Function NormalizeValue(ByVal serialSTR As String, ByVal vendorSTR As String, Optional ByVal version As Integer = 0, Optional ByVal modelSTR As String = "") As String
+    Public Function NormalizeValue(ByVal serialSTR As String, ByVal vendorSTR As String, Optional ByVal enterpriseNumber As Integer = 0, Optional ByVal modelSTR As String = "") As String
         Dim returnVal As String
         Dim posStart As Integer
         Dim posEnd As Integer
@@ -177,7 +177,7 @@ Partial Public Class ReportBuilder2 : Implements IDisposable
             returnVal = midSTR
         ElseIf InStr(UCase(Trim(serialSTR)), StringTable.GetString(77144)) > 0 Or InStr(UCase(Trim(serialSTR)), StringTable.GetString(77151)) > 0 Then
             returnVal = serialSTR
-        ElseIf version = 1347 Then
+        ElseIf enterpriseNumber = 1347 Then
             returnVal = serialSTR
         ElseIf InStr(UCase(Trim(serialSTR)), StringTable.GetString(77158)) > 0 Then
             ' The result is upper-cased, unlike the pass-through branches, which return the input
@@ -240,10 +240,10 @@ Partial Public Class ReportBuilder2 : Implements IDisposable
                 es = StringTable.GetString(96)
                 midSTR = midSTR & StringTable.GetString(96) & Trim(GetToken(serialSTR, vs, es))
                 returnVal = midSTR
-            ElseIf version = 2001 Then
+            ElseIf enterpriseNumber = 2001 Then
                 returnVal = serialSTR
             Else
-                If version = 367 Then
+                If enterpriseNumber = 367 Then
                     ' The input passes through unchanged only when the model has the marker and
                     ' the serial lacks it.
                     If InStr(UCase(modelSTR), StringTable.GetString(77289)) > 0 And InStr(UCase(serialSTR), StringTable.GetString(77289)) <= 0 Then

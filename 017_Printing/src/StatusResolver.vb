@@ -22,13 +22,13 @@ Public Class StatusResolver
         Dim sStatus As String
         Dim result As CacheEntry
 
-        Dim status As String = StringTable.GetString(19705)
+        Dim oid As String = StringTable.GetString(19705)
         Dim cancel As Boolean = False
         Dim connectTo As Boolean = True
         Dim status1 As Boolean = False
         Dim status2 As Boolean = False
-        Dim connecterror As ValueKinds.[Enum] = ValueKinds.[Enum].Success
-        sStatus = scan.IsInService(ipaddress, status, community, networkTimeout, cancel, connectTo, status1, status2, connecterror)
+        Dim state As ValueKinds.[Enum] = ValueKinds.[Enum].Success
+        sStatus = scan.IsInService(ipaddress, oid, community, networkTimeout, cancel, connectTo, status1, status2, state)
 
         ' With status2 forced to True, each test below amounts to its own condition, whatever
         ' IsInService set it to.
