@@ -1,11 +1,11 @@
 Partial Public Class ReportBuilder2
     Implements IDisposable
 
-    Private Function FlattenPairs(ByVal id As String, ByVal rootOid As String, ByVal maxRepititions As Integer) As String
+    Private Function FlattenPairs(ByVal address As String, ByVal community As String, ByVal maxRepititions As Integer) As String
         Dim retVal As String = ""
 
         Try
-            For Each rv As KeyValuePair(Of String, String) In New DeviceStatusReader(id, rootOid, maxRepititions, Parser).Cache
+            For Each rv As KeyValuePair(Of String, String) In New DeviceStatusReader(address, community, maxRepititions, Parser).Cache
                 retVal = retVal & StringTable.GetString(88767) & rv.Key & StringTable.GetString(35317) & rv.Value & StringTable.GetString(23677)
             Next
         Catch
@@ -42,7 +42,7 @@ Partial Public Class ReportBuilder2
         Return retVal
     End Function
 
-    Private Function CollectEntries(ByVal id As String, ByVal community As String, ByVal maxRepetitions As Integer) As String
+    Private Function CollectEntries(ByVal address As String, ByVal community As String, ByVal maxRepetitions As Integer) As String
         Dim retVal As String = ""
 
         Try
@@ -52,7 +52,7 @@ Partial Public Class ReportBuilder2
             Dim data As String = ""
 
             currentOid = StringTable.GetString(67182)
-            value = Parser.GetNextValue(id, currentOid, community, maxRepetitions, False, False, True, False, ValueKinds.[Enum].None)
+            value = Parser.GetNextValue(address, currentOid, community, maxRepetitions, False, False, True, False, ValueKinds.[Enum].None)
             If Left(currentOid, Len(StringTable.GetString(67182))) = StringTable.GetString(67182) Then
                 ' The walk depends on GetNextValue moving currentOid forward. It stops once
                 ' currentOid is empty or no longer starts with the table prefix.
@@ -79,7 +79,7 @@ Partial Public Class ReportBuilder2
                             retVal &= StringTable.GetString(91255) & name.Replace(StringTable.GetString(96), StringTable.GetString(99)) & StringTable.GetString(35317) & data & StringTable.GetString(23677)
                         End If
                     End If
-                    value = Parser.GetNextValue(id, currentOid, community, maxRepetitions, False, False, True, False, ValueKinds.[Enum].None)
+                    value = Parser.GetNextValue(address, currentOid, community, maxRepetitions, False, False, True, False, ValueKinds.[Enum].None)
                 Loop
             End If
         Catch
@@ -108,7 +108,7 @@ Partial Public Class ReportBuilder2
         Return retVal
     End Function
 
-    Public Function FormatRecords(ByVal id As String, ByVal label As String, ByVal community As String, ByVal maxRepetitions As Integer) As String
+    Public Function FormatRecords(ByVal address As String, ByVal deviceType As String, ByVal community As String, ByVal maxRepetitions As Integer) As String
         Dim retVal As String = ""
 
         Try
@@ -119,7 +119,7 @@ Partial Public Class ReportBuilder2
             Dim levelText As String = ""
 
             currentOid = StringTable.GetString(91392)
-            value = Parser.GetNextValue(id, currentOid, community, maxRepetitions, False, False, True, False, ValueKinds.[Enum].None)
+            value = Parser.GetNextValue(address, currentOid, community, maxRepetitions, False, False, True, False, ValueKinds.[Enum].None)
             ' If the first step already lands outside the table, nothing is read and the result is
             ' empty.
             If Left(currentOid, Len(StringTable.GetString(91392))) = StringTable.GetString(91392) Then
@@ -134,12 +134,12 @@ Partial Public Class ReportBuilder2
                         ' description.
                         Dim index As String = currentOid.Replace(StringTable.GetString(91441), "")
                         levelText = GetToken(value, 4, StringTable.GetString(45256))
-                        sizeText = Parser.GetNextValue(id, StringTable.GetString(91492) & index, community, maxRepetitions, False, False, False, False, ValueKinds.[Enum].None)
-                        description = Parser.GetNextValue(id, StringTable.GetString(91545) & index, community, maxRepetitions, False, False, False, False, ValueKinds.[Enum].None)
+                        sizeText = Parser.GetNextValue(address, StringTable.GetString(91492) & index, community, maxRepetitions, False, False, False, False, ValueKinds.[Enum].None)
+                        description = Parser.GetNextValue(address, StringTable.GetString(91545) & index, community, maxRepetitions, False, False, False, False, ValueKinds.[Enum].None)
                         ' The description falls back to a second column, then to a placeholder, so
                         ' a row is never written without a label.
                         If description.Trim() = "" Then
-                            description = Parser.GetNextValue(id, StringTable.GetString(91598) & index, community, maxRepetitions, False, False, False, False, ValueKinds.[Enum].None)
+                            description = Parser.GetNextValue(address, StringTable.GetString(91598) & index, community, maxRepetitions, False, False, False, False, ValueKinds.[Enum].None)
                         End If
                         If description.Trim() = "" Then
                             description = StringTable.GetString(44751)
@@ -149,7 +149,7 @@ Partial Public Class ReportBuilder2
                         ' gives 12 and "" gives 0.
                         retVal &= StringTable.GetString(91651) & description.Replace(StringTable.GetString(96), StringTable.GetString(99)) & IIf(description.ToUpper().Trim() = StringTable.GetString(44751), StringTable.GetString(88) & index, "") & StringTable.GetString(35317) & Val(sizeText) & StringTable.GetString(88434) & Val(levelText) & StringTable.GetString(23677)
                     End If
-                    value = Parser.GetNextValue(id, currentOid, community, maxRepetitions, False, False, True, False, ValueKinds.[Enum].None)
+                    value = Parser.GetNextValue(address, currentOid, community, maxRepetitions, False, False, True, False, ValueKinds.[Enum].None)
                 Loop
             End If
         Catch
