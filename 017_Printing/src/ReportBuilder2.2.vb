@@ -63,10 +63,10 @@ Partial Public Class ReportBuilder2
                     End If
                 Case StringTable.GetString(26844)
                     attributes = New Dictionary(Of String, String)
-                    If (_oidTable IsNot Nothing) Then
-                        If (_oidTable.Results.ValueLists IsNot Nothing) Then
-                            If (_oidTable.Results.ValueLists.Count > 0) Then
-                                For Each item As KeyValuePair(Of String, List(Of String)) In _oidTable.Results.ValueLists
+                    If (_pjlValues IsNot Nothing) Then
+                        If (_pjlValues.Results.ValueLists IsNot Nothing) Then
+                            If (_pjlValues.Results.ValueLists.Count > 0) Then
+                                For Each item As KeyValuePair(Of String, List(Of String)) In _pjlValues.Results.ValueLists
                                     If (Not attributes.ContainsKey(item.Key)) Then
                                         attributes.Add(item.Key, CacheEntry.Format(CacheEntry.Create(ValueKinds.[Enum].Text, FirstNonEmpty(item.Value))))
                                     Else

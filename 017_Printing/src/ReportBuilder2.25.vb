@@ -426,9 +426,9 @@ Partial Public Class ReportBuilder2
                     ' When NormalizeValue set skipDefault, neither the configured supplies nor
                     ' the status query are used.
                     If Not skipDefault Then
-                        If _config IsNot Nothing AndAlso _config.Rows IsNot Nothing AndAlso _config.Rows.Count > 0 Then
+                        If _alertSnapshot IsNot Nothing AndAlso _alertSnapshot.Rows IsNot Nothing AndAlso _alertSnapshot.Rows.Count > 0 Then
                             Dim seenNames As New List(Of String)
-                            For Each item As ProgressTracker In _config.Rows
+                            For Each item As ProgressTracker In _alertSnapshot.Rows
                                 Dim resolved As String = ClassifierUtils.FindCategory(item.Name, modeMatched)
                                 If Not String.IsNullOrEmpty(resolved) Then
                                     item.Name = resolved

@@ -113,8 +113,8 @@ Partial Public Class ReportBuilder2
 
             ' OID table keys are stored without the prefix, and the parsed number is stored
             ' rather than the raw text.
-            If _oidTable IsNot Nothing Then
-                For Each entry As KeyValuePair(Of String, List(Of String)) In _oidTable.Entries
+            If _pjlValues IsNot Nothing Then
+                For Each entry As KeyValuePair(Of String, List(Of String)) In _pjlValues.Entries
                     Dim number As Integer = 0
                     If Integer.TryParse(FirstNonEmpty(entry.Value), number) Then
                         If Not values.ContainsKey(entry.Key) Then

@@ -10,7 +10,7 @@ Partial Public Class ReportBuilder2 : Implements IDisposable
     ''' Parser is handed over as it is at this call, so assign it before calling this.
     ''' </summary>
     Public Sub SetParameters(ByVal address As String, ByVal community As String, ByVal port As Integer)
-        _config = New AlertSnapshot(address, community, port, Parser)
+        _alertSnapshot = New AlertSnapshot(address, community, port, Parser)
     End Sub
 
     ''' <summary>
@@ -21,15 +21,15 @@ Partial Public Class ReportBuilder2 : Implements IDisposable
         Dim result As String = ""
         Try
 
-            For Each pair As KeyValuePair(Of String, String) In _config.AlertDescriptions
+            For Each pair As KeyValuePair(Of String, String) In _alertSnapshot.AlertDescriptions
                 result &= StringTable.GetString(91255) & pair.Key & StringTable.GetString(35317) & pair.Value & StringTable.GetString(23677)
 
                 ' Adds or replaces the entry, so an alert key seen on an earlier call does not
                 ' throw. Every alert gets the snapshot's single State.
                 If Not Statuses.ContainsKey(pair.Key) Then
-                    Statuses.Add(pair.Key, _config.State)
+                    Statuses.Add(pair.Key, _alertSnapshot.State)
                 Else
-                    Statuses(pair.Key) = _config.State
+                    Statuses(pair.Key) = _alertSnapshot.State
                 End If
             Next
         Catch
@@ -41,8 +41,8 @@ Partial Public Class ReportBuilder2 : Implements IDisposable
 
     Public Sub Connect(ByVal address As IPAddress, ByVal timeout As Integer)
         Dim client As New PrinterClient(PrinterClient.Mode.[Default], address.ToString, Me._port)
-        Me._oidTable = New PacketSender
-        Me._oidTable.Load(client.Result)
+        Me._pjlValues = New PacketSender
+        Me._pjlValues.Load(client.Result)
     End Sub
 
     ''' <summary>

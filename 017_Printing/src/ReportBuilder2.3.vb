@@ -46,8 +46,8 @@ Partial Public Class ReportBuilder2
                     If Trim(result) = "" Then
                         result = Parser.GetValue(host, StringTable.GetString(71243), community, snmpVersion, False, False, False, False)
                     End If
-                    If Trim(result) = "" AndAlso _oidTable IsNot Nothing Then
-                        Dim oidValue As String = FirstNonEmpty(_oidTable.Entries(StringTable.GetString(71298)))
+                    If Trim(result) = "" AndAlso _pjlValues IsNot Nothing Then
+                        Dim oidValue As String = FirstNonEmpty(_pjlValues.Entries(StringTable.GetString(71298)))
                         If Not String.IsNullOrEmpty(oidValue) Then
                             result = oidValue
                         End If

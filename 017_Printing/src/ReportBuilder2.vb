@@ -6,8 +6,8 @@ Partial Public Class ReportBuilder2
     Private _pageFetcher As PageFetcher
     Private _printerClient As New PrinterClient2
     Private _dnsResolver As New DnsResolver
-    Private _config As AlertSnapshot
-    Private _oidTable As PacketSender
+    Private _alertSnapshot As AlertSnapshot
+    Private _pjlValues As PacketSender
     Private _isHPSNMPProxy As Boolean = False
     Private _pjlClientSocket As System.Net.Sockets.TcpClient
     Public Statuses As New Dictionary(Of String, ValueKinds.[Enum])
@@ -161,9 +161,9 @@ Partial Public Class ReportBuilder2
                         Statuses(key) = ValueKinds.[Enum].Found
                     End If
 
-                    If String.IsNullOrEmpty(result) AndAlso Not _oidTable Is Nothing Then
-                        If _oidTable.Entries.ContainsKey(key) Then
-                            Dim candidate As String = FirstNonEmpty(_oidTable.Entries(key))
+                    If String.IsNullOrEmpty(result) AndAlso Not _pjlValues Is Nothing Then
+                        If _pjlValues.Entries.ContainsKey(key) Then
+                            Dim candidate As String = FirstNonEmpty(_pjlValues.Entries(key))
                             If Not String.IsNullOrEmpty(candidate) Then
                                 result = candidate
                                 Statuses(key) = ValueKinds.[Enum].Found
