@@ -205,15 +205,15 @@ Partial Public Class PageFetcher
                 ' swallowed, leaving summary unchanged.
                 If Not blackFound Then
                     Dim firstBlackCount, secondBlackCount As Integer
-                    Dim secondBlackParsed As Boolean = Integer.TryParse(secondBlack, secondBlackCount)
-                    Dim firstBlackParsed As Boolean = Integer.TryParse(firstBlack, firstBlackCount)
+                    Integer.TryParse(secondBlack, secondBlackCount)
+                    Integer.TryParse(firstBlack, firstBlackCount)
                     blackTotal = (firstBlackCount + secondBlackCount).ToString
                 End If
 
                 If Not colorFound Then
                     Dim firstColorCount, secondColorCount As Integer
-                    Dim secondColorParsed As Boolean = Integer.TryParse(secondColor, secondColorCount)
-                    Dim firstColorParsed As Boolean = Integer.TryParse(firstColor, firstColorCount)
+                    Integer.TryParse(secondColor, secondColorCount)
+                    Integer.TryParse(firstColor, firstColorCount)
                     colorTotal = (firstColorCount + secondColorCount).ToString
                 End If
 

@@ -95,11 +95,11 @@ Public Class PrinterStatus
                 ' A failed TryParse leaves 0, so a missing or non-numeric level or capacity
                 ' yields 0 rather than an error.
                 Dim percentLevel As Integer
-                Dim levelUsed As Boolean = Integer.TryParse( _
+                Integer.TryParse( _
                     cart.Percent_Level, _
                     percentLevel)
                 Dim maximumCapacity As Integer
-                Dim capacityUsed As Boolean = Integer.TryParse( _
+                Integer.TryParse( _
                     cart.Max_Capacity, _
                     maximumCapacity)
                 ' "/" is floating division here. For example, 40% of 250 gives CInt(0.4 * 250)
@@ -148,7 +148,7 @@ Public Class PrinterStatus
         Dim retval As New Dictionary(Of String, String)
         Dim replacement As CartridgeReplacement
         Dim replacementCount As Integer
-        Dim result As Boolean, ser As XmlSerializer, reader As XmlReader
+        Dim ser As XmlSerializer, reader As XmlReader
 
         If Not _nav Is Nothing Then
             _iter = _nav.Select(StringTable.GetString(5581))
@@ -162,7 +162,7 @@ Public Class PrinterStatus
                 replacement = _
                     DirectCast(ser.Deserialize(reader), CartridgeReplacement)
 
-                result = Integer.TryParse( _
+                Integer.TryParse( _
                     replacement.Total_Cartridges_Used, _
                     replacementCount)
 
@@ -181,7 +181,7 @@ Public Class PrinterStatus
         Dim retval As New Dictionary(Of String, String)
         Dim phReplacement As PrintheadReplacement
         Dim phReplacementCount As Integer
-        Dim result As Boolean, ser As XmlSerializer, reader As XmlReader
+        Dim ser As XmlSerializer, reader As XmlReader
 
         If Not _nav Is Nothing Then
             _iter = _nav.Select(StringTable.GetString(5971))
@@ -195,7 +195,7 @@ Public Class PrinterStatus
                 phReplacement = _
                     DirectCast(ser.Deserialize(reader), PrintheadReplacement)
 
-                result = Integer.TryParse( _
+                Integer.TryParse( _
                     phReplacement.Total_Printheads_Used, _
                     phReplacementCount)
                 retval.Add( _
@@ -231,7 +231,7 @@ Public Class PrinterStatus
                     DirectCast(ser.Deserialize(reader), CounterEntry)
 
                 Dim count As Integer
-                Dim result As Boolean = Integer.TryParse(entry.Count, count)
+                Integer.TryParse(entry.Count, count)
                 retval.Add(StringTable.GetString(6677) & entry.Label, CStr(count))
             End While
         End If
@@ -260,7 +260,7 @@ Public Class PrinterStatus
                     New XmlReaderSettings() With {.CheckCharacters = False})
 
                 Dim count As Integer
-                Dim result As Boolean = Integer.TryParse(DirectCast(ser.Deserialize(reader), CounterEntry).Count, count)
+                Integer.TryParse(DirectCast(ser.Deserialize(reader), CounterEntry).Count, count)
                 retval.Add(StringTable.GetString(6775), CStr(count))
             End While
         End If
@@ -292,7 +292,7 @@ Public Class PrinterStatus
                     DirectCast(ser.Deserialize(reader), CategoryCounterEntry)
 
                 Dim count As Integer
-                Dim result As Boolean = Integer.TryParse(entry.Count, count)
+                Integer.TryParse(entry.Count, count)
                 retval.Add(entry.Category.ToUpper(), CStr(count))
             End While
         End If
@@ -324,7 +324,7 @@ Public Class PrinterStatus
                     DirectCast(ser.Deserialize(reader), ColorCounterEntry)
 
                 Dim pullsCount As Integer
-                Dim result As Boolean = Integer.TryParse(entry.Count, pullsCount)
+                Integer.TryParse(entry.Count, pullsCount)
                 dicColorPulls.Add(entry.Color.ToUpper(), CStr(pullsCount))
             End While
         End If
@@ -352,7 +352,7 @@ Public Class PrinterStatus
                     DirectCast(ser.Deserialize(reader), ColorCounterEntry)
 
                 Dim pullsCount As Integer
-                Dim result As Boolean = Integer.TryParse(entry.Count, pullsCount)
+                Integer.TryParse(entry.Count, pullsCount)
                 dicColorPulls.Add(entry.Color.ToUpper(), CStr(pullsCount))
             End While
         End If
