@@ -133,30 +133,30 @@ Partial Public Class ReportBuilder2
                                     If Not secondaryPartB.HasValue Then
                                         secondaryPartB = 0
                                     End If
-                                    Dim adr As Integer? = secondaryPartB
+                                    Dim subtotal As Integer? = secondaryPartB
                                     ' Only Nothing is screened before parsing; any text
                                     ' Integer.Parse rejects aborts the whole summary through
                                     ' the Catch.
-                                    Dim modperf As Integer = Integer.Parse(values(StringTable.GetString(84706)))
-                                    secondaryPartB = If(adr Is Nothing, Nothing, adr + modperf)
+                                    Dim partCount As Integer = Integer.Parse(values(StringTable.GetString(84706)))
+                                    secondaryPartB = If(subtotal Is Nothing, Nothing, subtotal + partCount)
                                 End If
 
                                 If values.ContainsKey(StringTable.GetString(88823)) And Not values(StringTable.GetString(88823)) Is Nothing Then
                                     If Not secondaryPartB.HasValue Then
                                         secondaryPartB = 0
                                     End If
-                                    Dim adr As Integer? = secondaryPartB
-                                    Dim modperf As Integer = Integer.Parse(values(StringTable.GetString(88823)))
-                                    secondaryPartB = If(adr Is Nothing, Nothing, adr + modperf)
+                                    Dim subtotal As Integer? = secondaryPartB
+                                    Dim partCount As Integer = Integer.Parse(values(StringTable.GetString(88823)))
+                                    secondaryPartB = If(subtotal Is Nothing, Nothing, subtotal + partCount)
                                 End If
 
                                 If values.ContainsKey(StringTable.GetString(84751)) And Not values(StringTable.GetString(84751)) Is Nothing Then
                                     If Not secondaryPartB.HasValue Then
                                         secondaryPartB = 0
                                     End If
-                                    Dim adr As Integer? = secondaryPartB
-                                    Dim modperf As Integer = Integer.Parse(values(StringTable.GetString(84751)))
-                                    secondaryPartB = If(adr Is Nothing, Nothing, adr + modperf)
+                                    Dim subtotal As Integer? = secondaryPartB
+                                    Dim partCount As Integer = Integer.Parse(values(StringTable.GetString(84751)))
+                                    secondaryPartB = If(subtotal Is Nothing, Nothing, subtotal + partCount)
                                 End If
 
                                 If secondaryPartB.HasValue Then
@@ -171,27 +171,27 @@ Partial Public Class ReportBuilder2
                                     If Not secondaryPartA.HasValue Then
                                         secondaryPartA = 0
                                     End If
-                                    Dim adr As Integer? = secondaryPartA
-                                    Dim modperf As Integer = Integer.Parse(values(StringTable.GetString(84620)))
-                                    secondaryPartA = If(adr Is Nothing, Nothing, adr + modperf)
+                                    Dim subtotal As Integer? = secondaryPartA
+                                    Dim partCount As Integer = Integer.Parse(values(StringTable.GetString(84620)))
+                                    secondaryPartA = If(subtotal Is Nothing, Nothing, subtotal + partCount)
                                 End If
 
                                 If values.ContainsKey(StringTable.GetString(88907)) And Not values(StringTable.GetString(88907)) Is Nothing Then
                                     If Not secondaryPartA.HasValue Then
                                         secondaryPartA = 0
                                     End If
-                                    Dim adr As Integer? = secondaryPartA
-                                    Dim modperf As Integer = Integer.Parse(values(StringTable.GetString(88907)))
-                                    secondaryPartA = If(adr Is Nothing, Nothing, adr + modperf)
+                                    Dim subtotal As Integer? = secondaryPartA
+                                    Dim partCount As Integer = Integer.Parse(values(StringTable.GetString(88907)))
+                                    secondaryPartA = If(subtotal Is Nothing, Nothing, subtotal + partCount)
                                 End If
 
                                 If values.ContainsKey(StringTable.GetString(84663)) And Not values(StringTable.GetString(84663)) Is Nothing Then
                                     If Not secondaryPartA.HasValue Then
                                         secondaryPartA = 0
                                     End If
-                                    Dim adr As Integer? = secondaryPartA
-                                    Dim modperf As Integer = Integer.Parse(values(StringTable.GetString(84663)))
-                                    secondaryPartA = If(adr Is Nothing, Nothing, adr + modperf)
+                                    Dim subtotal As Integer? = secondaryPartA
+                                    Dim partCount As Integer = Integer.Parse(values(StringTable.GetString(84663)))
+                                    secondaryPartA = If(subtotal Is Nothing, Nothing, subtotal + partCount)
                                 End If
 
                                 If secondaryPartA.HasValue Then
