@@ -9,7 +9,7 @@ Imports DalmeBex.DCA.IPFRemote
 
 Public Class RemoteService
     Inherits MarshalByRefObject
-    Implements IRemoteService
+    Implements IPFRemote
 
 
     Private serverChannel As IpcServerChannel = Nothing
@@ -34,7 +34,7 @@ Public Class RemoteService
 
     Public Delegate Sub ProfileChangedHandler(ByVal ProfileName As String)
     Public Shared Event ProfileChanged As ProfileChangedHandler
-    Public Function NotifyProfileChanged(ByVal ProfileName As String) As Boolean Implements IRemoteService.LaunchScan
+    Public Function NotifyProfileChanged(ByVal ProfileName As String) As Boolean Implements IPFRemote.LaunchScan
         instance = Me
 
         RaiseEvent ProfileChanged(ProfileName)
@@ -44,13 +44,13 @@ Public Class RemoteService
 
     Public Delegate Sub RefreshHandler()
     Public Shared Event Refreshed As RefreshHandler
-    Public Sub RaiseRefreshed() Implements IRemoteService.CancelScan
+    Public Sub RaiseRefreshed() Implements IPFRemote.CancelScan
         instance = Me
 
         RaiseEvent Refreshed()
     End Sub
 
-    Public Property State() As StateClass Implements IRemoteService.ScanStatus
+    Public Property State() As StateClass Implements IPFRemote.ScanStatus
         Get
             Return scanState
         End Get
@@ -99,7 +99,7 @@ Public Class RemoteService
     Public Delegate Sub ShutdownHandler()
     Public Shared Event ShutdownRequested As ShutdownHandler
 
-    Public Sub RequestShutdown() Implements IRemoteService.Stop, IRemoteService.GetSettings
+    Public Sub RequestShutdown() Implements IPFRemote.Stop, IPFRemote.GetSettings
         instance = Me
 
         RaiseEvent ShutdownRequested()

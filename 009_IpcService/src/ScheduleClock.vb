@@ -15,7 +15,7 @@ Public Class ScheduleClock
 		' Remove the UTC offset from the specified date/time
 		' Calculate the next date that has passed using the RecurrencePattern
 		' Add the UTC offset back to the specified date/time and return it
-		Dim pattern As ScheduleParser = ScheduleParser.Parse(patternText, TimeZone.CurrentTimeZone.GetUtcOffset(Now), True)
+		Dim pattern As RecurrenceRule = RecurrenceRule.Parse(patternText, TimeZone.CurrentTimeZone.GetUtcOffset(Now), True)
 		' NextOccurrence is compared against DateTime.UtcNow, so the start is moved to UTC
 		' first; with an offset of -5 hours, 09:00 local becomes 14:00.
 		startTime = startTime.Add(TimeZone.CurrentTimeZone.GetUtcOffset(Now).Negate())
@@ -25,23 +25,23 @@ Public Class ScheduleClock
 		Dim nextRun As DateTime
 
 		' Each branch rebuilds the parsed schedule with the shifted start time as its anchor.
-		If TypeOf pattern Is DailySchedule Then
-			Dim daily As New DailySchedule(DirectCast(pattern, DailySchedule).DayInterval, startTime)
+		If TypeOf pattern Is DailyRecurrence Then
+			Dim daily As New DailyRecurrence(DirectCast(pattern, DailyRecurrence).DayInterval, startTime)
 			nextRun = daily.NextOccurrence(DateTime.UtcNow)
-		ElseIf TypeOf pattern Is WeeklySchedule Then
-			Dim targetDay As DayOfWeek = DirectCast(pattern, WeeklySchedule).Weekday
-			Dim weekly As New WeeklySchedule(DirectCast(pattern, WeeklySchedule).WeekInterval, targetDay, startTime)
+		ElseIf TypeOf pattern Is WeeklyRecurrence Then
+			Dim targetDay As DayOfWeek = DirectCast(pattern, WeeklyRecurrence).Weekday
+			Dim weekly As New WeeklyRecurrence(DirectCast(pattern, WeeklyRecurrence).WeekInterval, targetDay, startTime)
 			nextRun = weekly.NextOccurrence(DateTime.UtcNow)
-		ElseIf TypeOf pattern Is IntervalSchedule Then
-			Dim intervalValue As Integer = DirectCast(pattern, IntervalSchedule).IntervalValue
-			Dim intervalUnit As Integer = DirectCast(pattern, IntervalSchedule).IntervalUnit
-			Dim interval As New IntervalSchedule(intervalValue, intervalUnit, startTime)
+		ElseIf TypeOf pattern Is HourlyRecurrence Then
+			Dim intervalValue As Integer = DirectCast(pattern, HourlyRecurrence).IntervalValue
+			Dim intervalUnit As Integer = DirectCast(pattern, HourlyRecurrence).IntervalUnit
+			Dim interval As New HourlyRecurrence(intervalValue, intervalUnit, startTime)
 			nextRun = interval.NextOccurrence(DateTime.UtcNow)
-		ElseIf TypeOf pattern Is NthWeekdaySchedule Then
-			Dim offset As NthWeekdaySchedule.OffsetValue = DirectCast(pattern, NthWeekdaySchedule).Ordinal
-			Dim monthInterval As Integer = DirectCast(pattern, NthWeekdaySchedule).Interval
-			Dim targetDay As DayOfWeek = DirectCast(pattern, NthWeekdaySchedule).Weekday
-			Dim nthWeekday As New NthWeekdaySchedule(offset, targetDay, monthInterval, startTime)
+		ElseIf TypeOf pattern Is MonthlyRecurrence2 Then
+			Dim offset As MonthlyRecurrence2.OffsetValue = DirectCast(pattern, MonthlyRecurrence2).Ordinal
+			Dim monthInterval As Integer = DirectCast(pattern, MonthlyRecurrence2).Interval
+			Dim targetDay As DayOfWeek = DirectCast(pattern, MonthlyRecurrence2).Weekday
+			Dim nthWeekday As New MonthlyRecurrence2(offset, targetDay, monthInterval, startTime)
 			nextRun = nthWeekday.NextOccurrence(DateTime.UtcNow)
 		End If
 
