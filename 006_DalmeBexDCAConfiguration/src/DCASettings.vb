@@ -360,7 +360,7 @@ Namespace Global.DalmeBex.DCA
         Private Function IniText() As String
             Dim sb As New StringBuilder("[DCAService]" & vbCrLf)
             For Each key As String In IniKeys
-                sb.AppendLine(key & "=" & CStr(GetType(DCASettings).GetProperty(key).GetValue(Me, Nothing).ToString()))
+                sb.AppendLine(key & "=" & GetType(DCASettings).GetProperty(key).GetValue(Me, Nothing).ToString())
             Next
             Return sb.ToString()
         End Function

@@ -371,7 +371,7 @@ Public Class SyncScheduler
         ' capped at 300000. For example 5000 becomes somewhere in 31000 to 39000, and about
         ' ten straight failures reach the cap.
         Static Dim nextTryInterval As Integer = WEBSERVICECHECK_FAILURE_RETRY_INTERVAL_MS
-        Dim random As Integer = CInt(New Random(Now.Millisecond).Next(0, 5) * 1000)
+        Dim random As Integer = New Random(Now.Millisecond).Next(0, 5) * 1000
 
         ' Next(1, 3) returns 1 or 2, so the jitter is negated about half the time.
         If New Random(Now.Millisecond).Next(1, 3) = 1 Then random = random * -1

@@ -438,7 +438,7 @@ Namespace DalmeBex.Common.BaseObjects.Serialization
 							Dim xmrAdapter As XmlReader = XmlReader.Create(New StringReader(strData), _
 								New XmlReaderSettings() With {.CheckCharacters = False})
 
-							objValue = CType(slrXml.Deserialize(xmrAdapter), Object)
+							objValue = slrXml.Deserialize(xmrAdapter)
 
 							If (objValue.GetType() IsNot propertyType) Then
 								Throw New Exception("Wrong property type: expected " _
@@ -473,7 +473,7 @@ Namespace DalmeBex.Common.BaseObjects.Serialization
 							Dim slrXml As XmlSerializer = New XmlSerializer(propertyType)
 							Dim txrStream As TextWriter = New StringWriter()
 
-							slrXml.Serialize(txrStream, CType(value, Object))
+							slrXml.Serialize(txrStream, value)
 
 							strData = txrStream.ToString()
 

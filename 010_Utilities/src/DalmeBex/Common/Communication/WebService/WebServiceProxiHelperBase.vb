@@ -149,7 +149,7 @@ Namespace DalmeBex.Common.Communication.WebService
 
                 ' The response must deserialize as a VoidResponse. Any other type causes an
                 ' InvalidCastException, which is reported as PackageException.
-                response = New VoidResponse(CType(CObj(packageResponse), VoidResponse))
+                response = New VoidResponse(CType(packageResponse, VoidResponse))
 
                 Return response
 
