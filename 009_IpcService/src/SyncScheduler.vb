@@ -76,13 +76,11 @@ Public Class SyncScheduler
         Settings.Profiles.Keys.CopyTo(allKeys, 0)
 
         For Each item As String In allKeys
-            Dim tempObject As New DeltaTransmitter(Settings.WebServiceURL, Settings, item)
-            ProfileCollections.Add(item, tempObject)
+            ProfileCollections.Add(item, New DeltaTransmitter(Settings.WebServiceURL, Settings, item))
 
             If Settings.Profiles(item).PerformLocalPush Then
                 If Settings.Profiles(item).LocalCycle.Trim() <> "" Then
-                    Dim temp2 As New ScheduleClock()
-                    ProfileLocalCollections.Add(item, temp2)
+                    ProfileLocalCollections.Add(item, New ScheduleClock())
                 End If
             End If
         Next
@@ -177,8 +175,7 @@ Public Class SyncScheduler
                     Dim ProfileName As String = foundProfile.Key
 
                     If Not ProfileCollections.ContainsKey(ProfileName) Then
-                        Dim tempObject As New DeltaTransmitter(Settings.WebServiceURL, Settings, ProfileName)
-                        ProfileCollections.Add(ProfileName, tempObject)
+                        ProfileCollections.Add(ProfileName, New DeltaTransmitter(Settings.WebServiceURL, Settings, ProfileName))
                         Log.LogMessageToApplicationLog(String.Format(My.Resources.WSNewProfileSet, ProfileName))
                     End If
 
@@ -210,8 +207,7 @@ Public Class SyncScheduler
                     If Settings.Profiles(ProfileName).PerformLocalPush Then
                         If Settings.Profiles(ProfileName).LocalCycle.Trim() <> "" Then
                             If Not ProfileLocalCollections.ContainsKey(ProfileName) Then
-                                Dim tempObject As New ScheduleClock
-                                ProfileLocalCollections.Add(ProfileName, tempObject)
+                                ProfileLocalCollections.Add(ProfileName, New ScheduleClock)
 
                                 Log.LogMessageToApplicationLog(String.Format(My.Resources.LocalInitiateProf, ProfileName))
                             End If
@@ -350,7 +346,7 @@ Public Class SyncScheduler
             ' tick.
             SettingsStore.LoadSettings(currentSettings, status.GetSettingsSource())
 
-            Dim connected As Boolean = TransferClient.CheckConnection()
+            TransferClient.CheckConnection()
         Catch ex As Exception
             Log.LogToFile(String.Format(My.Resources.WSCheckFailed, ex.Message))
             Log.LogMessageToApplicationLog(ex.StackTrace)

@@ -56,14 +56,13 @@ Public Class TrapReceiver
 
     '* The main thread body
     Private Sub bgWorker_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs) Handles bgWorker.DoWork
-        Dim worker As BackgroundWorker = CType(sender, BackgroundWorker)
         trapSocket = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
         remoteEndPoint = New IPEndPoint(Net.IPAddress.Any, TrapPort)
         trapSocket.Bind(remoteEndPoint)
 
         ' DoWork returns as soon as the first read is queued, so the worker completes at once.
         ' Reception goes on in socket callbacks.
-        Dim started As Boolean = Me.BeginReceive()
+        Me.BeginReceive()
     End Sub
 
     '* Worker Finished
@@ -134,7 +133,7 @@ Public Class TrapReceiver
             ' remoteEndPoint, which ProcessPacket reads.
             Me.ProcessPacket(SnmpPacket.GetProtocolVersion(buffer, received), received)
             'And start a new asynchronous read
-            Dim restarted As Boolean = Me.BeginReceive()
+            Me.BeginReceive()
         End If
 
     End Sub

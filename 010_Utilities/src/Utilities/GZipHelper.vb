@@ -20,7 +20,7 @@ Public Class GZipHelper
             oGZipStream.Close()
             oMemoryStream.Position = 0
             Dim compressedData(CInt(oMemoryStream.Length)) As Byte
-            Dim g As Integer = oMemoryStream.Read(compressedData, _
+            oMemoryStream.Read(compressedData, _
                                           0, _
                                           CInt(oMemoryStream.Length))
             oGZipStream = Nothing
@@ -43,7 +43,7 @@ Public Class GZipHelper
             oGZipStream.Close()
             oMemoryStream.Position = 0
             Dim compressedData(CInt(oMemoryStream.Length)) As Byte
-            Dim g As Integer = oMemoryStream.Read(compressedData, _
+            oMemoryStream.Read(compressedData, _
                                           0, _
                                           CInt(oMemoryStream.Length))
             oGZipStream = Nothing

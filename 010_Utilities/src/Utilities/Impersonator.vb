@@ -19,7 +19,7 @@ Namespace Utilities
             LoggedOn = False
             ' When the flag is set, impersonation is tried at once and its result discarded; a
             ' failure leaves IsImpersonating False.
-            If pbExceptionIfFail = True Then Dim b = Impersonate()
+            If pbExceptionIfFail = True Then Impersonate()
 
         End Sub
 

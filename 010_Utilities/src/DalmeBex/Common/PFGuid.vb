@@ -212,9 +212,7 @@ Partial Public Class PFGuid
         If IsNothing(g) Then
             Return Nothing
         Else
-            Dim x As Guid = g.ToGuid
-            Dim y As Guid? = x
-            Return y
+            Return g.ToGuid
         End If
     End Operator
 
