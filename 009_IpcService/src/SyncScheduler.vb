@@ -94,10 +94,10 @@ Public Class SyncScheduler
 
         'This is where we initiate the webservice check processes.
         If WebServiceError.IsWebServiceDisabled = False Then
-            ' Period -1 makes this a one-shot timer. InititateWebServiceCheck creates the next
+            ' An infinite period makes this a one-shot timer. InititateWebServiceCheck creates the next
             ' one, forming a self-rescheduling chain. Keeping it in Defer holds a reference to
             ' the live timer.
-            Defer = New Threading.Timer(AddressOf InititateWebServiceCheck, Nothing, WEBSERVICECHECK_FAILURE_RETRY_INTERVAL_MS, -1)
+            Defer = New Threading.Timer(AddressOf InititateWebServiceCheck, Nothing, WEBSERVICECHECK_FAILURE_RETRY_INTERVAL_MS, Threading.Timeout.Infinite)
 
             Dim tempProfile As DCASettings.Profile = Settings.GetDefaultProfile()
 
@@ -105,14 +105,14 @@ Public Class SyncScheduler
                 ' ScanInterval is in minutes, so 60 becomes 3600000 ms.
                 _webServiceCheckTimer.Interval = tempProfile.ScanInterval * 60000
             Else
-                _webServiceCheckTimer.Interval = 3600000
+                _webServiceCheckTimer.Interval = WEBSERVICECHECK_CONNECTION_SUCCESS_INTERVAL_MS
             End If
         Else
             Log.LogToFile(My.Resources.NoticeDisabledWebServ)
             ' While disabled, the first check waits the full expire time instead of the 5000
             ' ms used when enabled.
             Dim interval As Integer = WebServiceError.GetTransmissionExpireTimeMs()
-            Defer = New Threading.Timer(AddressOf InititateWebServiceCheck, Nothing, interval, -1)
+            Defer = New Threading.Timer(AddressOf InititateWebServiceCheck, Nothing, interval, Threading.Timeout.Infinite)
             _webServiceCheckTimer.Interval = interval
 
             If interval > 0 Then
@@ -325,7 +325,7 @@ Public Class SyncScheduler
         End If
 
         'Setup the retry timer.
-        Defer = New Threading.Timer(AddressOf InititateWebServiceCheck, Nothing, msToWait, -1)
+        Defer = New Threading.Timer(AddressOf InititateWebServiceCheck, Nothing, msToWait, Threading.Timeout.Infinite)
         Log.LogMessageToApplicationLog(String.Format(My.Resources.WSCheckNext, msToWait))
     End Sub
 
@@ -467,7 +467,7 @@ Public Class SyncScheduler
             Dim lngMsToWait As Integer = DetermineAppropriateRetryTime(usbscan)
 
             ' Overwrites Defer with a new one-shot timer that restarts the check chain.
-            Defer = New Threading.Timer(AddressOf InititateWebServiceCheck, Nothing, lngMsToWait, -1)
+            Defer = New Threading.Timer(AddressOf InititateWebServiceCheck, Nothing, lngMsToWait, Threading.Timeout.Infinite)
 
             Log.LogMessageToApplicationLog(String.Format(My.Resources.WSCheckNext, lngMsToWait))
         End If

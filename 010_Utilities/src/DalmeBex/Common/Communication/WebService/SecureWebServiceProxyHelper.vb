@@ -52,7 +52,7 @@ Namespace DalmeBex.Common.Communication.WebService
 
             ' Only the Void request may go out unencrypted. Void() in the base class goes through
             ' this override and passes this check.
-            If "00000000-0000-0000-0000-000000000000" = request.RequestTypeID.ToString Then
+            If WebServiceHelperBase.requestTypeID_Void = request.RequestTypeID.ToString Then
                 responseString = MyBase.Process(request)
             Else
                 Throw New PackageException("Unsecured requests with Request Type other than Void are not supported by SecureWebServiceProxyHelper. ")

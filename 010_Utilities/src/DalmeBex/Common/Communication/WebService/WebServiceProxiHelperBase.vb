@@ -140,7 +140,7 @@ Namespace DalmeBex.Common.Communication.WebService
                 Dim voidRequest As New RequestBase()
                 ' Void is sent as a plain, unencrypted RequestBase. Process is overridable, so a
                 ' subclass's checks apply here.
-                voidRequest.RequestTypeID = New Guid("00000000-0000-0000-0000-000000000000")
+                voidRequest.RequestTypeID = New Guid(WebServiceHelperBase.requestTypeID_Void)
                 Dim strResponse As String = Process(voidRequest)
 
                 If Not Package.TryDeserializeFromXml(strResponse, packageResponse) Then
