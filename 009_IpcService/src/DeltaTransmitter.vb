@@ -8,12 +8,12 @@ Public Class DeltaTransmitter
 
 #Region "Constructors"
 
-	Public Sub New(ByVal deltaFileName As String, ByRef settings As DCASettings, ByRef profileName As String)
+	Public Sub New(ByVal serverUrl As String, ByRef settings As DCASettings, ByRef profileName As String)
 		Dim machineName As String = New MachineInfo().Name
 		Dim userName As String = New UserInfo().Name
 		' The profile indexer throws if profileName is not a key, and only that profile's
 		' MaskHostPrivateInfo setting reaches the delta file.
-		m_Outgoing = New DeltaFile(machineName, userName, deltaFileName, settings.Profiles(profileName).MaskHostPrivateInfo)
+		m_Outgoing = New DeltaFile(machineName, userName, serverUrl, settings.Profiles(profileName).MaskHostPrivateInfo)
 	End Sub
 
 #End Region

@@ -260,7 +260,7 @@ Public Class SyncScheduler
     End Sub
 
     Private Sub InititateWebServiceCheck(ByVal state As Object)
-        Dim intErrorMsg As TransferResultStatus?
+        Dim checkResult As TransferResultStatus?
 
         Log.LogMessageToApplicationLog(My.Resources.InitCheckWS)
 
@@ -270,11 +270,11 @@ Public Class SyncScheduler
             'If the webservice is not disabled and new work exists, retrieve a new set of profiles and settings for the new scan cycle.
             If Not WebServiceError.IsWebServiceDisabled AndAlso IO.Directory.GetFiles(AppPaths.GetExecutablePath() & My.Resources.DirMarker).Length > 0 Then
                 Dim Client As TransferClient = GetWebServiceManagerObject()
-                ' Stops at the first non-success. intErrorMsg ends as Success only if every
+                ' Stops at the first non-success. checkResult ends as Success only if every
                 ' profile succeeded. With no results it stays empty, and the retry falls back
                 ' to 5000 ms.
                 For Each kvp As KeyValuePair(Of String, TransferClient.ProfileTransferResult) In Client.CheckForNewWork(False)
-                    intErrorMsg = kvp.Value.GetTransmissionResult
+                    checkResult = kvp.Value.GetTransmissionResult
                     If kvp.Value.GetTransmissionResult <> TransferResultStatus.Success Then
                         Exit For
                     End If
@@ -286,18 +286,18 @@ Public Class SyncScheduler
                 Log.LogTransmissionInfoText(My.Resources.WSTryGetMessage)
 
                 'Request an update on the current settings from the web-service.
-                intErrorMsg = Client.CheckForSettings().GetTransmissionResult
+                checkResult = Client.CheckForSettings().GetTransmissionResult
             End If
         Catch
             ' Any exception counts as an ordinary Failure, so it takes the growing back-off
             ' rather than the critical path.
-            intErrorMsg = TransferResultStatus.Failure
+            checkResult = TransferResultStatus.Failure
         End Try
 
         'Complete wrangling here.
-        If intErrorMsg.HasValue Then
+        If checkResult.HasValue Then
             'Based on the result of the check... set pertinent settings as appropriate.
-            If intErrorMsg = TransferResultStatus.Success Then
+            If checkResult = TransferResultStatus.Success Then
                 'Enable the web-services as no errors were encountered.
                 If GetProfileClient(My.Resources.DefaultProfileName) IsNot Nothing Then GetProfileClient(My.Resources.DefaultProfileName).RemoteState.TransmissionState = SyncState.Completed
                 MessagingServer.State.TransmissionState = SyncState.Completed
@@ -307,7 +307,7 @@ Public Class SyncScheduler
                 WebServiceError.ResetErrorStatus()
             Else
                 'An error was encountered and we need to determine how to proceed.
-                If intErrorMsg = TransferResultStatus.CriticalFailure Then
+                If checkResult = TransferResultStatus.CriticalFailure Then
                     ' Only critical failures advance the retry counter. Ordinary failures just
                     ' lengthen the interval.
                     WebServiceError.TickRetryAttempt()
@@ -319,7 +319,7 @@ Public Class SyncScheduler
 
             ' Must run after ResetErrorStatus or TickRetryAttempt, because the critical path
             ' reads the expire time those calls update.
-            msToWait = DetermineAppropriateRetryTime(intErrorMsg.Value)
+            msToWait = DetermineAppropriateRetryTime(checkResult.Value)
         Else
             msToWait = WEBSERVICECHECK_FAILURE_RETRY_INTERVAL_MS
         End If
@@ -454,8 +454,8 @@ Public Class SyncScheduler
             Log.LogMessageToApplicationLog(My.Resources.MgrHandlerForReciprocalKeyInstall)
 
             ' Settings are requested at once rather than waiting for the current retry delay.
-            Dim usbscan As TransferResultStatus = GetWebServiceManagerObject().CheckForSettings().GetTransmissionResult
-            If usbscan = TransferResultStatus.Success Then
+            Dim settingsResult As TransferResultStatus = GetWebServiceManagerObject().CheckForSettings().GetTransmissionResult
+            If settingsResult = TransferResultStatus.Success Then
                 If WebServiceError.IsWebServiceDisabled Then
                     Log.LogTransmissionInfoText(My.Resources.WSReestablish)
                     WebServiceError.ResetErrorStatus()
@@ -464,12 +464,12 @@ Public Class SyncScheduler
 
             ' Feeds the shared back-off, so this result also shifts the interval used by later
             ' retries.
-            Dim lngMsToWait As Integer = DetermineAppropriateRetryTime(usbscan)
+            Dim msToWait As Integer = DetermineAppropriateRetryTime(settingsResult)
 
             ' Overwrites Defer with a new one-shot timer that restarts the check chain.
-            Defer = New Threading.Timer(AddressOf InititateWebServiceCheck, Nothing, lngMsToWait, Threading.Timeout.Infinite)
+            Defer = New Threading.Timer(AddressOf InititateWebServiceCheck, Nothing, msToWait, Threading.Timeout.Infinite)
 
-            Log.LogMessageToApplicationLog(String.Format(My.Resources.WSCheckNext, lngMsToWait))
+            Log.LogMessageToApplicationLog(String.Format(My.Resources.WSCheckNext, msToWait))
         End If
     End Sub
 End Class
