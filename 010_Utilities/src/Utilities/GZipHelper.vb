@@ -7,15 +7,15 @@ Namespace Utilities
 ''' which for the decompress methods looks the same as compressed empty text.
 ''' </summary>
 Public Class GZipHelper
-    Public Shared Function CompressToString(ByVal sOutput As String) As String
+    Public Shared Function CompressToString(ByVal sInput As String) As String
         Try
             Dim oMemoryStream As New IO.MemoryStream()
             ' leaveOpen is True so the memory stream can still be read after the GZip stream is
             ' closed.
             Dim oGZipStream As New IO.Compression.GZipStream(oMemoryStream, CompressionMode.Compress, True)
-            oGZipStream.Write(System.Text.Encoding.Unicode.GetBytes(sOutput), _
+            oGZipStream.Write(System.Text.Encoding.Unicode.GetBytes(sInput), _
                               0, _
-                              System.Text.Encoding.Unicode.GetBytes(sOutput).Length)
+                              System.Text.Encoding.Unicode.GetBytes(sInput).Length)
             ' Closing writes the last compressed block, so the length is only complete after this.
             oGZipStream.Close()
             oMemoryStream.Position = 0
@@ -33,13 +33,13 @@ Public Class GZipHelper
             Return ""
         End Try
     End Function
-    Public Shared Function CompressToBase64(ByVal sOutput As String) As String
+    Public Shared Function CompressToBase64(ByVal sInput As String) As String
         Try
             Dim oMemoryStream As New IO.MemoryStream()
             Dim oGZipStream As New IO.Compression.GZipStream(oMemoryStream, CompressionMode.Compress, True)
-            oGZipStream.Write(System.Text.Encoding.Unicode.GetBytes(sOutput), _
+            oGZipStream.Write(System.Text.Encoding.Unicode.GetBytes(sInput), _
                               0, _
-                              System.Text.Encoding.Unicode.GetBytes(sOutput).Length)
+                              System.Text.Encoding.Unicode.GetBytes(sInput).Length)
             oGZipStream.Close()
             oMemoryStream.Position = 0
             Dim compressedData(CInt(oMemoryStream.Length)) As Byte
@@ -57,12 +57,12 @@ Public Class GZipHelper
     ''' <summary>
     ''' Input must come from CompressToString; anything else fails and gives "".
     ''' </summary>
-    Public Shared Function DecompressFromString(ByVal sOutput As String) As String
+    Public Shared Function DecompressFromString(ByVal sInput As String) As String
         Try
             Dim oMemoryStream As New IO.MemoryStream()
-            oMemoryStream.Write(System.Text.Encoding.Unicode.GetBytes(sOutput), _
+            oMemoryStream.Write(System.Text.Encoding.Unicode.GetBytes(sInput), _
                                 0, _
-                                System.Text.Encoding.Unicode.GetBytes(sOutput).Length)
+                                System.Text.Encoding.Unicode.GetBytes(sInput).Length)
             Dim oGZipStream As New IO.Compression.GZipStream(oMemoryStream, CompressionMode.Decompress, True)
 
             ' Write left the position at the end, and the GZip stream reads from the current
@@ -80,11 +80,11 @@ Public Class GZipHelper
             Return ""
         End Try
     End Function
-    Public Shared Function DecompressFromBase64(ByVal sOutput As String) As String
+    Public Shared Function DecompressFromBase64(ByVal sInput As String) As String
         Try
             Dim oMemoryStream As New IO.MemoryStream()
             ' Invalid Base64 throws here and the method returns "".
-            Dim inputAsBytes() As Byte = Convert.FromBase64String(sOutput)
+            Dim inputAsBytes() As Byte = Convert.FromBase64String(sInput)
             oMemoryStream.Write(inputAsBytes, 0, inputAsBytes.Length)
             Dim oGZipStream As New IO.Compression.GZipStream(oMemoryStream, CompressionMode.Decompress, True)
             oMemoryStream.Position = 0

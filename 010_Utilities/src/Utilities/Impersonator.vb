@@ -12,14 +12,14 @@ Namespace Utilities
         Private ImpersonationContext As System.Security.Principal.WindowsImpersonationContext = Nothing
         Private disposed As Boolean = False
 
-        Public Sub New(ByVal psDomain As String, ByVal psUsername As String, ByVal psPassword As String, Optional ByVal pbExceptionIfFail As Boolean = False)
+        Public Sub New(ByVal psDomain As String, ByVal psUsername As String, ByVal psPassword As String, Optional ByVal pbImpersonateNow As Boolean = False)
             Domain = psDomain
             User = psUsername
             password = psPassword
             LoggedOn = False
             ' When the flag is set, impersonation is tried at once and its result discarded; a
             ' failure leaves IsImpersonating False.
-            If pbExceptionIfFail = True Then Impersonate()
+            If pbImpersonateNow = True Then Impersonate()
 
         End Sub
 

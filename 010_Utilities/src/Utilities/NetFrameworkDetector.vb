@@ -270,7 +270,7 @@ Namespace Utilities
 
         End Sub
 
-        Private Sub qGetWmiRegistryFrameworkData(ByVal cnName As String, ByVal cnUsername As String, _
+        Private Sub GetWmiRegistryFrameworkData(ByVal cnName As String, ByVal cnUsername As String, _
                            ByVal cnPassword As String, ByVal cnWMIClass As String, ByRef frameWorkData As DetectionResult)
 
             ' With an empty username the first connection attempt already uses the current
@@ -310,7 +310,7 @@ Namespace Utilities
 
         End Sub
 
-        Private Function InstallIfNoTravel(ByVal cnTarget As String, ByVal cnTimeout As Int32) As Boolean
+        Private Function IsReachable(ByVal cnTarget As String, ByVal cnTimeout As Int32) As Boolean
 
             Dim objPing As Ping = New Ping()
             ' Timeout is in milliseconds. Exceptions from Send, such as a host name that cannot be
@@ -348,29 +348,29 @@ Namespace Utilities
                      ByVal cnTimeout As Integer) As DetectionResult
 
             ' assign some variables
-            Dim ItTravel As New DetectionResult
+            Dim detection As New DetectionResult
             ' if we can't talk to target.. return stop
-            If Not InstallIfNoTravel(cnName, cnTimeout) Then
+            If Not IsReachable(cnName, cnTimeout) Then
                 ' An unreachable host yields a fresh result: Succeeded False, Source at its
                 ' default of Registry, and no versions.
-                Return ItTravel
+                Return detection
             End If
 
             ' setup our master registry and assign the framework connections
-            GetMasterRegistryKey(cnName, ItTravel)
+            GetMasterRegistryKey(cnName, detection)
 
-            If ItTravel.Succeeded = False Then
+            If detection.Succeeded = False Then
 
                 ' if everything failed then try the older wmi version
-                qGetWmiRegistryFrameworkData(cnName, cnUsername, cnPassword, cnRootDrive, ItTravel)
-                If ItTravel.Succeeded = True Then
+                GetWmiRegistryFrameworkData(cnName, cnUsername, cnPassword, cnRootDrive, detection)
+                If detection.Succeeded = True Then
 
-                    Return ItTravel
+                    Return detection
                 End If
 
-                Return ItTravel
+                Return detection
             Else
-                Return ItTravel
+                Return detection
             End If
         End Function
 

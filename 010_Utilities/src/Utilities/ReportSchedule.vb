@@ -270,7 +270,7 @@ Namespace Utilities
                             If EveryPositionMatch.Success Then
                                 If OccurrencesMatch.Success Then
                                     Dim dow As DayOfWeek
-                                    Dim option1ParsedOK As MonthlyRecurrence2.OffsetValue
+                                    Dim position As MonthlyRecurrence2.OffsetValue
                                     If [Enum].IsDefined(GetType(System.DayOfWeek), OccurrencesMatch.Groups(1).Value) Then
                                         dow = [Enum].Parse(GetType(System.DayOfWeek), OccurrencesMatch.Groups(1).Value)
                                     Else
@@ -279,19 +279,19 @@ Namespace Utilities
                                     ' The position is upper-cased first, so the special token
                                     ' matches whatever its case.
                                     If EveryPositionMatch.Groups(1).Value.ToUpper.Equals(EmbeddedResources.ReadLengthPrefixedString(2867)) Then
-                                        option1ParsedOK = MonthlyRecurrence2.OffsetValue.Last
+                                        position = MonthlyRecurrence2.OffsetValue.Last
                                     Else
                                         ' Integer.Parse throws FormatException for any other
                                         ' non-numeric position. Numbers such as 0, 6 or -1 fall
                                         ' back to Last.
                                         If [Enum].IsDefined(GetType(MonthlyRecurrence2.OffsetValue), Integer.Parse(EveryPositionMatch.Groups(1).Value)) Then
-                                            option1ParsedOK = [Enum].Parse(GetType(MonthlyRecurrence2.OffsetValue), EveryPositionMatch.Groups(1).Value)
+                                            position = [Enum].Parse(GetType(MonthlyRecurrence2.OffsetValue), EveryPositionMatch.Groups(1).Value)
                                         Else
-                                            option1ParsedOK = MonthlyRecurrence2.OffsetValue.Last
+                                            position = MonthlyRecurrence2.OffsetValue.Last
                                         End If
                                     End If
 
-                                    Return New MonthlyRecurrence2(option1ParsedOK, dow, CInt(HasPositionMatch.Groups(1).Value), InitialSendDateAndTime)
+                                    Return New MonthlyRecurrence2(position, dow, CInt(HasPositionMatch.Groups(1).Value), InitialSendDateAndTime)
                                 End If
                             End If
                             ' This is reached when a monthly pattern lacks the weekday or position

@@ -405,13 +405,13 @@ Public Class IPAddressRange
         ' Do not make this method Overridable (virtual) because a derived 
         ' class should not be able to override this method. 
         Public Sub Dispose() Implements IDisposable.Dispose
-            Dispose2(True)
+            Dispose(True)
             ' Take yourself off of the Finalization queue to prevent finalization code for this object from executing a second time.
             GC.SuppressFinalize(Me)
 
         End Sub
 
-        Protected Overridable Sub Dispose2(ByVal disposing As Boolean)
+        Protected Overridable Sub Dispose(ByVal disposing As Boolean)
             If Not Me.disposed Then
                 If disposing Then
                     ' Release disposable objects used by this instance here.
