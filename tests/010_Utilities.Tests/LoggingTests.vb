@@ -11,7 +11,7 @@ Public Class LoggingTests
         Try
             Dim log As New Logger("Transfer", "_Default")
             log.Error("upload of {0} failed", "a.xml", New InvalidOperationException("boom"))
-            Utilities.Log.Log2("plain entry", True, 0)
+            Utilities.Log.LogMessage("plain entry", True, 0)
 
             Dim text As String = File.ReadAllText(Path.Combine(folder, DateTime.Now.ToString("yyyyMMdd") & ".log"))
             Assert.Contains("ERROR [Transfer] upload of a.xml failed", text)

@@ -161,11 +161,11 @@ Public Class Logger
     End Sub
 
     Public Shared Sub Write2(ByVal message As String, ByVal history As Boolean, Optional ByVal id As Integer = 0)
-        Log2(message, history, id)
+        LogMessage(message, history, id)
     End Sub
 
     Public Shared Sub ManageTheDCA(ByVal message As String, Optional ByVal id As Integer = 0)
-        Log2(message, id)
+        LogMessage(message, id)
     End Sub
 
     Public Shared Function FormatExceptionMessage(ByVal introMsg As String, ByVal ex As Exception) As List(Of String)

@@ -14,11 +14,11 @@ Public Class JsonString
     Implements ITextSerializable
 
     Public Sub New(ByVal value As String)
-        Value6 = value
+        Me.Value = value
     End Sub
 
     Private m_Value As String
-    Public Property Value6() As String
+    Public Property Value() As String
         Get
             Return m_Value
         End Get
@@ -29,7 +29,7 @@ Public Class JsonString
 
     Public Overrides Function ToString() As String Implements ITextSerializable.ToString
 
-        Return Value6
+        Return Value
 
     End Function
 
@@ -48,11 +48,11 @@ Public Class JsonStringWrapper
     Implements ITextSerializable
 
     Public Sub New(ByVal value As String)
-        Value2 = value
+        Me.Value = value
     End Sub
 
     Private m_Value As String
-    Public Property Value2() As String
+    Public Property Value() As String
         Get
             Return m_Value
         End Get
@@ -62,7 +62,7 @@ Public Class JsonStringWrapper
     End Property
     Public Overrides Function ToString() As String Implements ITextSerializable.ToString
 
-        Return JsonEncoder.Escape(Value2)
+        Return JsonEncoder.Escape(Value)
 
     End Function
 
@@ -84,21 +84,21 @@ Public Class JsonNumber
     Implements ITextSerializable
 
     Public Sub New(ByVal value As Integer)
-        Value5 = value
+        Me.Value = value
     End Sub
     ''' <summary>
     ''' The Double is converted to Decimal here. NaN, infinities and values outside the Decimal
     ''' range throw OverflowException.
     ''' </summary>
     Public Sub New(ByVal value As Double)
-        Value5 = value
+        Me.Value = value
     End Sub
     Public Sub New(ByVal value As Decimal)
-        Value5 = value
+        Me.Value = value
     End Sub
 
     Private m_Value As Decimal
-    Public Property Value5() As Decimal
+    Public Property Value() As Decimal
         Get
             Return m_Value
         End Get
@@ -112,10 +112,10 @@ Public Class JsonNumber
         ' Whole values print without a fractional part, so 42.0 becomes "42". CLng throws
         ' OverflowException when a whole value lies outside the Long range. Other values use
         ' Decimal.ToString, which follows the current culture.
-        If Math.Floor(Value5) = Value5 Then
-            Return CStr(CLng(Math.Floor(Value5)))
+        If Math.Floor(Value) = Value Then
+            Return CStr(CLng(Math.Floor(Value)))
         Else
-            Return Value5.ToString()
+            Return Value.ToString()
         End If
 
     End Function
@@ -131,11 +131,11 @@ Public Class JsonBoolean
     Implements ITextSerializable
 
     Public Sub New(ByVal value As Boolean)
-        Value3 = value
+        Me.Value = value
     End Sub
 
     Private m_Value As Boolean
-    Public Property Value3() As Boolean
+    Public Property Value() As Boolean
         Get
             Return m_Value
         End Get
@@ -148,7 +148,7 @@ Public Class JsonBoolean
 
         ' Boolean.ToString gives "True" or "False". Lowercasing turns these into the JSON literals
         ' true and false.
-        Return Value3.ToString().ToLower()
+        Return Value.ToString().ToLower()
 
     End Function
 
@@ -162,7 +162,7 @@ End Class
 Public Class JsonNull
     Implements ITextSerializable
 
-    Public ReadOnly Property Value4() As Object
+    Public ReadOnly Property Value() As Object
         Get
             Return Nothing
         End Get

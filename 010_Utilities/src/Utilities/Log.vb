@@ -11,15 +11,15 @@ Public MustInherit Class Log
     Public Shared Sub SetLevel(ByVal level As SourceLevels)
     End Sub
 
-    Public Shared Sub Log2(ByVal message As String, Optional ByVal id As Integer = 0)
+    Public Shared Sub LogMessage(ByVal message As String, Optional ByVal id As Integer = 0)
         ErrorLog.Info(message)
     End Sub
 
-    Public Shared Sub Log2(ByVal message As String, ByVal level As TraceEventType, Optional ByVal id As Integer = 0)
+    Public Shared Sub LogMessage(ByVal message As String, ByVal level As TraceEventType, Optional ByVal id As Integer = 0)
         ErrorLog.Log(ConvertLevel(level), message)
     End Sub
 
-    Public Shared Sub Log2(ByVal message As String, ByVal history As Boolean, Optional ByVal id As Integer = 0)
+    Public Shared Sub LogMessage(ByVal message As String, ByVal history As Boolean, Optional ByVal id As Integer = 0)
         ErrorLog.Info(message)
     End Sub
 

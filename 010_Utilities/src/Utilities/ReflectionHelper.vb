@@ -26,7 +26,7 @@ Namespace Utilities
             Return target
         End Function
 
-        Public Shared Function GetMember2(ByVal memberName As String, ByVal target As Object) As MemberInfo
+        Public Shared Function GetMember(ByVal memberName As String, ByVal target As Object) As MemberInfo
             ' Throws IndexOutOfRangeException when no member of that name exists.
             Return target.GetType.GetMember(memberName)(0)
         End Function

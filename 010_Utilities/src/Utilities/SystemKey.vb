@@ -179,7 +179,7 @@ Public Class HardwareFingerprint
             End If
 
         Catch ex As Exception
-            Log.Log2(EmbeddedResources.ReadLengthPrefixedString(8417) + ex.ToString(), 0)
+            Log.LogMessage(EmbeddedResources.ReadLengthPrefixedString(8417) + ex.ToString(), 0)
         End Try
     End Sub
 

@@ -67,7 +67,7 @@ Namespace DalmeBex.Common.Communication.Activation.WebService
                 result.Result = WebServiceResultCodeEnum.ProgrammaticError
                 result.ResultComment = String.Join(ControlChars.NewLine, _
                     Log.BuildExceptionLines("Unable to activate the Client. ", ex).ToArray)
-                Log.Log2("ActivationWebServiceProxyHelper.Activate: " & ex.ToString, True, 0)
+                Log.LogMessage("ActivationWebServiceProxyHelper.Activate: " & ex.ToString, True, 0)
             End Try
 
             Return result
@@ -94,7 +94,7 @@ Namespace DalmeBex.Common.Communication.Activation.WebService
                 result.Result = WebServiceResultCodeEnum.ProgrammaticError
                 result.ResultComment = String.Join(ControlChars.NewLine, _
                     Log.BuildExceptionLines("Unable to check Activation Confirmation Status of the Client. ", ex).ToArray)
-                Log.Log2("ActivationWebServiceProxyHelper.CheckForActivationConfirmation: " & ex.ToString, True, 0)
+                Log.LogMessage("ActivationWebServiceProxyHelper.CheckForActivationConfirmation: " & ex.ToString, True, 0)
             End Try
 
             Return result
@@ -122,7 +122,7 @@ Namespace DalmeBex.Common.Communication.Activation.WebService
                 result.Result = WebServiceResultCodeEnum.ProgrammaticError
                 result.ResultComment = String.Join(ControlChars.NewLine, _
                     Log.BuildExceptionLines("Unable to de-activate the Client. ", ex).ToArray)
-                Log.Log2("ActivationWebServiceProxyHelper.DeActivate: " & ex.ToString, True, 0)
+                Log.LogMessage("ActivationWebServiceProxyHelper.DeActivate: " & ex.ToString, True, 0)
             End Try
 
             Return result
