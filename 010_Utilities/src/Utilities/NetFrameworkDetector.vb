@@ -235,7 +235,7 @@ Namespace Utilities
                     Return
                 End If
 
-                For Each wmiObject As ManagementObject In WmiReader.GetTargetMachine(cnWMIClass, cnTimeout, False).Get()
+                For Each wmiObject As ManagementObject In WmiReader.CreateSearcher(cnWMIClass, cnTimeout, False).Get()
                     If _ShuttingDown = True Then
                         Exit For
                     End If

@@ -23,8 +23,4 @@ Public Class WmiConnection
         Return New ManagementObjectSearcher(_scope, New ObjectQuery(query), enumeration)
     End Function
 
-    Public Function GetTargetMachine(ByVal query As String, ByVal timeout As Integer, ByVal returnImmediately As Boolean) As ManagementObjectSearcher
-        Return CreateSearcher(query, timeout, returnImmediately)
-    End Function
-
 End Class
