@@ -567,49 +567,49 @@ Public Class ReportCommandParser
 
         With flags
 
-            If value And 128 Then
+            If value And StatusFlag.Alert Then
 
                 .Add(StatusFlag.Alert)
 
             End If
 
-            If value And 64 Then
+            If value And StatusFlag.Warning Then
 
                 .Add(StatusFlag.Warning)
 
             End If
 
-            If value And 32 Then
+            If value And StatusFlag.Busy Then
 
                 .Add(StatusFlag.Busy)
 
             End If
 
-            If value And 16 Then
+            If value And StatusFlag.PaperOut Then
 
                 .Add(StatusFlag.PaperOut)
 
             End If
 
-            If value And 4 Then
+            If value And StatusFlag.Ready Then
 
                 .Add(StatusFlag.Ready)
 
             End If
 
-            If value And 8 Then
+            If value And StatusFlag.CoverOpen Then
 
                 .Add(StatusFlag.CoverOpen)
 
             End If
 
-            If value And 2 Then
+            If value And StatusFlag.Offline Then
 
                 .Add(StatusFlag.Offline)
 
             End If
 
-            If value And 1 Then
+            If value And StatusFlag.[Error] Then
 
                 .Add(StatusFlag.[Error])
 

@@ -269,9 +269,9 @@ Partial Public Class PrintAgentService
 
         Dim attempts As Integer
 
-        ' An omitted protocol is enum value 0. Only value 6 switches to the byte-token request
+        ' An omitted protocol is enum value 0. Only NPAP (6) switches to the byte-token request
         ' and the LP dictionary update.
-        Dim isSpecialPort As Boolean = protocol.Equals(CType(6, LocalCommunicationProtocol))
+        Dim isSpecialPort As Boolean = protocol.Equals(LocalCommunicationProtocol.NPAP)
 
         _logger.Debug(StringTable.ReadString(13781), printerName)
 
@@ -294,7 +294,7 @@ Partial Public Class PrintAgentService
 
                 ' Each branch calls WaitForQueueDrain anew, so the queue can be polled twice,
                 ' for up to twice query.Timeout.
-                If WaitForQueueDrain(printerName, query.Timeout) = 0 Then
+                If WaitForQueueDrain(printerName, query.Timeout) = PollResult.Failed Then
 
                     _logger.Warn(StringTable.ReadString(4587), printerName)
 

@@ -67,7 +67,7 @@ Public Class IcmpPinger
         Next
 
         'Build Echo request datagram, set the packet size to be 8 bytes greater than requested
-        packetSize = CByte(Convert.ToInt16(packetSize + 8))
+        packetSize = CByte(Convert.ToInt16(packetSize + IcmpHeaderSize))
         'Ensure packetsize is even number.
         If packetSize Mod 2 = 1 Then packetSize = CByte(packetSize + CByte(Convert.ToInt16(1)))
 
@@ -75,13 +75,13 @@ Public Class IcmpPinger
         Dim packet(packetSize - 1) As Byte
         ' Type 8 is an echo request. The code byte stays 0, and the checksum bytes stay 0 until
         ' Checksum fills them.
-        packet(0) = CByte(8)
+        packet(0) = CByte(IcmpEchoRequest)
         ' OnReceive matches the echoed reply against the identifier at offset 4.
         System.BitConverter.GetBytes(identifier).CopyTo(packet, 4)
         System.BitConverter.GetBytes(CShort(sequenceNumber)).CopyTo(packet, 6)
 
         'pack the packet with writeable crap
-        For i = 8 To packetSize - 1
+        For i = IcmpHeaderSize To packetSize - 1
             ' Payload bytes repeat 0 to 7, starting at index 8.
             packet(i) = CByte(i Mod 8)
         Next
@@ -128,7 +128,7 @@ Public Class IcmpPinger
                 .Message = ResourceStrings.GetResourceString(33757)
             End With
 
-            Return -1
+            Return NoResult
         Else
             With result
                 .Status = BitConverter.ToInt16(state.Buffer, 19)

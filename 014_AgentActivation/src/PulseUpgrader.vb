@@ -261,7 +261,7 @@ Public Class PulseUpgrader
                     ServiceManager.RemoveService(ResourceStrings.GetResourceString(21749))
 
                     ' Silent Case - Expected return value, service has not been installed.
-                    If exitCode = 1460 Then
+                    If exitCode = ServiceManager.TimeoutExitCode Then
                         Throw New Exception(String.Format(ResourceStrings.GetResourceString(22263), DefaultInstallTimeoutSeconds))
                     End If
 
