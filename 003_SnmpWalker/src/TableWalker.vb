@@ -164,7 +164,7 @@ Public Class TableWalker
                             If strProc Is Nothing Then
                                 m_dictMibWalkData.Add(snmpOidID, snmpResult)
                             Else
-                                m_dictMibWalkData.Add(snmpResult.OidString, New SnmpEntry(snmpResult.OidString) With {.DataType = snmpResult.DataType, .Value = CType(strProc, String)})
+                                m_dictMibWalkData.Add(snmpResult.OidString, New SnmpEntry(snmpResult.OidString) With {.DataType = snmpResult.DataType, .Value = strProc})
                             End If
 
                             ' The count is raised before this increment, so it trails by one. The

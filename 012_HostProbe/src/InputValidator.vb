@@ -62,7 +62,7 @@ Public Class InputValidator
             'clean up string and eliminate any errors and set by ref.
             If String.IsNullOrEmpty(address) Then Return False
             ' Exactly four parts are required, so "1.2.3" returns False.
-            Dim ips() As String = address.Split(CChar("."c))
+            Dim ips() As String = address.Split("."c)
             If Not ips Is Nothing AndAlso ips.Length <> 4 Then
                 Return False
             End If
@@ -82,7 +82,7 @@ Public Class InputValidator
                     Exit For
                 End If
             Next
-            c = c.TrimEnd(CChar("."c))
+            c = c.TrimEnd("."c)
             Dim b As Boolean = IPAddress.TryParse(c, ret)
             If Not b OrElse ips(0) < 1 Then
                 Return False

@@ -59,7 +59,7 @@ Public Class IcmpPinger
         'Establish an End point to use as a query filter
         Dim targetEndPoint As New IPEndPoint(targetAddress, 0)
 
-        remoteEndPoint = CType(targetEndPoint, EndPoint)
+        remoteEndPoint = targetEndPoint
         For addressIndex As Integer = 0 To localHostEntry.AddressList.Length - 1
             If localHostEntry.AddressList(addressIndex).AddressFamily = AddressFamily.InterNetwork Then
                 Dim localEndPoint As New IPEndPoint(localHostEntry.AddressList(addressIndex), 0)
@@ -108,7 +108,7 @@ Public Class IcmpPinger
         Dim bytesSent As Integer = icmpSocket.SendTo(packet, 0, packetSize, SocketFlags.None, targetEndPoint)
         ' Taken after SendTo returns, so the time spent in the send call is not counted.
         startTime = Environment.TickCount 'store the time so we can restore the time when the data returns on the async cb
-        Dim asyncResult As IAsyncResult = icmpSocket.BeginReceiveFrom(state.Buffer, 0, state.BytesReceived, SocketFlags.None, state.RemoteEndPoint, AddressOf OnReceive, CType(state, Object))
+        Dim asyncResult As IAsyncResult = icmpSocket.BeginReceiveFrom(state.Buffer, 0, state.BytesReceived, SocketFlags.None, state.RemoteEndPoint, AddressOf OnReceive, state)
 
         'now wait for the async cb
         Dim signalled As Boolean = ReplyEvent.WaitOne(timeout, False) 'wait for a maximum of the timeout
@@ -214,7 +214,7 @@ Public Class IcmpPinger
                         state.ReadCount = receivedTime
                         Dim setResult As Boolean = ReplyEvent.Set()
                     Else
-                        ar = state.ClientSocket.BeginReceiveFrom(state.Buffer, 0, state.BytesReceived, SocketFlags.None, remoteEndPoint, AddressOf OnReceive, CType(state, Object))
+                        ar = state.ClientSocket.BeginReceiveFrom(state.Buffer, 0, state.BytesReceived, SocketFlags.None, remoteEndPoint, AddressOf OnReceive, state)
                     End If
                 End If
             End If

@@ -546,7 +546,7 @@ Partial Public Class SnmpAgentClient
                         result.DataType = My.Resources.litDataTypeString
 
                         Dim octets As OctetString = CType(varBind.Value, OctetString)
-                        Dim bytes As Object = CType(IIf(octets IsNot Nothing, octets.ToArray, Nothing), Object)
+                        Dim bytes As Object = IIf(octets IsNot Nothing, octets.ToArray, Nothing)
 
                         If Not bytes Is Nothing AndAlso bytes.Length > 0 Then
                             If octets.IsHex Then

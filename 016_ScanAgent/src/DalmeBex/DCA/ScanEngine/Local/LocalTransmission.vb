@@ -339,7 +339,7 @@ Public Class LocalTransmission
                 Dim List As New List(Of String)
 
                 Try
-                    If CObj(_configurationDetails) IsNot Nothing Then
+                    If _configurationDetails IsNot Nothing Then
                         For Each item As KeyValuePair(Of String, String) In _configurationDetails
                             List.Add(item.Key)
                         Next
