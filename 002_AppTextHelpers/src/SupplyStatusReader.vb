@@ -373,15 +373,13 @@ Public Class SupplyStatusReader
                                     Me.AddValue(result.Levels, String.Concat("Supplies_Description_", supplyName), capacity)
                                     Me.AddValue(result.Levels, String.Concat("Toner_Cartridge__Remaining_", supplyName), level)
                                 Else
-                                    Dim levelText = level
                                     Dim levelInfo As String
                                     Dim parsedValue As Integer = 0
                                     ' Nothing is written unless both level and capacity are
                                     ' integers.
-                                    If Integer.TryParse(levelText, parsedValue) Then
-                                        Dim capacityText = capacity
+                                    If Integer.TryParse(level, parsedValue) Then
                                         parsedValue = 0
-                                        If Integer.TryParse(capacityText, parsedValue) Then
+                                        If Integer.TryParse(capacity, parsedValue) Then
                                             ' A negative level counts as 0 for the percent, but
                                             ' the raw value is still shown. Level 300 with
                                             ' capacity 1200 gives "25.00 (300/1200)"; level -2
@@ -411,12 +409,10 @@ Public Class SupplyStatusReader
     End Function
 
     Private Function MapSupplyName(ByVal code As String) As String
-        Dim supplyCode As String = code
-
         ' Select Case returns on the first matching Case, so a code listed twice keeps its
         ' earlier result. Several codes share one name, which makes ParseAccountInfo sum their
         ' counts.
-        Select Case supplyCode
+        Select Case code
             Case "PC_KIT1" : Return "Drum_Cartridge_Date_KIT1"
             Case "PC_KIT2" : Return "Drum_Cartridge_Date_KIT2"
             Case "PC_KIT3" : Return "Drum_Cartridge_Date_KIT3"

@@ -168,8 +168,7 @@ Partial Public Class PrintAgentService
                     If Not String.IsNullOrEmpty(jobInfo) Then
                         result.Addresses.AddRange( _
                           jobInfo.Split(New Char() {Chr(12)}))
-                        Dim removed As Boolean = _
-                            result.Addresses.Remove("")
+                        result.Addresses.Remove("")
                         result.Found = True
                     End If
                 End If
@@ -381,10 +380,10 @@ Partial Public Class PrintAgentService
 
                 If Not isSpecialPort Then
 
-                    Dim throwaway = UpdateJobInfoDictionary(query)
+                    UpdateJobInfoDictionary(query)
                 Else
 
-                    Dim throwaway = UpdateJobInfoDictionaryLP(query)
+                    UpdateJobInfoDictionaryLP(query)
                 End If
             End If
 

@@ -93,7 +93,7 @@ Public Class IcmpPinger
         Dim icmpSocket As New Socket(AddressFamily.InterNetwork, SocketType.Raw, ProtocolType.Icmp)
         icmpSocket.Blocking = False
         ' Cleared before sending so only a reply to this request can release the wait below.
-        Dim resetResult As Boolean = ReplyEvent.Reset
+        ReplyEvent.Reset()
 
         Dim state As New ReceiveState
 
@@ -105,10 +105,10 @@ Public Class IcmpPinger
         state.RemoteEndPoint = remoteEndPoint
 
         'Send Packet
-        Dim bytesSent As Integer = icmpSocket.SendTo(packet, 0, packetSize, SocketFlags.None, targetEndPoint)
+        icmpSocket.SendTo(packet, 0, packetSize, SocketFlags.None, targetEndPoint)
         ' Taken after SendTo returns, so the time spent in the send call is not counted.
         startTime = Environment.TickCount 'store the time so we can restore the time when the data returns on the async cb
-        Dim asyncResult As IAsyncResult = icmpSocket.BeginReceiveFrom(state.Buffer, 0, state.BytesReceived, SocketFlags.None, state.RemoteEndPoint, AddressOf OnReceive, state)
+        icmpSocket.BeginReceiveFrom(state.Buffer, 0, state.BytesReceived, SocketFlags.None, state.RemoteEndPoint, AddressOf OnReceive, state)
 
         'now wait for the async cb
         Dim signalled As Boolean = ReplyEvent.WaitOne(timeout, False) 'wait for a maximum of the timeout
@@ -212,7 +212,7 @@ Public Class IcmpPinger
                     'Check the icmp packet gets returned to the correct process.
                     If identifier = BitConverter.ToInt16(state.Buffer, 24) Then
                         state.ReadCount = receivedTime
-                        Dim setResult As Boolean = ReplyEvent.Set()
+                        ReplyEvent.Set()
                     Else
                         ar = state.ClientSocket.BeginReceiveFrom(state.Buffer, 0, state.BytesReceived, SocketFlags.None, remoteEndPoint, AddressOf OnReceive, state)
                     End If

@@ -315,10 +315,9 @@ Public Class IniFile
                 Dim sectionName As String = String.Empty
                 Dim section As New IniSection()
 
-                Dim content As String = text
                 ' Lines end in CR, LF or both: a CRLF pair leaves an empty line between them,
                 ' which the check below skips.
-                Dim lines As String() = content.Split(ControlChars.Cr, ControlChars.Lf)
+                Dim lines As String() = text.Split(ControlChars.Cr, ControlChars.Lf)
                 For Each line As String In lines
 
                     If line.Replace(Environment.NewLine, "").Replace(vbLf, "") <> _

@@ -38,7 +38,7 @@ Public Class PulseUpgrader
 
                             ' Try to re-register after installing.
 
-                            Dim reRegister As PFE_WS.Dca4ToPulseResponse = RequestPulseMigration(settings, hibernation, , install)
+                            RequestPulseMigration(settings, hibernation, , install)
 
 
                         End If
@@ -51,7 +51,7 @@ Public Class PulseUpgrader
                         ' Notify PFE that we have uninstalled
                         ' Let the next cycles or the reboot on the client handle everything else.
                         Log.LogInfo(ResourceStrings.GetResourceString(20874))
-                        Dim uninstallAnnounce As PFE_WS.Dca4ToPulseResponse = RequestPulseMigration(settings, hibernation, RunDcaUninstall(), Nothing)
+                        RequestPulseMigration(settings, hibernation, RunDcaUninstall(), Nothing)
 
                     End If
 
@@ -86,13 +86,12 @@ Public Class PulseUpgrader
 
             Dim sync As New UpdateService(settings)
 
-            Dim wResp As PFE_WS.WebResultOfDca4ToPulseResponse = sync.UpgradeToPulse( _
+            Dim result As PFE_WS.WebResultOfDca4ToPulseResponse = sync.UpgradeToPulse( _
                      New PFE_WS.Dca4MigrationInfo() With { _
                      .HibernationInMinutes = Convert.ToInt32(hibernation.TotalMinutes), _
                      .InstanceId = settings.InstanceID, _
                      .UninstallExitCode = uninstallExitCode}, installResponse)
 
-            Dim result As PFE_WS.WebResultOfDca4ToPulseResponse = wResp
             If result Is Nothing Then
                 Throw New Exception(ResourceStrings.GetResourceString(21111))
             ElseIf Not result.Success Then

@@ -26,21 +26,19 @@ Partial Public Class AgentScanner
                 reader.XmlResolver = Nothing
                 printerResponses = CType(serializer.Deserialize(reader), List(Of PrinterResponse))
                 For Each printerResp As PrinterResponse In printerResponses
-                    Dim resp As PrinterResponse = printerResp
                     ' Host details come from the first response only. AgentVersion and WinID on
                     ' later responses are ignored.
                     If transmission.AgentHostInformation Is Nothing Then
                         ' New Version throws on a null or badly formed version string, which ends
                         ' parsing through the catch above.
-                        transmission.AgentHostInformation = New LocalTransmission.AgentHostInfo(New Version(resp.AgentVersion), resp.HostSysInfo)
-                        transmission.AgentHostInformation.WindowsID = resp.WinID
+                        transmission.AgentHostInformation = New LocalTransmission.AgentHostInfo(New Version(printerResp.AgentVersion), printerResp.HostSysInfo)
+                        transmission.AgentHostInformation.WindowsID = printerResp.WinID
                     End If
                     ' This is Nothing if RequestObject is Nothing, because the loop in
                     ' BuildRequestResponses throws and its catch returns Nothing.
                     Dim requestResponses As List(Of LocalTransmission.RequestResponse) = BuildRequestResponses(printerResp.RequestObject)
-                    Dim deviceResponse As New LocalTransmission.DataResponses.DeviceSpecificResponse(resp.PrinterKey, String.Empty, String.Empty, resp.PrinterHandle, String.Empty, "", False, requestResponses)
+                    Dim deviceResponse As New LocalTransmission.DataResponses.DeviceSpecificResponse(printerResp.PrinterKey, String.Empty, String.Empty, printerResp.PrinterHandle, String.Empty, "", False, requestResponses)
                     responses.DeviceSpecificResponses.Add(deviceResponse)
-                    resp = Nothing
                 Next
                 ' Assigned only here, after the loop completes.
                 transmission.TransmissionObject = responses

@@ -384,7 +384,7 @@ Partial Public Class SnmpAgentClient
     Public Function GetValue(ByRef host As String, Optional ByRef community As String = "public", Optional ByRef timeout As Integer = 50) As String
         Try
             Dim objectId As String = My.Resources.s_1_3_6_1_2_1_1_1_0
-            Dim rawValue As String = Me.GetRawValue(host, objectId, community, timeout, False, True, True, False, MibStatus.ValueState.Unknown)
+            Me.GetRawValue(host, objectId, community, timeout, False, True, True, False, MibStatus.ValueState.Unknown)
 
             Return If(objectId <> My.Resources.s_1_3_6_1_2_1_1_1_0, objectId, "")
         Catch

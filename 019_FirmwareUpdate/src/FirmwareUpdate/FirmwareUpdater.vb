@@ -119,7 +119,7 @@ Public Class FirmwareUpdater
 
         If bDownload Then
             'download firmware
-            Dim status As UpdateStatus() = DownloadFirmware()
+            DownloadFirmware()
             Return
         End If
 
@@ -134,7 +134,7 @@ Public Class FirmwareUpdater
                     ' download the file if it does not exist
                     If Not IO.File.Exists(sFirmwareFileName) Then
                         If (Not IO.Directory.Exists(AppPaths.DCADirectory() & ResourceStrings.GetResourceString(195))) Then
-                            Dim di As IO.DirectoryInfo = IO.Directory.CreateDirectory(AppPaths.DCADirectory() & ResourceStrings.GetResourceString(195))
+                            IO.Directory.CreateDirectory(AppPaths.DCADirectory() & ResourceStrings.GetResourceString(195))
                         End If
                         Dim wc As New WebClient
                         wc.Proxy = ProxyBuilder.GetWebProxy(kvpFile.Value.Trim, m_settingsProxy)
@@ -196,7 +196,7 @@ Public Class FirmwareUpdater
                             ' download the file if it does not exist
                             If Not IO.File.Exists(sFirmwareFileName) Then
                                 If (Not IO.Directory.Exists(AppPaths.DCADirectory() & ResourceStrings.GetResourceString(195))) Then
-                                    Dim di As IO.DirectoryInfo = IO.Directory.CreateDirectory(AppPaths.DCADirectory() & ResourceStrings.GetResourceString(195))
+                                    IO.Directory.CreateDirectory(AppPaths.DCADirectory() & ResourceStrings.GetResourceString(195))
                                 End If
                                 Dim wc As New WebClient
                                 wc.Proxy = ProxyBuilder.GetWebProxy(sFirmwareURI, m_settingsProxy)
