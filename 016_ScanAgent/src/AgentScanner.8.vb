@@ -152,7 +152,7 @@ End Class
     Private Shared Function CreateEndpointList(ByVal address As String) As List(Of DeviceProtocolEntry)
         Dim entries As New List(Of DeviceProtocolEntry)
         ' The list always holds exactly one entry with this fixed protocol type.
-        entries.Add(New DeviceProtocolEntry(CType(7, ProtocolType), address))
+        entries.Add(New DeviceProtocolEntry(LocalCommunicationProtocol.Jalrovik, address))
 
         Return entries
     End Function

@@ -185,9 +185,9 @@ Partial Public Class AgentScanner
     Public Class DeviceProtocolEntry
         Private _address As String
         Private _protocol As LocalCommunicationProtocol
-        Public Sub New(ByVal _protocol_ID As ProtocolType, ByVal _deviceName As String)
-            Me._address = _deviceName
-            Me._protocol = CType(_protocol_ID, LocalCommunicationProtocol)
+        Public Sub New(ByVal protocol As LocalCommunicationProtocol, ByVal address As String)
+            Me._address = address
+            Me._protocol = protocol
         End Sub
         Public ReadOnly Property Address As String
             Get
