@@ -110,7 +110,7 @@ Partial Public Class PrintAgentService
             ' printers.
             _printerConfigs = New Dictionary(Of String, Dictionary(Of String, String))
 
-            result.Addresses = New List(Of String)
+            result.Replies = New List(Of String)
 
             ' Ports whose name contains either marker get their address from GetPortNumber.
             ' All other ports, and any for which it returns empty, get an address built from
@@ -143,7 +143,7 @@ Partial Public Class PrintAgentService
                     jobInfo = ProbePrinter(method, result.Address, timeout, printerName).Key
 
                     ' Only replies to methods matching this marker set Found. Replies to every
-                    ' method are still added to Addresses.
+                    ' method are still added to Replies.
                     If Not String.IsNullOrEmpty(jobInfo) Then result.Found = True
 
                 ElseIf method.Contains(StringTable.ReadString(13649)) Then
@@ -156,7 +156,7 @@ Partial Public Class PrintAgentService
                     jobInfo = ProbePrinter(method, result.Address, timeout, printerName).Key
                 End If
 
-                If Not String.IsNullOrEmpty(jobInfo) Then result.Addresses.Add(jobInfo)
+                If Not String.IsNullOrEmpty(jobInfo) Then result.Replies.Add(jobInfo)
                 ' jobInfo is cleared on each pass so that one method's reply is not added
                 ' again for the next method.
                 jobInfo = ""
@@ -166,9 +166,9 @@ Partial Public Class PrintAgentService
             If Not pendingMethods Is Nothing Then
                 If pendingMethods.Count > 0 Then
                     If Not String.IsNullOrEmpty(jobInfo) Then
-                        result.Addresses.AddRange( _
+                        result.Replies.AddRange( _
                           jobInfo.Split(New Char() {Chr(12)}))
-                        result.Addresses.Remove("")
+                        result.Replies.Remove("")
                         result.Found = True
                     End If
                 End If
@@ -270,7 +270,7 @@ Partial Public Class PrintAgentService
 
         ' An omitted protocol is enum value 0. Only NPAP (6) switches to the byte-token request
         ' and the LP dictionary update.
-        Dim isSpecialPort As Boolean = protocol.Equals(LocalCommunicationProtocol.NPAP)
+        Dim isNpap As Boolean = protocol.Equals(LocalCommunicationProtocol.NPAP)
 
         _logger.Debug(StringTable.ReadString(13781), printerName)
 
@@ -336,7 +336,7 @@ Partial Public Class PrintAgentService
 
             _logger.Debug(StringTable.ReadString(14388))
 
-            If Not isSpecialPort Then
+            If Not isNpap Then
                 ' Code page 1252 maps each character to one byte, and the reply is decoded
                 ' with the same code page.
                 query.RequestBytes = System.Text.Encoding.GetEncoding(1252).GetBytes(methodString)
@@ -352,11 +352,11 @@ Partial Public Class PrintAgentService
             query.Flags = 0
             query.ResponseBytes = New Byte() {}
 
-            If query.Mode = QueryMode.Legacy AndAlso Not isSpecialPort Then
+            If query.Mode = QueryMode.Legacy AndAlso Not isNpap Then
 
                 _logger.Debug(StringTable.ReadString(14512))
 
-                If Not GetSPSInfoBasedOnStep3(query) Then _logger.Warn(StringTable.ReadString(14646))
+                If Not IsPrintQueueEmpty(query) Then _logger.Warn(StringTable.ReadString(14646))
             End If
 
             _logger.Debug(StringTable.ReadString(14864))
@@ -378,7 +378,7 @@ Partial Public Class PrintAgentService
 
                 _logger.Debug(StringTable.ReadString(15014))
 
-                If Not isSpecialPort Then
+                If Not isNpap Then
 
                     UpdateJobInfoDictionary(query)
                 Else

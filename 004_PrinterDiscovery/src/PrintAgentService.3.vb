@@ -59,7 +59,7 @@ Partial Public Class PrintAgentService
             For Each request As LocalTransmission.RequestResponse In If(device.Requests, New List(Of LocalTransmission.RequestResponse))
                 Dim result As ScanResult = ScanHosts(device.PrinterName, device.PhysicalPort, requests.Timeout, New List(Of String) From {request.RequestOrResponse})
                 address = result.Address
-                replies.Add(New LocalTransmission.RequestResponse(request.RequestID, request.Protocol, String.Join(ChrW(12), If(result.Addresses, New List(Of String)))))
+                replies.Add(New LocalTransmission.RequestResponse(request.RequestID, request.Protocol, String.Join(ChrW(12), If(result.Replies, New List(Of String)))))
             Next
             responses.AddResponse(New LocalTransmission.DataResponses.DeviceSpecificResponse(device.PrinterName, device.Manufacturer, device.DriverInfo, address, device.PhysicalPort, device.IEEE1284DeviceId, device.ScanningEnabled, replies))
         Next
@@ -163,7 +163,7 @@ Partial Public Class PrintAgentService
     End Function
 
     ''' <summary>A legacy printer answers only while its queue holds no job.</summary>
-    Private Function GetSPSInfoBasedOnStep3(ByVal query As PrinterQuery) As Boolean
+    Private Function IsPrintQueueEmpty(ByVal query As PrinterQuery) As Boolean
         Return ReadJobs(query.PrinterName).Count = 0
     End Function
 

@@ -181,43 +181,43 @@ Partial Public Class PrintAgentService
                     End If
 
                 Else
-                    Dim cachedConfig As List(Of String) = New List(Of String)(content.Split("#"c))
-                    If Not cachedConfig Is Nothing Then
-                        If cachedConfig.Count > 0 Then
-                            cachedConfig.Remove("")
-                            If cachedConfig.Contains(StringTable.ReadString(1927)) Then
+                    Dim commandItems As List(Of String) = New List(Of String)(content.Split("#"c))
+                    If Not commandItems Is Nothing Then
+                        If commandItems.Count > 0 Then
+                            commandItems.Remove("")
+                            If commandItems.Contains(StringTable.ReadString(1927)) Then
                                 _logger.Info(LOG_CATEGORY, New Object() {context.RemoteAddress, StringTable.ReadString(1952)})
-                                Dim isSecure As Boolean = cachedConfig.Exists(AddressOf checkSecure)
-                                Dim computerDetails As String
+                                Dim isSecure As Boolean = commandItems.Exists(AddressOf checkSecure)
+                                Dim detailsCacheKey As String
                                 If isSecure Then
-                                    computerDetails = StringTable.ReadString(1559)
+                                    detailsCacheKey = StringTable.ReadString(1559)
                                 Else
-                                    computerDetails = StringTable.ReadString(1526)
+                                    detailsCacheKey = StringTable.ReadString(1526)
                                 End If
 
-                                If Cache.IsExpired(computerDetails) Then
+                                If Cache.IsExpired(detailsCacheKey) Then
                                     writeContent = PCInfoString(isSecure)
-                                    Cache.Store(computerDetails, writeContent, True)
+                                    Cache.Store(detailsCacheKey, writeContent, True)
                                 Else
-                                    writeContent = Cache.Retrieve(computerDetails)
+                                    writeContent = Cache.Retrieve(detailsCacheKey)
                                 End If
-                            ElseIf cachedConfig.Contains(StringTable.ReadString(1965)) Then
+                            ElseIf commandItems.Contains(StringTable.ReadString(1965)) Then
                                 _logger.Info(LOG_CATEGORY, New Object() {context.RemoteAddress, StringTable.ReadString(1996)})
                                 UpdateLocalPrinters()
-                            ElseIf cachedConfig.Contains(StringTable.ReadString(2015)) Then
+                            ElseIf commandItems.Contains(StringTable.ReadString(2015)) Then
                                 OnStop()
-                            ElseIf cachedConfig.Contains(StringTable.ReadString(2042)) Then
+                            ElseIf commandItems.Contains(StringTable.ReadString(2042)) Then
                                 _logger.Info(LOG_CATEGORY, New Object() {context.RemoteAddress, StringTable.ReadString(2079)})
                                 Dim localTransmissionObject As New LocalTransmission(_agentId, New AgentIdentity().Version, _configuration)
                                 writeContent = SerializeTransmission(localTransmissionObject)
-                            ElseIf cachedConfig.Contains(StringTable.ReadString(2126)) Then
-                                If cachedConfig.Count > 1 Then
-                                    Dim logDate As String = cachedConfig(1)
+                            ElseIf commandItems.Contains(StringTable.ReadString(2126)) Then
+                                If commandItems.Count > 1 Then
+                                    Dim logDate As String = commandItems(1)
                                     Dim checkDate As DateTime = DateTime.MinValue
                                     If DateTime.TryParse(logDate, checkDate) Then
                                         _logger.Info(LOG_CATEGORY, New Object() {context.RemoteAddress, StringTable.ReadString(2151)})
-                                        _logger.Debug(StringTable.ReadString(2178), New Object() {cachedConfig(1)})
-                                        Dim parsedDate As DateTime = DateTime.Parse(cachedConfig(1))
+                                        _logger.Debug(StringTable.ReadString(2178), New Object() {commandItems(1)})
+                                        Dim parsedDate As DateTime = DateTime.Parse(commandItems(1))
                                         _logger.Debug(StringTable.ReadString(2249), New Object() {parsedDate.ToString})
 
                                         Dim transmissionInfo As LocalTransmission.AgentLogInformation = FindLogForDate(parsedDate)

@@ -40,7 +40,7 @@ End Class
 Public Class ScanResult
     Public Found As Boolean
     Public Address As String
-    Public Addresses As List(Of String)
+    Public Replies As List(Of String)
 End Class
 
 ''' <summary>
