@@ -82,7 +82,7 @@ Public Class TableWalker
         ' Counters restart each call, so the reported count begins again at 0.
         CleanInternalCounters()
         Dim bSuccess As Boolean = True
-        Dim b As Boolean = False
+        Dim bError As Boolean = False
         Dim snmpVal As Object = Nothing, startingOid As Object = Nothing
 
         Dim lastRefresh As DateTime = Now
@@ -131,8 +131,8 @@ Public Class TableWalker
 
                     ' The walk of this subtree ends only when snmpVal is Nothing.
                     While (Not (snmpVal Is Nothing))
-                        Dim mibData As Object = GetNextV2(pack, ParamsV2, startingOid, snmpVal, b)
-                        If b Then
+                        Dim mibData As Object = GetNextV2(pack, ParamsV2, startingOid, snmpVal, bError)
+                        If bError Then
                             Throw New Exception("VERY BAD0")
                         End If
 

@@ -57,37 +57,37 @@ Public Class HostChecker
     Public Shared Function CheckHost(host As String, timeout As Integer, userName As String, password As String, wmiNamespace As String) As CheckResult
 
         'set our return object
-        Dim r As New CheckResult
+        Dim result As New CheckResult
 
         'check if host is online
-        PingHost(host, timeout, r)
+        PingHost(host, timeout, result)
 
         ' A host that fails ping is never tried by registry or ports. StatusText from the ping is
         ' the only explanation left on the result.
-        If Not r.IsReachable Then
+        If Not result.IsReachable Then
             'host is not online
-            Return r
+            Return result
         End If
 
         'host is online
         'IsReachable needs to be false so each test has a chance 
         'to return true
-        r.IsReachable = False
+        result.IsReachable = False
 
         'this test will update our connection status, this is the better method
         'server 2008's WMI and security have been locked down to deny everything
-        CheckRegistry(host, r)
+        CheckRegistry(host, result)
 
         ' A registry success skips the port check, so Source and Mode keep their registry values.
-        If r.IsReachable Then Return r
+        If result.IsReachable Then Return result
 
         'we reach here only if the better check failed to connect, try the old way
-        CheckPorts(host, r)
+        CheckPorts(host, result)
         ' When no port answers, the result still carries Source = Socket and the StatusText from
         ' the ping.
-        If r.IsReachable Then Return r
+        If result.IsReachable Then Return result
 
-        Return r
+        Return result
     End Function
 
 

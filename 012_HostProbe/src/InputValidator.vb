@@ -56,40 +56,40 @@ Public Class InputValidator
     ''' <returns>boolean, true if the IP address is valid and has a value of > 0, for the first octet.</returns>
     Public Shared Function NormalizeAddress(ByRef address As String, Optional ByVal apply As Boolean = True) As Object
         ' Returns a Boolean boxed as Object. The parsed address is used only to validate.
-        Dim ret As IPAddress = Nothing
+        Dim parsedAddress As IPAddress = Nothing
         Try
 
             'clean up string and eliminate any errors and set by ref.
             If String.IsNullOrEmpty(address) Then Return False
             ' Exactly four parts are required, so "1.2.3" returns False.
-            Dim ips() As String = address.Split("."c)
-            If Not ips Is Nothing AndAlso ips.Length <> 4 Then
+            Dim octets() As String = address.Split("."c)
+            If Not octets Is Nothing AndAlso octets.Length <> 4 Then
                 Return False
             End If
-            Dim c As String = ""
-            For Each s As String In ips
+            Dim cleanAddress As String = ""
+            For Each s As String In octets
                 If Not String.IsNullOrEmpty(s) Then
                     ' Stops at one remaining character, so an octet is never emptied.
                     While s.Length > 1 AndAlso s.StartsWith(ResourceStrings.ResolveString(1220)) ' '007.009.08.001"
                         s = s.Remove(0, 1)
                     End While
-                    c &= s & ResourceStrings.ResolveString(500)
+                    cleanAddress &= s & ResourceStrings.ResolveString(500)
                 Else
                     'invalid ip
-                    c = ""
+                    cleanAddress = ""
                     ' An empty octet such as in "1..2.3" clears the text, so the parse below
                     ' fails.
                     Exit For
                 End If
             Next
-            c = c.TrimEnd("."c)
-            Dim b As Boolean = IPAddress.TryParse(c, ret)
-            If Not b OrElse ips(0) < 1 Then
+            cleanAddress = cleanAddress.TrimEnd("."c)
+            Dim isParsed As Boolean = IPAddress.TryParse(cleanAddress, parsedAddress)
+            If Not isParsed OrElse octets(0) < 1 Then
                 Return False
             End If
 
             ' The address is left unchanged on any failure or when apply is False.
-            If apply Then address = c
+            If apply Then address = cleanAddress
             Return True
         Catch
             Return False
