@@ -359,9 +359,9 @@ End Class
 Public Class ReceiveState
     Public ClientSocket As Socket
     Public Buffer(255) As Byte
-    Public BytesReceived As Integer
+    Public ReceiveSize As Integer
     Public RemoteEndPoint As EndPoint
     Public MessageLength As Integer
-    Public IsReceiving As Boolean = False
-    Public ReadCount As Integer
+    Public IsTimedOut As Boolean = False
+    Public ReceivedTime As Integer
 End Class

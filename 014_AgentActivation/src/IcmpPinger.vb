@@ -101,14 +101,14 @@ Public Class IcmpPinger
         state.ClientSocket = icmpSocket
         ' The receive length leaves room for the 20-byte IPv4 header in front of the echoed
         ' packet.
-        state.BytesReceived = packetSize + 30
+        state.ReceiveSize = packetSize + 30
         state.RemoteEndPoint = remoteEndPoint
 
         'Send Packet
         icmpSocket.SendTo(packet, 0, packetSize, SocketFlags.None, targetEndPoint)
         ' Taken after SendTo returns, so the time spent in the send call is not counted.
         startTime = Environment.TickCount 'store the time so we can restore the time when the data returns on the async cb
-        icmpSocket.BeginReceiveFrom(state.Buffer, 0, state.BytesReceived, SocketFlags.None, state.RemoteEndPoint, AddressOf OnReceive, state)
+        icmpSocket.BeginReceiveFrom(state.Buffer, 0, state.ReceiveSize, SocketFlags.None, state.RemoteEndPoint, AddressOf OnReceive, state)
 
         'now wait for the async cb
         Dim signalled As Boolean = ReplyEvent.WaitOne(timeout, False) 'wait for a maximum of the timeout
@@ -119,7 +119,7 @@ Public Class IcmpPinger
 
             ' This stops a late OnReceive from signalling. Closing the socket makes a pending
             ' EndReceiveFrom throw, and OnReceive swallows that.
-            state.IsReceiving = True
+            state.IsTimedOut = True
             icmpSocket.Close()
 
             icmpSocket = Nothing
@@ -189,7 +189,7 @@ Public Class IcmpPinger
             End With
 
             ' Both values come from Environment.TickCount, so the difference is in milliseconds.
-            Return state.ReadCount - startTime 'answer rec'd, return time 
+            Return state.ReceivedTime - startTime 'answer rec'd, return time 
         End If
 
     End Function
@@ -203,7 +203,7 @@ Public Class IcmpPinger
             Dim receivedTime As Integer = Environment.TickCount
             Dim state As ReceiveState = CType(ar.AsyncState, ReceiveState)
 
-            If state.IsReceiving = False Then
+            If state.IsTimedOut = False Then
                 state.MessageLength = state.ClientSocket.EndReceiveFrom(ar, state.RemoteEndPoint)
 
                 ' A raw socket receives every ICMP packet that reaches the host. A reply with
@@ -211,10 +211,10 @@ Public Class IcmpPinger
                 If state.MessageLength > 0 Then
                     'Check the icmp packet gets returned to the correct process.
                     If identifier = BitConverter.ToInt16(state.Buffer, 24) Then
-                        state.ReadCount = receivedTime
+                        state.ReceivedTime = receivedTime
                         ReplyEvent.Set()
                     Else
-                        ar = state.ClientSocket.BeginReceiveFrom(state.Buffer, 0, state.BytesReceived, SocketFlags.None, remoteEndPoint, AddressOf OnReceive, state)
+                        ar = state.ClientSocket.BeginReceiveFrom(state.Buffer, 0, state.ReceiveSize, SocketFlags.None, remoteEndPoint, AddressOf OnReceive, state)
                     End If
                 End If
             End If

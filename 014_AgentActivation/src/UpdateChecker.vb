@@ -216,8 +216,8 @@ Public Class UpdateChecker
             End If
 
             Logger.Write2(ResourceStrings.GetResourceString(35435) + strApp + ResourceStrings.GetResourceString(35476) + verCurrent.ToString + ResourceStrings.GetResourceString(35505) + verLatest.ToString, True, 0)
-            Dim App1 As String = Application.StartupPath + ResourceStrings.GetResourceString(35222) + strApp + ResourceStrings.GetResourceString(35241)
-            Dim App1Params As String = ResourceStrings.GetResourceString(35581)
+            Dim strInstaller As String = Application.StartupPath + ResourceStrings.GetResourceString(35222) + strApp + ResourceStrings.GetResourceString(35241)
+            Dim strInstallerParams As String = ResourceStrings.GetResourceString(35581)
             Dim UpdateChkProcess As New Process
 
             Try
@@ -226,7 +226,7 @@ Public Class UpdateChecker
 
                     Dim thisProc As New Process
 
-                    thisProc = Process.Start(App1, App1Params)
+                    thisProc = Process.Start(strInstaller, strInstallerParams)
                     Dim Exited As Boolean
                     Do
                         thisProc.Refresh()
