@@ -206,8 +206,8 @@ Partial Public Class AgentScanner
                 agent.Payload = New List(Of Byte)(request.ResponseBytes)
                 ' Replies are decoded with code page 1252, the same encoding used for outgoing
                 ' payload strings.
-                Dim utfE As Encoding = Encoding.GetEncoding(1252)
-                Dim response As String = utfE.GetString(agent.Payload.ToArray)
+                Dim textEncoding As Encoding = Encoding.GetEncoding(1252)
+                Dim response As String = textEncoding.GetString(agent.Payload.ToArray)
                 _logger.LogAgentDiagnostics(String.Format(StringTable.GetString(11372), StringTable.GetString(450), response))
 
                 If response.Contains(StringTable.GetString(11429)) AndAlso Not response.Contains(StringTable.GetString(11456)) Then
@@ -321,7 +321,7 @@ Partial Public Class AgentScanner
 
     End Function
 
-    Private Sub ReceiveWithTimeout(ByRef agent As AgentInfo, ByRef timeout As Integer)
+    Private Sub ResolveHostNameWithTimeout(ByRef agent As AgentInfo, ByRef timeout As Integer)
         Try
             Dim resolver As New IpResolver(AddressOf SocketSender.ResolveHostName)
             If _cancelled Then

@@ -181,16 +181,16 @@ End Class
         Dim protocolMap As Dictionary(Of String, List(Of DeviceProtocolEntry)) = PrinterProtocolCatalog.BuildProtocolMap()
 
         'Loop through Keys(Scan Folders)
-        For Each funcName In protocolMap.Keys
-            If CollectionExtensions.IsNullOrBlank(funcName) Then Continue For
+        For Each label In protocolMap.Keys
+            If CollectionExtensions.IsNullOrBlank(label) Then Continue For
 
             'Loop through connection strings.
-            For Each pathName In protocolMap.Item(funcName)
-                If CollectionExtensions.IsNullOrBlank(pathName.Address) Then Continue For
+            For Each entry In protocolMap.Item(label)
+                If CollectionExtensions.IsNullOrBlank(entry.Address) Then Continue For
 
-                'Check path value on key 'funcName'
-                If pathName.Address.Contains(value) Then
-                    Return funcName
+                'Check path value on key 'label'
+                If entry.Address.Contains(value) Then
+                    Return label
                 End If
             Next
         Next
@@ -203,19 +203,19 @@ End Class
 
     Private Function JoinValues(ByVal values As List(Of String), ByVal joinAll As Boolean, Optional ByVal includeFlagged As Boolean = True) As String
         Dim joined As String = ""
-        For Each rawRemoteName In values
+        For Each value In values
             ' Comparing a string with String.Empty in VB also treats Nothing as empty, so Nothing
             ' entries are skipped. A Nothing list throws.
-            If rawRemoteName <> String.Empty Then
-                If includeFlagged = False AndAlso rawRemoteName.Contains(StringTable.GetString(11768)) = True Then
+            If value <> String.Empty Then
+                If includeFlagged = False AndAlso value.Contains(StringTable.GetString(11768)) = True Then
                     Continue For
                 End If
 
                 ' With joinAll False, the first accepted value is returned unjoined.
                 If joinAll = False Then
-                    Return rawRemoteName
+                    Return value
                 Else
-                    joined &= rawRemoteName & StringTable.GetString(9981)
+                    joined &= value & StringTable.GetString(9981)
                 End If
             End If
         Next
@@ -227,15 +227,15 @@ End Class
 
     Private Function JoinFilteredValues(ByVal values As List(Of String), ByVal joinAll As Boolean) As String
         Dim joined As String = ""
-        For Each rawRemoteName In values
+        For Each value In values
 
             ' Unlike JoinValues, these two values are excluded only on exact equality, not as
             ' substrings.
-            If rawRemoteName <> String.Empty AndAlso rawRemoteName <> StringTable.GetString(9163) AndAlso rawRemoteName <> StringTable.GetString(11771) Then
+            If value <> String.Empty AndAlso value <> StringTable.GetString(9163) AndAlso value <> StringTable.GetString(11771) Then
                 If joinAll = False Then
-                    Return rawRemoteName
+                    Return value
                 Else
-                    joined &= rawRemoteName & StringTable.GetString(9981)
+                    joined &= value & StringTable.GetString(9981)
                 End If
             End If
         Next
