@@ -229,7 +229,7 @@ Public Class FirmwareUpdater
     ''' <summary>
     ''' Sends the firmware file to the device over a socket
     ''' </summary>
-    Private Function RemoteFTP(ByVal sFirmwareFile As String) As TransferResult
+    Private Function SendFileToPrinter(ByVal sFirmwareFile As String) As TransferResult
         ' Create a new socket that connects to the remote device on port 9100.
         ' Networks Hardware Porting Manual Version 1.4 states that "Jetdirect acts as
         ' a TCP server and will accept connections on the port 9100 (0x238c)..."
@@ -293,14 +293,14 @@ Public Class FirmwareUpdater
     ''' <summary>
     ''' Uploads the firmware file to the device by FTP
     ''' </summary>
-    Private Function RemoteFTPDirect(ByVal sFirmwareFile As String) As TransferResult
+    Private Function UploadFileToPrinter(ByVal sFirmwareFile As String) As TransferResult
         Try
             Dim sURL As String = ResourceStrings.GetResourceString(798) & m_ipAddress.ToString & ResourceStrings.GetResourceString(811)
-            Dim bFlag As Boolean = True
+            Dim bPassive As Boolean = True
             If m_sProductType.Trim.ToUpper = ResourceStrings.GetResourceString(814) Then
                 If sFirmwareFile.ToUpper.Trim.EndsWith(ResourceStrings.GetResourceString(829)) Then
                     sURL = sURL & ResourceStrings.GetResourceString(838) & System.IO.Path.GetFileName(sFirmwareFile.Trim)
-                    bFlag = False
+                    bPassive = False
                 Else
                     sURL &= System.IO.Path.GetFileName(sFirmwareFile.Trim)
                 End If
@@ -322,7 +322,7 @@ Public Class FirmwareUpdater
             End If
             ftpRequest.Credentials = New System.Net.NetworkCredential(m_sUsername, m_sPassword)
             ftpRequest.UseBinary = True
-            ftpRequest.UsePassive = bFlag
+            ftpRequest.UsePassive = bPassive
             ftpRequest.Method = ResourceStrings.GetResourceString(887)
 
 
@@ -370,14 +370,14 @@ Public Class FirmwareUpdater
                     Select Case m_sProductType.Trim.ToUpper
                         Case ResourceStrings.GetResourceString(190)
                             If kvpFile.Key.ToUpper.Trim = ResourceStrings.GetResourceString(268) Or kvpFile.Key.ToUpper.Trim = ResourceStrings.GetResourceString(431) Then
-                                status(j) = CType(RemoteFTP(kvpFile.Value.Trim), UpdateStatus)
+                                status(j) = CType(SendFileToPrinter(kvpFile.Value.Trim), UpdateStatus)
                             Else
                                 status(j) = UpdateStatus.Skipped
                             End If
 
                         Case ResourceStrings.GetResourceString(814), ResourceStrings.GetResourceString(859)
                             If kvpFile.Key.ToUpper.Trim = ResourceStrings.GetResourceString(896) Then
-                                status(j) = CType(RemoteFTPDirect(kvpFile.Value), UpdateStatus)
+                                status(j) = CType(UploadFileToPrinter(kvpFile.Value), UpdateStatus)
                             Else
                                 status(j) = UpdateStatus.Skipped
                             End If

@@ -13,7 +13,7 @@ Public Class TransferManager
     Private ReadOnly filePaths() As String
     Private ReadOnly transmitDir As String
     Private ReadOnly retransmitDir As String
-    Private ReadOnly cookieContainer As String
+    Private ReadOnly machineId As String
     Private ReadOnly webSvc As PFE_WS.PFE_WS
     Private Const fileReadErrorMessage As String = "The transmission file was in use at the time the read was attempted. The file will be transmitted during the next transmission attempt."
     Private ReadOnly canUploadDetailed As Boolean
@@ -23,7 +23,7 @@ Public Class TransferManager
     Private Shared unsupportedLogged As Object = False
 
     Public Sub New(ByRef settings As DCASettings)
-        Me.cookieContainer = New Utilities.HardwareFingerprint().SerialHash
+        Me.machineId = New Utilities.HardwareFingerprint().SerialHash
 
         Try
             Dim files As New Generic.List(Of String)
@@ -121,7 +121,7 @@ Public Class TransferManager
             If Me.canUploadDetailed Then
                 Dim response As String = _
                     Me.webSvc.DetailedUpload(DCATransmission.Serialize( _
-                    New DCATransmission(Me.cookieContainer, New ClientInfo().Version, Nothing, _
+                    New DCATransmission(Me.machineId, New ClientInfo().Version, Nothing, _
                     CStr(Me.filePaths.Length), Nothing)))
                 Dim deserializedResponse As DCAResponse = _
                     DCAResponse.Deserialize(response)
@@ -295,7 +295,7 @@ Public Class TransferManager
             With reader
                 ' CInt overflows for files above Integer.MaxValue bytes. The general handler
                 ' catches that and returns Retry.
-                Dim fileString As Byte() = .ReadBytes(CInt(.BaseStream.Length))
+                Dim fileBytes As Byte() = .ReadBytes(CInt(.BaseStream.Length))
                 ' Closed before the network call so the file is not held open and can be moved or
                 ' deleted afterwards.
                 reader.Close()
@@ -304,8 +304,8 @@ Public Class TransferManager
                     Dim response As String = _
                         Me.webSvc.DetailedUpload( _
                              DCATransmission.Serialize(New DCATransmission( _
-                             Me.cookieContainer, New ClientInfo().Version, Path.GetFileName(file), _
-                             CStr(remainingCount), System.Text.Encoding.UTF8.GetString(fileString))))
+                             Me.machineId, New ClientInfo().Version, Path.GetFileName(file), _
+                             CStr(remainingCount), System.Text.Encoding.UTF8.GetString(fileBytes))))
                     Dim deserializedResponse As DCAResponse = _
                         DCAResponse.Deserialize(response)
 
@@ -313,7 +313,7 @@ Public Class TransferManager
                     status.Message = String.Format(deserializedResponse.message)
                 Else
                     ' The older upload path gives no server message, only OK or Retry.
-                    If Me.webSvc.UploadByteStreamDCA4(file, fileString, New ClientInfo().Version) Then
+                    If Me.webSvc.UploadByteStreamDCA4(file, fileBytes, New ClientInfo().Version) Then
                         status = New TransferResult(DCAResponse.TransferResultStatus.OK)
                     Else
                         status = New TransferResult(DCAResponse.TransferResultStatus.Retry)
@@ -367,17 +367,17 @@ Public Class TransferManager
     ''' </summary>
     Private Function SupportsDetailedUpload() As Boolean
         Try
-            Dim service = DirectCast(WebRequest.Create(Me.webSvc.Url & ResourceStrings.GetResourceString(2857)), HttpWebRequest)
-            service.UserAgent = UserAgent
-            service.Proxy = ProxyBuilder.GetWebProxy(Me.webSvc.Url, Me.proxySettings)
-            service.Timeout = Me.webSvc.Timeout
+            Dim request = DirectCast(WebRequest.Create(Me.webSvc.Url & ResourceStrings.GetResourceString(2857)), HttpWebRequest)
+            request.UserAgent = UserAgent
+            request.Proxy = ProxyBuilder.GetWebProxy(Me.webSvc.Url, Me.proxySettings)
+            request.Timeout = Me.webSvc.Timeout
 
-            Dim response = DirectCast(service.GetResponse, HttpWebResponse)
+            Dim response = DirectCast(request.GetResponse, HttpWebResponse)
             Dim streamRead As Stream = response.GetResponseStream
-            Dim sStreamWriter As New StreamReader(streamRead, System.Text.Encoding.UTF8)
-            Dim output As String = sStreamWriter.ReadToEnd
+            Dim sStreamReader As New StreamReader(streamRead, System.Text.Encoding.UTF8)
+            Dim output As String = sStreamReader.ReadToEnd
             response.Close()
-            sStreamWriter.Close()
+            sStreamReader.Close()
 
             If Not String.IsNullOrEmpty(output) Then
                 If output.Contains(ResourceStrings.GetResourceString(2868)) Then

@@ -94,22 +94,22 @@ Namespace DalmeBex.DCA.Transmission
 
         Public Shared Function Deserialize(ByVal serializedData As String) As ScanData
             Dim retval As ScanData = Nothing
-            Dim u As XmlReader = Nothing
+            Dim reader As XmlReader = Nothing
             Try
-                Dim rd As New XmlSerializer(GetType(ScanData))
-                Dim o As New XmlReaderSettings()
+                Dim serializer As New XmlSerializer(GetType(ScanData))
+                Dim settings As New XmlReaderSettings()
                 ' With character checking off, characters not allowed in XML, for example in
                 ' device strings, do not stop the read.
-                o.CheckCharacters = False
-                u = XmlReader.Create(New StringReader(serializedData), o)
-                retval = CType(rd.Deserialize(u), ScanData)
+                settings.CheckCharacters = False
+                reader = XmlReader.Create(New StringReader(serializedData), settings)
+                retval = CType(serializer.Deserialize(reader), ScanData)
             Catch ex As Exception
                 ' The whole payload is logged, and Nothing is returned to the caller instead of
                 ' throwing.
                 Log.Error(String.Format("There was an error deserializing data: {0}", serializedData), ex)
             Finally
                 ' Closes the reader on both success and failure.
-                If Not (u Is Nothing) Then u.Close()
+                If Not (reader Is Nothing) Then reader.Close()
             End Try
 
             Return retval
