@@ -89,14 +89,8 @@ namespace App.Validation
             {
                 MeterExpression.Add(MeterExpression.Add(base[MeterKey.ScannedFax], base[MeterKey.ScannedCopy]), base[MeterKey.ScannedOther])
             });
-
-            // A valid device-reported duplex total stops the method here, so the duplex total is
-            // not derived for such devices.
-            if (base[MeterKey.DuplexTotal].IsValid())
-            {
-                return;
-            }
-
+            // CalculateMeter keeps a valid device-reported duplex total; only a missing one is
+            // derived.
             CalculateMeter(MeterKey.DuplexTotal, new[]
             {
                 MeterExpression.Add(base[MeterKey.DuplexColor], base[MeterKey.DuplexBlack])
