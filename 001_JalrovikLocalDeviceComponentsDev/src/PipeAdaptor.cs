@@ -159,9 +159,6 @@ namespace Jalrovik.LocalDeviceComponents.DeviceAccessor {
 			}
 			
 			Debug("Sending initialization request to the control pipe");
-			lock (initializationTimer) {
-				pipeSwitched = false;
-			}
 			sendInitializationCommandToControlPipe(printerName, portName);
 			
 			// The read thread pulses this lock once it has switched to the data pipe. If no pulse
