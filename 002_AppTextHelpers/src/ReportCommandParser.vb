@@ -107,7 +107,7 @@ Public Class ReportCommandParser
     Public ReadOnly Property IsAvailable() As Boolean
         Get
 
-            Return Not _state.Flags.Contains(StatusFlag.Busy)
+            Return _state.Flags Is Nothing OrElse Not _state.Flags.Contains(StatusFlag.Busy)
 
         End Get
     End Property
@@ -217,6 +217,7 @@ Public Class ReportCommandParser
             If data.Count > 0 Then
 
                 Parse(New List(Of Byte)(data), ParseMode.Lenient)
+                Return Not _hasError
 
             End If
 
@@ -241,6 +242,7 @@ Public Class ReportCommandParser
             If data.Count > 0 Then
 
                 Parse(New List(Of Byte)(data), ParseMode.Strict)
+                Return Not _hasError
 
             End If
 
@@ -327,9 +329,9 @@ Public Class ReportCommandParser
 
                             .Flags = GetStatusFlags(dataByte)
 
-                            ' The list is replaced on each flags byte, but HasReportedFlags is
-                            ' never set back to False.
+                            ' The list and HasReportedFlags are reset on each flags byte.
                             _reportedFlags = New List(Of ReportedFlag)
+                            _hasReportedFlags = False
 
                             If .Flags.Contains(StatusFlag.Ready) Then
 

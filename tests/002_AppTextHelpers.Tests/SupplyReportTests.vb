@@ -35,4 +35,16 @@ Public Class SupplyReportTests
         Assert.Throws(Of ArgumentNullException)(Function() New SupplyStatusReader().ParseSupplyText(Nothing))
     End Sub
 
+    ''' <summary>
+    ''' A parser that has read no frame yet is available, and a parse call reports whether it went
+    ''' without error.
+    ''' </summary>
+    <Fact>
+    Public Sub ParseCallsReportTheirOutcome()
+        Dim parser As New ReportCommandParser()
+        Assert.True(parser.IsAvailable)
+        Assert.True(parser.ParseLenient(Encoding.GetEncoding(1252).GetBytes(Report("<a/>"))))
+        Assert.True(New ReportCommandParser().ParseStrict(Encoding.GetEncoding(1252).GetBytes(Report("<a/>"))))
+    End Sub
+
 End Class
