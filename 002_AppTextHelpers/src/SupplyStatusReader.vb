@@ -157,6 +157,7 @@ Public Class SupplyStatusReader
                     ' the Catch below, and the remaining entries are not merged. The lists are
                     ' added by reference, so Values and ComputedValues share the same List
                     ' objects.
+                    Me._values.Clear()
                     For Each kvp As KeyValuePair(Of String, List(Of String)) In Me._computedValues
                         Me._values.Add(kvp.Key, kvp.Value)
                     Next
@@ -174,8 +175,9 @@ Public Class SupplyStatusReader
     End Sub
 
     ''' <summary>
-    ''' The four dictionaries must not share a key, because Add throws on a duplicate and
-    ''' ParseResponse then stops merging.
+    ''' Statuses, Timestamps and Details must not share a key, because Add throws on a
+    ''' duplicate and ParseResponse then stops merging. Levels values under a key that is
+    ''' already present are appended to a new combined list.
     ''' </summary>
     Private Function MergeSupplyDetails(ByVal details As SupplyDetails) As Dictionary(Of String, List(Of String))
         Dim merged As New Dictionary(Of String, List(Of String))
@@ -190,7 +192,13 @@ Public Class SupplyStatusReader
             merged.Add(kvp.Key, kvp.Value)
         Next
         For Each kvp In details.Levels
-            merged.Add(kvp.Key, kvp.Value)
+            If merged.ContainsKey(kvp.Key) Then
+                Dim combined As New List(Of String)(merged(kvp.Key))
+                combined.AddRange(kvp.Value)
+                merged(kvp.Key) = combined
+            Else
+                merged.Add(kvp.Key, kvp.Value)
+            End If
         Next
 
         Return merged

@@ -47,4 +47,13 @@ Public Class SupplyReportTests
         Assert.True(New ReportCommandParser().ParseStrict(Encoding.GetEncoding(1252).GetBytes(Report("<a/>"))))
     End Sub
 
+    ''' <summary>A reader used for a second report gives that report's values.</summary>
+    <Fact>
+    Public Sub ASecondReportOnTheSameReaderGivesItsValues()
+        Dim reader As New SupplyStatusReader()
+        reader.ParseSupplyText(Report("<lexmarkLifetimePageCount>1200</lexmarkLifetimePageCount>"))
+        Dim values = reader.ParseSupplyText(Report("<lexmarkLifetimePageCount>1500</lexmarkLifetimePageCount>"))
+        Assert.Equal("1500", values(".1.10")(0))
+    End Sub
+
 End Class
