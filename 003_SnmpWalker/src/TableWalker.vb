@@ -81,6 +81,7 @@ Public Class TableWalker
 
         ' Counters restart each call, so the reported count begins again at 0.
         CleanInternalCounters()
+        m_dictMibWalkData = Nothing
         Dim bSuccess As Boolean = True
         Dim bError As Boolean = False
         Dim snmpVal As Object = Nothing, startingOid As Object = Nothing
@@ -139,7 +140,7 @@ Public Class TableWalker
 
                         For Each snmpOidID As String In CallByName(mibData, Resources.GetString(80), CallType.Get)
 
-                            m_dictMibWalkData = New Dictionary(Of String, SnmpEntry)
+                            If m_dictMibWalkData Is Nothing Then m_dictMibWalkData = New Dictionary(Of String, SnmpEntry)
 
                             RaiseEvent OidFound(snmpOidID)
                             RaiseEvent CountChanged("SNMP Objects Walked: " & m_iWalkItemCounter.ToString)
