@@ -35,14 +35,14 @@ Partial Public Class PrintAgentService
             Dim printerIndex, portIndex, infoIndex As Int16
             Dim printerNames() As String = printersKey.GetSubKeyNames()
 
-            For printerIndex = 0 To printerNames.GetUpperBound(0) - 1
+            For printerIndex = 0 To printerNames.GetUpperBound(0)
 
                 portsKey = printersKey.OpenSubKey(printerNames(printerIndex) & "\Ports")
 
                 If Not portsKey Is Nothing Then
                     portNames = portsKey.GetSubKeyNames()
 
-                    For infoIndex = 0 To printers.GetUpperBound(0) - 1
+                    For infoIndex = 0 To printers.GetUpperBound(0)
 
                         For portIndex = 0 To portsKey.SubKeyCount - 1
 
@@ -55,6 +55,7 @@ Partial Public Class PrintAgentService
                                 If portKey.GetValue("IP_ADDR") = Nothing Then
 
                                     printers(infoIndex).ConType = StringTable.ReadString(7411)
+                                    portKey.Close()
 
                                     ' Exit For leaves only the port loop, so the next printer
                                     ' entry is still matched.
@@ -64,6 +65,7 @@ Partial Public Class PrintAgentService
 
                                     printers(infoIndex).ConType = StringTable.ReadString(13500)
                                     printers(infoIndex).IPAddr = CStr(portKey.GetValue("IP_ADDR"))
+                                    portKey.Close()
 
                                     Exit For
 
@@ -75,9 +77,13 @@ Partial Public Class PrintAgentService
 
                     Next infoIndex
 
+                    portsKey.Close()
+
                 End If
 
             Next printerIndex
+
+            printersKey.Close()
 
         Catch ex As Exception
             ' Ignore.
@@ -274,9 +280,10 @@ Partial Public Class PrintAgentService
 
         _logger.Debug(StringTable.ReadString(13781), printerName)
 
+        Dim handle As IntPtr
+
         Try
 
-            Dim handle As IntPtr
             Dim query As New PrinterQuery
             query.Timeout = timeout
 
@@ -421,6 +428,10 @@ Partial Public Class PrintAgentService
         Finally
             ' Runs on every exit, so paths that already called LogSpoolerErrorMessages log the
             ' spooler errors twice.
+            If handle <> IntPtr.Zero AndAlso handle <> New IntPtr(-1) Then
+                CancelIo(handle)
+                CloseHandle(handle)
+            End If
             LogSpoolerErrorMessages()
         End Try
 
