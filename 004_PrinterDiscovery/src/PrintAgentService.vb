@@ -246,6 +246,7 @@ Partial Public Class PrintAgentService
 
         Catch ex As Exception
             _logger.Error(StringTable.ReadString(2618), ex)
+            context.Buffer = New List(Of Byte)
         End Try
 
         networkHelper.SendResponse(context)

@@ -24,8 +24,8 @@ Public Class PrintAgentServiceTests
 
     ''' <summary>
     ''' The agent, started by mono-service, answers a data request over TCP with a reply per
-    ''' device and request; with no spooler here the printer gives no data. An empty request gets
-    ''' an empty reply.
+    ''' device and request; with no spooler here the printer gives no data. An empty request, or one
+    ''' that can't be read, gets an empty reply.
     ''' </summary>
     <Fact>
     Public Sub AgentAnswersDataRequestOverTcp()
@@ -55,6 +55,7 @@ Public Class PrintAgentServiceTests
             Assert.False(answered.DataRetrieved)
 
             Assert.Equal("", Send(""))
+            Assert.Equal("", Send("no request"))
         Finally
             service.Kill()
             service.WaitForExit()
