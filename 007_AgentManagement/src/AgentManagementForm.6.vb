@@ -351,8 +351,9 @@ Partial Public Class AgentManagementForm
         StartRelocate(_itemCache)
         ' The timer is stopped and its handler detached so that the relocate runs only once per
         ' uninstall.
-        _refreshTimer.Stop()
-        RemoveHandler _refreshTimer.Tick, AddressOf OnUninstallTimerTick
+        Dim tickTimer As System.Windows.Forms.Timer = CType(sender, System.Windows.Forms.Timer)
+        tickTimer.Stop()
+        RemoveHandler tickTimer.Tick, AddressOf OnUninstallTimerTick
     End Sub
 
 #End Region
