@@ -175,6 +175,8 @@ Partial Public Class AgentManagementForm
                             Case Else
                                 Return sIP
                         End Select
+                    Else
+                        Return sIP
                     End If
                 Next
                 result = sIPSortstring
