@@ -87,6 +87,7 @@ Partial Public Class CustomLoginForm
             Dim largeHeader As Bitmap = ResourceLoader.getImage("exclamation_large.png")
             Dim message As New MessageDialog(smallHeader, mySystemLanguage.Translate("Invalid Credentials"), largeHeader, mySystemLanguage.Translate("The credentials you have entered are not valid. Your username must start with an alphabetic letter and cannot be blank."), MessageDialog.DialogButtons.OkOnly2)
             Dim myResult As DialogResult = message.ShowDialog()
+            message.Dispose()
 
             mySystemLanguage = Nothing
         End If
