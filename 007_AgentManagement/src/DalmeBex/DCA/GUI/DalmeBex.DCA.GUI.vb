@@ -91,6 +91,7 @@ Namespace Global.DalmeBex.DCA.GUI
 
             _images = New Dictionary(Of String, Image)
             _icons = New Dictionary(Of String, Icon)
+            _resources = New Dictionary(Of String, String)
 
             For Each resource As String In resources
                 ' Compiled .resx/.resources tables are skipped here; they are not standalone image
