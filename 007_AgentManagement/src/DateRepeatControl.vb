@@ -398,9 +398,10 @@ Partial Public Class DateRepeatControl
         cboAdvancedWeekNum.SelectedIndex = 0
         cboAdvancedWeekday.SelectedIndex = 0
         cboWeeklyDays.SelectedIndex = 0
-        ' This runs after the Daily selection above has shown its panel, so all four panels start
-        ' hidden.
+        ' This runs after the Daily selection above has shown its panel, so the Daily panel is
+        ' shown again after all four are hidden.
         HidePanels()
+        pnlDaily.Visible = True
         'Make the Panels line up
         Me.WeeklyPanel.Location = Me.pnlDaily.Location
         Me.pnlMonthly.Location = Me.pnlDaily.Location
