@@ -35,13 +35,14 @@ Public Class FileViewer
         Expanded = 1
     End Enum
     ''' <summary>
-    ''' Each call builds a new text-box menu, so only the chosen mode's two items appear on it. Set
+    ''' Each call builds both menus anew, so only the chosen mode's items appear on them. Set
     ''' this before the menus are used: Expand_Click reads the stored mode to pick which event to
     ''' raise.
     ''' </summary>
     Public Sub SetWindowMode(ByVal mode As WindowMode)
         Dim c As Translator = Translator.GetTranslator()
         Me.cmsFileViewer = New System.Windows.Forms.ContextMenuStrip
+        Me.cmsDataGridView = New System.Windows.Forms.ContextMenuStrip
         Me._windowMode = mode
         Select Case mode
             Case WindowMode.Expanded
