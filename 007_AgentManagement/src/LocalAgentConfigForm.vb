@@ -46,7 +46,9 @@ Public Class LocalAgentConfigForm
         Me.Text = Localizer.GetTranslator().GetTranslation(String.Concat(Me.Name, "_", Me.Text), "{0} - Local Print Agent Configuration", branding.DCAName)
         branding = Nothing
 
-        Me.configurations = New DalmeBex.DCA.ScanEngine.Local.LocalTransmission.AgentConfiguration
+        If Me.configurations Is Nothing Then
+            Me.configurations = New DalmeBex.DCA.ScanEngine.Local.LocalTransmission.AgentConfiguration
+        End If
     End Sub
 
     ''' <summary>
