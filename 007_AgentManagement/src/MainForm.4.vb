@@ -48,6 +48,7 @@ Partial Class MainForm
          StartupEvents.ClearStartupEvent("PrinterDCA.Activate")
          DCASettings.GetInstance().DCAReadOnly = True
          Me.Close()
+         Exit Sub
       End If
       ' One time migration
       Dim installKeys As List(Of String) = Utilities.RegistryScanner.GetMatchingValues("Data Collector Agent")
