@@ -294,7 +294,7 @@ Partial Public Class MainForm
 
                 ' Unit and interval nodes are added only when focus scan is enabled.
                 If p.EnableFocusScan Then
-                    Dim focusScan As TreeNode = advancedSettings.Nodes.Add(lang.Translate("Focus Scan: {0}", p.EnableFocusScan.ToString()))
+                    Dim focusScan As TreeNode = advancedSettings.Nodes.Add(lang.Translate("Focus Scan: {0}", lang.Translate(p.EnableFocusScan.ToString())))
                     Dim focusScanUnit As TreeNode = focusScan.Nodes.Add(lang.Translate("Focus Scan Unit: {0}", lang.Translate(p.FocusScanUnit.ToString())))
                     Dim focusScanInterval As TreeNode = focusScan.Nodes.Add(lang.Translate("Focus Scan Interval: {0}", lang.Translate(p.FocusScanInterval.ToString())))
                 Else
