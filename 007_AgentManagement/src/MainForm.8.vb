@@ -12,8 +12,8 @@ Partial Public Class MainForm
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
-    ''' If anything in this check throws, the exception is swallowed and the communication test
-    ''' still starts afterwards.
+    ''' If anything in this check throws, the exception is passed to the caller, which tells the
+    ''' user and does not start the communication test.
     ''' </summary>
     Private Sub CheckForUnsavedSettings()
         Try
@@ -40,14 +40,21 @@ Partial Public Class MainForm
             End If
             Return
         Catch
-
+            Throw
         End Try
     End Sub
 
     Private Sub RefreshCommunicationStatus(ByVal nosave As Boolean)
         ' The save prompt must finish before the worker starts. The test then reads the
         ' settings the user kept, either saved or reloaded from DCAService.ini.
-        CheckForUnsavedSettings()
+        Try
+            CheckForUnsavedSettings()
+        Catch ex As Exception
+            Dim lang As Localizer = Localizer.GetTranslator
+            Dim r As MessageDialog = New MessageDialog(_images.CrossImage, lang.TranslateText("Test Communication Failed"), _images.CrossLargeImage, ex.Message, MessageDialog.DialogButtons.OkOnly2)
+            Dim g As DialogResult = r.ShowDialog
+            Return
+        End Try
         StartCommunicationWorker(nosave)
     End Sub
 
@@ -97,14 +104,14 @@ Partial Public Class MainForm
             Dim services As ServiceRestarter = New ServiceRestarter(settings)
             Dim servList As Dictionary(Of String, ServiceRestarter.TransferResult) _
                 = services.UploadPendingFiles(True)
-            ' Results whose Message is empty are skipped, so the last service in enumeration
-            ' order with a non-empty message decides the outcome. If every message is empty,
-            ' the result stays Denied even when a transfer succeeded.
+            ' Results whose Message is empty are skipped unless they report a transfer, so the
+            ' last service in enumeration order with a non-empty message or a transfer decides
+            ' the outcome.
             For Each kvp As KeyValuePair(Of String, ServiceRestarter.TransferResult) In servList
                 Dim curServiceResult = kvp.Value
                 If curServiceResult IsNot Nothing Then
                     'There was a TransferResult
-                    If Not String.IsNullOrEmpty(curServiceResult.Message) Then
+                    If Not String.IsNullOrEmpty(curServiceResult.Message) OrElse curServiceResult.Status = DalmeBex.Common.DCAResponse.TransferResultStatus.Transfered Then
                         sE = New ServiceRestarter.TransferResult(curServiceResult.Status, curServiceResult.Message)
                     End If
                 End If
