@@ -19,8 +19,8 @@ Partial Public Class MainForm
                         Dim sw As New System.IO.StreamWriter(sfDialog.FileName)
                         sw.AutoFlush = True
                         ' Each item must be a DeviceInfo, and its ToString text is written one per
-                        ' line. A failed cast ends the export through the empty Catch, with no
-                        ' status message.
+                        ' line. A failed cast ends the export, and a warning is shown instead of
+                        ' the status message.
                         For Each item As DeviceInfo In list.Items
                             sw.WriteLine(item)
                         Next
@@ -30,8 +30,9 @@ Partial Public Class MainForm
                 End If
             End If
             list = Nothing
-        Catch
-            'do nothing
+        Catch ex As Exception
+            Dim exportError As New MessageDialog(_images.AccentFont, Localizer.GetTranslator().GetString("Export Scan List", New String() {}), _images.WarningIcon, Localizer.GetTranslator().GetString("There was a problem exporting the scan list.", New String() {}) & vbCrLf & vbCrLf & ex.Message, MessageDialog.DialogButtons.OkOnly2)
+            Dim result As DialogResult = exportError.ShowDialog
         End Try
     End Sub
 
