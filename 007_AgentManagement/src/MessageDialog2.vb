@@ -1,5 +1,9 @@
 Partial Public Class MessageDialog2
 
+    Private Declare Auto Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
+    ' Off Windows (Mono's libgdiplus) the handle GetHicon returns is a copy of the GDI+ image.
+    Private Declare Function GdipDisposeImage Lib "gdiplus.dll" (ByVal image As IntPtr) As Integer
+
     Private Sub New()
         InitializeComponent()
     End Sub
@@ -10,7 +14,18 @@ Partial Public Class MessageDialog2
         Dim iconBitmap As Bitmap = DirectCast(dialogIcon, Bitmap)
         ' The top-left pixel is taken as the background colour.
         iconBitmap.MakeTransparent(iconBitmap.GetPixel(0, 0))
-        SetupDialog(System.Drawing.Icon.FromHandle(iconBitmap.GetHicon()), caption, messageImage)
+        Dim hIcon As IntPtr = iconBitmap.GetHicon()
+        Try
+            Using tempIcon As System.Drawing.Icon = System.Drawing.Icon.FromHandle(hIcon)
+                SetupDialog(DirectCast(tempIcon.Clone(), System.Drawing.Icon), caption, messageImage)
+            End Using
+        Finally
+            If Environment.OSVersion.Platform = PlatformID.Win32NT Then
+                DestroyIcon(hIcon)
+            Else
+                GdipDisposeImage(hIcon)
+            End If
+        End Try
     End Sub
 
     Public Sub New(ByVal dialogIcon As System.Drawing.Icon, ByVal caption As String, ByVal messageImage As Image)
