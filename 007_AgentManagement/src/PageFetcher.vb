@@ -16,8 +16,8 @@ Public Class PageFetcher
             ' The proxy must be set before GetResponse, because that call is what sends the
             ' request.
             objWebRequest.Proxy = ProxyEnums.GetWebProxy(url, proxySettings)
-            Dim objResponse As WebResponse = objWebRequest.GetResponse
-            Dim objStreamReader As StreamReader = New StreamReader(objResponse.GetResponseStream)
+            Using objResponse As WebResponse = objWebRequest.GetResponse
+            Using objStreamReader As StreamReader = New StreamReader(objResponse.GetResponseStream)
             Dim strNextLine As String = objStreamReader.ReadLine
             ' Reading stops at the first empty line, so the payload holds only the lines
             ' before it. A page whose first line is blank still counts as a success, with an
@@ -26,8 +26,11 @@ Public Class PageFetcher
                 strPayload &= strNextLine & vbNewLine
                 strNextLine = objStreamReader.ReadLine
             End While
+            End Using
+            End Using
         Catch ex As Exception
             blnSuccess = False
+            If TypeOf ex Is WebException AndAlso DirectCast(ex, WebException).Response IsNot Nothing Then DirectCast(ex, WebException).Response.Close()
             ' The full exception text, not the page, becomes the payload on failure. GetStatus
             ' looks for the HTTP status inside this text, so it must keep the framework's
             ' message wording.
