@@ -124,6 +124,11 @@ Partial Public Class ProxySettingsControl
             settings = DCASettings.GetInstance
         End If
         With settings
+            txtCommunicationServer.Text = .ProxyServer
+            txtCommunicationPort.Text = .ProxyPort
+            txtCommunicationProxyDomain.Text = .ProxyDomain
+            txtCommunicationProxyUsername.Text = .ProxyUser
+            txtCommunicationProxyPassword.Text = .ProxyPassword
             If .ProxyServerType <> ProxyEnums.ProxyType.None Then
                 Select Case .ProxyServerType
                     Case ProxyEnums.ProxyType.DefaultProxy
@@ -239,8 +244,9 @@ Partial Public Class ProxySettingsControl
     End Sub
 
     Private Sub txtCommunicationPort_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtCommunicationPort.KeyPress
-        ' Backspace (8) always passes so digits can be deleted. The limit is checked as if the
-        ' digit were appended at the end. For example, "6553" + "5" = 65535 is allowed, but "6553"
+        ' Backspace (8) always passes so digits can be deleted. The limit is checked on the text
+        ' as it would be after the key, with the digit replacing any selection at the caret. For
+        ' example, with the caret at the end, "6553" + "5" = 65535 is allowed, but "6553"
         ' + "6" = 65536 is rejected.
         If e.KeyChar <> ChrW(8) Then
             ' If user types a char that isn't a digit, ignore it
@@ -248,7 +254,7 @@ Partial Public Class ProxySettingsControl
                 e.Handled = True
                 ' If adding the new number will cause the port to be higher than 65535, ignore it
 
-            ElseIf Integer.Parse(txtCommunicationPort.Text + e.KeyChar) > 65535 Then
+            ElseIf Integer.Parse(txtCommunicationPort.Text.Remove(txtCommunicationPort.SelectionStart, txtCommunicationPort.SelectionLength).Insert(txtCommunicationPort.SelectionStart, e.KeyChar.ToString())) > 65535 Then
                 e.Handled = True
 
             End If
