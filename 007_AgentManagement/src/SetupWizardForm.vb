@@ -75,12 +75,10 @@ Public Class SetupWizardForm
             Else
                 Dim msgFrm As New MessageDialog(ResourceLoader.getImage("exclamation.png"), translator.GetMessage("Setup Incomplete"), ResourceLoader.getImage("exclamation_large.png"), translator.GetMessage("The {0} setup wizard is not complete.", _branding.DCAName) & " " & translator.GetMessage("If you choose to close the wizard, you will lose any configuration changes you have made and you will have to manually configure them at a later time. Are you sure you wish to close?"), MessageDialog.DialogButtons.YesNo)
                 Dim res As DialogResult = msgFrm.ShowDialog
-                ' Choice 0 keeps the wizard open. Any other choice commits whatever has been set
-                ' so far.
+                ' Choice 0 keeps the wizard open. Any other choice closes without committing
+                ' what has been set so far.
                 If msgFrm.Choice = 0 Then
                     e.Cancel = True
-                Else
-                    Dim saveRes As Boolean = DalmeBex.DCA.DCASettings.Commit
                 End If
             End If
         Else
@@ -127,9 +125,12 @@ Public Class SetupWizardForm
         ' Set the current language to the combo box
         Dim langIndex As Integer = -1
         For Each folder As Localizer.LanguageItem In cboLanguages.Items
-            ' The last item matching either the current or the default language wins, so list
-            ' order decides between the two.
-            If folder.Equals(_lang.CurrentLanguage) = True Or folder.Equals(_lang.DefaultLanguage) Then
+            ' The current language wins. The default language is used only when the current one
+            ' is not listed.
+            If folder.Equals(_lang.CurrentLanguage) = True Then
+                langIndex = cboLanguages.Items.IndexOf(folder)
+                Exit For
+            ElseIf folder.Equals(_lang.DefaultLanguage) Then
                 langIndex = cboLanguages.Items.IndexOf(folder)
             End If
         Next
