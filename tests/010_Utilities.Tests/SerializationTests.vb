@@ -75,4 +75,15 @@ Public Class SerializationTests
         Assert.Equal("", GZipHelper.DecompressFromBase64("not base64!"))
     End Sub
 
+    ''' <summary>XML that holds no package is no successful read.</summary>
+    <Fact>
+    Public Sub EmptyPackageListIsNoPackage()
+        Dim writer As New IO.StringWriter()
+        Dim serializer As New Xml.Serialization.XmlSerializer(GetType(List(Of Package)))
+        serializer.Serialize(writer, New List(Of Package)())
+        Dim read As Package = Nothing
+        Assert.False(Package.TryDeserializeFromXml(writer.ToString(), read))
+        Assert.Null(read)
+    End Sub
+
 End Class

@@ -137,9 +137,9 @@ Namespace DalmeBex.Common.BaseObjects.Serialization
 
                 If objs.Count = 1 Then
                     outPackage = objs(0)
+                    result = (outPackage IsNot Nothing)
                 End If
 
-                result = True
                 Return result
             Catch ex As Exception
                 Throw New PackageException(My.Resources.EXCEPTION_GET_XML_FAIL_SERAILZE & "The string was: " & inString & ".", ex)
