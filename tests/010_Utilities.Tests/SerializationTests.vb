@@ -86,4 +86,14 @@ Public Class SerializationTests
         Assert.Null(read)
     End Sub
 
+    ''' <summary>A typed value that is Nothing, set or never stored, reads as Nothing again and again.</summary>
+    <Fact>
+    Public Sub MissingTypedValueReadsTwice()
+        Dim helper As New SerializationHelperBase()
+        helper.GenericProperty("Types", GetType(List(Of Guid))) = Nothing
+        Assert.Null(helper.GenericProperty("Types", GetType(List(Of Guid))))
+        Assert.Null(helper.GenericProperty("Missing", GetType(List(Of Guid))))
+        Assert.Null(helper.GenericProperty("Missing", GetType(List(Of Guid))))
+    End Sub
+
 End Class

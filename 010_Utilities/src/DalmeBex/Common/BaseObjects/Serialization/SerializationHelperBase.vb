@@ -426,10 +426,10 @@ Namespace DalmeBex.Common.BaseObjects.Serialization
 
 				If _dataNative Is Nothing Then _dataNative = New Dictionary(Of String, Object)
 
-				' A cache hit needs the cached object's full type name to equal that of
-				' propertyType.
+				' A cache hit needs a cached Nothing, or a cached object whose full type name
+				' equals that of propertyType.
 				If Not _dataNative.ContainsKey(propertyName) OrElse _
-						(_dataNative.Item(propertyName).GetType().FullName <> propertyType.FullName) Then
+						(_dataNative.Item(propertyName) IsNot Nothing AndAlso _dataNative.Item(propertyName).GetType().FullName <> propertyType.FullName) Then
 					strData = _getPropertyDataString(propertyName)
 
 					Try
@@ -492,9 +492,9 @@ Namespace DalmeBex.Common.BaseObjects.Serialization
 
 		Public Property ImageProperty(ByVal propertyName As String) As Drawing.Image
 			Get
-				' Returned when the stored string is empty or missing, so the getter gives a new
-				' 1x1 bitmap rather than Nothing.
-				Dim imgValue As Drawing.Image = New Bitmap(1, 1)
+				' Set to a new 1x1 bitmap when the stored string is empty or missing, so the
+				' getter gives that rather than Nothing.
+				Dim imgValue As Drawing.Image = Nothing
 				Dim strValue As String = String.Empty
 
 				If _dataNative Is Nothing Then _dataNative = New Dictionary(Of String, Object)
@@ -510,6 +510,8 @@ Namespace DalmeBex.Common.BaseObjects.Serialization
 							' The stream is left open because Image.FromStream needs its stream
 							' for the lifetime of the image.
 							imgValue = Drawing.Image.FromStream(stmImage)
+						Else
+							imgValue = New Bitmap(1, 1)
 						End If
 					Catch ex As Exception
 						Throw New Exception("Unable to get value of '" & propertyName & "' property. ", ex)
