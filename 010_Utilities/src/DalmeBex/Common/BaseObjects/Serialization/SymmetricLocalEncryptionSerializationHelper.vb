@@ -57,18 +57,22 @@ Namespace DalmeBex.Common.BaseObjects.Serialization
                 ' Decrypte Byte Array
                 Dim srResults As IO.StreamReader
                 Dim csCryptoStream As CryptoStream
-                Dim msMemoryStream As New IO.MemoryStream(arrBase64Data)
-                csCryptoStream = New CryptoStream(msMemoryStream, New TripleDESCryptoServiceProvider().CreateDecryptor(_encryptionKey, _encryptionVector), CryptoStreamMode.Read)
+                Using tdesProvider As New TripleDESCryptoServiceProvider(), ictDecryptor As ICryptoTransform = tdesProvider.CreateDecryptor(_encryptionKey, _encryptionVector)
+                    Dim msMemoryStream As New IO.MemoryStream(arrBase64Data)
+                    csCryptoStream = New CryptoStream(msMemoryStream, ictDecryptor, CryptoStreamMode.Read)
+                    srResults = New IO.StreamReader(csCryptoStream, System.Text.Encoding.UTF8)
 
-                ' Load Results
-                srResults = New IO.StreamReader(csCryptoStream, System.Text.Encoding.UTF8)
-                strDecryptedPayloadDataBase64UTF8 = srResults.ReadToEnd
-
-                ' Close all
-                srResults.Close()
-                csCryptoStream.Close()
-                csCryptoStream.Clear()
-                msMemoryStream.Close()
+                    Try
+                        ' Load Results
+                        strDecryptedPayloadDataBase64UTF8 = srResults.ReadToEnd
+                    Finally
+                        ' Close all
+                        srResults.Close()
+                        csCryptoStream.Close()
+                        csCryptoStream.Clear()
+                        msMemoryStream.Close()
+                    End Try
+                End Using
 
 
                 ' Convert decryption results to Byte Array
