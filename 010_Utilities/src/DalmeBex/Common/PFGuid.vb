@@ -233,9 +233,11 @@ Partial Public Class PFGuid
 
 #Region "IComparable"
     ''' <summary>
-    ''' Guid.CompareTo(Object) accepts only a Guid or Nothing; Nothing sorts first and gives 1.
+    ''' Guid.CompareTo(Object) accepts only a Guid or Nothing, so a PFGuid is unwrapped first;
+    ''' Nothing sorts first and gives 1.
     ''' </summary>
     Public Function CompareTo(ByVal obj As Object) As Integer Implements IComparable.CompareTo
+        If TypeOf obj Is PFGuid Then obj = DirectCast(obj, PFGuid).ToGuid
         Return _Value.CompareTo(obj)
     End Function
     Public Function CompareToPFGuid(ByVal other As PFGuid) As Integer Implements IComparable(Of PFGuid).CompareTo

@@ -1,0 +1,15 @@
+Imports Utilities
+
+Public Class HelperTests
+
+    ''' <summary>Wrapped ids sort through the untyped comparison as their Guids do.</summary>
+    <Fact>
+    Public Sub WrappedGuidsSort()
+        Dim low As New DalmeBex.Common.PFGuid(New Guid("00000000-0000-0000-0000-000000000001"))
+        Dim high As New DalmeBex.Common.PFGuid(New Guid("00000000-0000-0000-0000-000000000002"))
+        Dim ids As New Collections.ArrayList() From {high, low}
+        ids.Sort()
+        Assert.Same(low, ids(0))
+    End Sub
+
+End Class
