@@ -153,7 +153,7 @@ Public Class PFIPAddress
             If System.Net.IPAddress.TryParse(Value, pTemp) Then
                 Me.Address = pTemp.Address
             Else
-                Me.Address = System.Net.IPAddress.Any.Address
+                Me.Address = System.Net.IPAddress.None.Address
             End If
         End Set
     End Property
