@@ -12,4 +12,11 @@ Public Class HelperTests
         Assert.Same(low, ids(0))
     End Sub
 
+    ''' <summary>Text with a tab and a newline survives the base-36 round trip.</summary>
+    <Fact>
+    Public Sub Base36OfControlCharacters()
+        Dim text As String = "a" & vbTab & "b" & vbLf
+        Assert.Equal(text, Base36Codec.DecodeChars(Base36Codec.EncodeChars(text)))
+    End Sub
+
 End Class

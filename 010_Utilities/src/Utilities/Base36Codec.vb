@@ -104,7 +104,8 @@ Namespace Utilities
 			Dim position As Short
 			Dim result As String = ""
 			For position = 1S To CType(Len(text), Short)
-				result &= BaseConverter.ToBase(Asc(Mid(text, CInt(position), 1)), 36)
+				Dim code As Integer = Asc(Mid(text, CInt(position), 1))
+				result &= If(code < 36, BaseConverter.ToBase(0, 36), "") & BaseConverter.ToBase(code, 36)
 			Next
 			Return result
 		End Function
