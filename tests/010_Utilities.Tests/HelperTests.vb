@@ -19,4 +19,11 @@ Public Class HelperTests
         Assert.Equal(text, Base36Codec.DecodeChars(Base36Codec.EncodeChars(text)))
     End Sub
 
+    ''' <summary>Hex text keeps two digits for a control character and reads back an odd length.</summary>
+    <Fact>
+    Public Sub HexOfControlCharacters()
+        Assert.Equal("0941", BaseConverter.StringToHex(vbTab & "A"))
+        Assert.Equal(vbTab & "AB", BaseConverter.HexToString("94142"))
+    End Sub
+
 End Class

@@ -110,9 +110,9 @@ L0:         ToBase = ""
             For i As Long = 1 To Len(text)
                 charCode = Asc(Mid(text, i, 1))
                 Select Case charCode
-                    ' Codes 0 to 15 get an "&H" prefix in place of a second digit; other codes
+                    ' Codes 0 to 15 get a leading "0" as the second digit; other codes
                     ' give plain hex, such as "41" for "A".
-                    Case Is <= 15 : result = result & "&H" & Hex(charCode)
+                    Case Is <= 15 : result = result & "0" & Hex(charCode)
                     Case Else : result = result & Hex(charCode)
                 End Select
             Next
@@ -122,7 +122,7 @@ L0:         ToBase = ""
         Public Shared Function HexToString(ByVal hexValue As String) As String
             Dim cinxHex As Long
             Dim cRetVal = ""
-            If Len(hexValue) Mod 2 Then hexValue = "&H" & hexValue
+            If Len(hexValue) Mod 2 Then hexValue = "0" & hexValue
             For cinxHex = 1 To Len(hexValue) Step 2
                 ' Each two-character pair becomes one character. Example: "4142" gives "AB".
                 cRetVal = cRetVal & Chr(CLng("&H" & Mid(hexValue, cinxHex, 2)))
