@@ -26,4 +26,10 @@ Public Class HelperTests
         Assert.Equal(vbTab & "AB", BaseConverter.HexToString("94142"))
     End Sub
 
+    ''' <summary>A span of thirty days, given in days, is counted without overflow.</summary>
+    <Fact>
+    Public Sub LongDurationInDays()
+        Assert.Contains("30", New HumanDuration(30, 0, 0, 0, 0L).Parts.Values)
+    End Sub
+
 End Class

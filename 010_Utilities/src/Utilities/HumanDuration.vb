@@ -51,7 +51,7 @@ Public Class HumanDuration
   ''' <param name="ms">Number of milliseconds.</param>
   ''' <remarks></remarks>
   Public Sub New(ByVal ss As Integer, ByVal ms As Long)
-    Me.New(ms + ss * 1000)
+    Me.New(ms + CLng(ss) * 1000)
   End Sub
 
   ''' <summary>
