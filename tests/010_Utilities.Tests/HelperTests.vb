@@ -32,4 +32,12 @@ Public Class HelperTests
         Assert.Contains("30", New HumanDuration(30, 0, 0, 0, 0L).Parts.Values)
     End Sub
 
+    ''' <summary>A one-pixel-high image narrowed to a tenth keeps one pixel of height.</summary>
+    <Fact>
+    Public Sub ThinImageResizes()
+        Using source As New Drawing.Bitmap(1000, 1), resized As Drawing.Image = ImageHelper.Resize(source, 100, Nothing)
+            Assert.Equal(New Drawing.Size(100, 1), resized.Size)
+        End Using
+    End Sub
+
 End Class

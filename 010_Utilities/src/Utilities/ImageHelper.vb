@@ -20,13 +20,14 @@ Public Class ImageHelper
                                 ByVal maxWidth As Integer?, _
                                 ByVal maxHeight As Integer?) As Image
 
-    ' A very thin image can round to a zero side: 1000x1 with a maxWidth of 100 gives 100x0, and
-    ' Bitmap throws on a zero size.
+    ' A very thin image can round to a zero side: 1000x1 with a maxWidth of 100 gives 100x0.
+    ' Bitmap throws on a zero size, so each side is kept at one pixel or more.
     Dim newSize As Size = ImageHelper.ComputeFitSize( _
       image.Width, image.Height, _
       maxWidth, _
       maxHeight _
     )
+    newSize = New Size(Math.Max(1, newSize.Width), Math.Max(1, newSize.Height))
 
     Dim desiredPixelFormat As PixelFormat = image.PixelFormat
     Select Case image.PixelFormat
@@ -43,7 +44,7 @@ Public Class ImageHelper
     ' The new Bitmap starts transparent. The source image is not disposed here, and the caller
     ' owns both images.
     Dim newImage As New Bitmap(newSize.Width, newSize.Height)
-    Dim imageGraphics As Graphics = Graphics.FromImage(newImage)
+    Using imageGraphics As Graphics = Graphics.FromImage(newImage)
 
     ' Transparent areas of GIF sources come out white, while other formats keep their
     ' transparency.
@@ -55,6 +56,7 @@ Public Class ImageHelper
     imageGraphics.SmoothingMode = SmoothingMode.HighQuality
     imageGraphics.InterpolationMode = InterpolationMode.HighQualityBicubic
     imageGraphics.DrawImage(image, New Rectangle(0, 0, newSize.Width, newSize.Height))
+    End Using
 
     Return newImage
 
