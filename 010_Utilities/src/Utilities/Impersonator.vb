@@ -12,6 +12,8 @@ Namespace Utilities
         Private ImpersonationContext As System.Security.Principal.WindowsImpersonationContext = Nothing
         Private disposed As Boolean = False
 
+        Private Declare Function CloseHandle Lib "kernel32" (ByVal hObject As IntPtr) As Boolean
+
         Public Sub New(ByVal psDomain As String, ByVal psUsername As String, ByVal psPassword As String, Optional ByVal pbImpersonateNow As Boolean = False)
             Domain = psDomain
             User = psUsername
@@ -44,7 +46,11 @@ Namespace Utilities
                         Dim logonToken As IntPtr
                         ' A logon that returns False leaves LoggedOn False without an exception.
                         If (cdc81199a06d2b59a82f7ba72131677ad.c0637560d3c2ef604247cb1ba46cec5de(Domain, password, User, 9, 0, logonToken) = True) Then
-                            newId = New System.Security.Principal.WindowsIdentity(logonToken)
+                            Try
+                                newId = New System.Security.Principal.WindowsIdentity(logonToken)
+                            Finally
+                                CloseHandle(logonToken)
+                            End Try
                             ImpersonationContext = newId.Impersonate()
                             LoggedOn = True
                         End If
