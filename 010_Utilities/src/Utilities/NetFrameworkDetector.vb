@@ -157,56 +157,70 @@ Namespace Utilities
         Private Sub GetMasterRegistryKey(ByVal cnName As String, ByRef FrameworkData As DetectionResult)
             Try
                 ' bind our registry path to the remote machine
-                Dim RemoteHive As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, cnName)
+                Using RemoteHive As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, cnName)
 
-                ' assign the connection type
-                FrameworkData.Source = DetectionSource.Registry
+                    ' assign the connection type
+                    FrameworkData.Source = DetectionSource.Registry
 
-                ' assign our registrykey
-                FrameworkData.InstallPath = CStr(RemoteHive.OpenSubKey(_FrameworkRoot, False).GetValue("Default"))
-
-                ' known versions of framework
-                Dim NetFrameworkNames As New VersionNameMap
-
-                If Not IsNothing(RemoteHive.OpenSubKey(_DotNetSetupVersionRoot, False)) Then
-
-                    ' framework 1 is different than the rest
-                    Try
-                        If RemoteHive.OpenSubKey(_DotNetSetupVersionRoot & "Setup", False) IsNot Nothing Then
-                            FrameworkData.Versions._entries.Add(New VersionCollection.VersionEntry(1D))
+                    ' assign our registrykey
+                    Using RootKey As RegistryKey = RemoteHive.OpenSubKey(_FrameworkRoot, False)
+                        If RootKey IsNot Nothing Then
+                            FrameworkData.InstallPath = CStr(RootKey.GetValue("InstallRoot"))
                         End If
+                    End Using
 
-                        ' check if setup is present
-                        Dim FoldName As RegistryKey = RemoteHive.OpenSubKey(_DotNetSetupVersionRoot & "v1.1.4322", False)
-                        If FoldName IsNot Nothing Then
-                            If FoldName.GetValue("Install") IsNot Nothing Then
-                                FrameworkData.Versions._entries.Add(New VersionCollection.VersionEntry(1D, CInt(RemoteHive.OpenSubKey(_DotNetSetupVersionRoot & "v1.1.4322", False).GetValue("Install"))))
-                            End If
-                        End If
-                    Catch ex As Exception
-                        ' ignore it
-                    End Try
+                    ' known versions of framework
+                    Dim NetFrameworkNames As New VersionNameMap
 
-                    For Each VersionOption As KeyValuePair(Of Decimal, String) In NetFrameworkNames._versionNames
-                        ' The key name is "v" plus the map value, e.g. 3.5D opens "...NDP\v3.5".
-                        Dim CheckSetupKey As RegistryKey = RemoteHive.OpenSubKey(_DotNetSetupVersionRoot & "v" & VersionOption.Value, False)
-                        If CheckSetupKey IsNot Nothing Then
-                            ' A missing value comes back as Nothing, which compares as zero, so
-                            ' absent Install or SP values add no entry.
-                            If CheckSetupKey.GetValue("Install") > 0 Then
-                                FrameworkData.Versions._entries.Add(New VersionCollection.VersionEntry(VersionOption.Key))
+                    Using SetupRoot As RegistryKey = RemoteHive.OpenSubKey(_DotNetSetupVersionRoot, False)
+                        If Not IsNothing(SetupRoot) Then
+
+                            ' framework 1 is different than the rest
+                            Try
+                                Using SetupKey As RegistryKey = RemoteHive.OpenSubKey(_DotNetSetupVersionRoot & "Setup", False)
+                                    If SetupKey IsNot Nothing Then
+                                        FrameworkData.Versions._entries.Add(New VersionCollection.VersionEntry(1D))
+                                    End If
+                                End Using
+
+                                ' check if setup is present
+                                Using FoldName As RegistryKey = RemoteHive.OpenSubKey(_DotNetSetupVersionRoot & "v1.1.4322", False)
+                                    If FoldName IsNot Nothing Then
+                                        If FoldName.GetValue("Install") IsNot Nothing Then
+                                            FrameworkData.Versions._entries.Add(New VersionCollection.VersionEntry(1.1D))
+                                        End If
+                                    End If
+                                End Using
+                            Catch ex As Exception
+                                ' ignore it
+                            End Try
+
+                            For Each VersionOption As KeyValuePair(Of Decimal, String) In NetFrameworkNames._versionNames
+                                ' The key name is "v" plus the map value, e.g. 3.5D opens "...NDP\v3.5".
+                                Using CheckSetupKey As RegistryKey = RemoteHive.OpenSubKey(_DotNetSetupVersionRoot & "v" & VersionOption.Value, False)
+                                    If CheckSetupKey IsNot Nothing Then
+                                        ' A missing value comes back as Nothing, which compares as zero, so
+                                        ' absent Install or SP values add no entry.
+                                        If CheckSetupKey.GetValue("Install") > 0 Then
+                                            FrameworkData.Versions._entries.Add(New VersionCollection.VersionEntry(VersionOption.Key))
+                                        End If
+                                        ' A version with a service pack gets a second entry besides its base
+                                        ' one. GetLatest sorts them, so the SP entry wins for that version.
+                                        If CheckSetupKey.GetValue("SP") > 0 Then
+                                            FrameworkData.Versions._entries.Add(New VersionCollection.VersionEntry(VersionOption.Key, _
+                                                                                                                   CInt(CheckSetupKey.GetValue("SP"))))
+                                        End If
+                                    End If
+                                End Using
+                            Next
+                            If FrameworkData.Versions._entries.Count > 0 Then
+                                FrameworkData.Succeeded = True
                             End If
-                            ' A version with a service pack gets a second entry besides its base
-                            ' one. GetLatest sorts them, so the SP entry wins for that version.
-                            If CheckSetupKey.GetValue("SP") > 0 Then
-                                FrameworkData.Versions._entries.Add(New VersionCollection.VersionEntry(VersionOption.Key, _
-                                                                                                       CInt(CheckSetupKey.GetValue("SP"))))
-                            End If
+                        Else
+                            FrameworkData.Succeeded = False
                         End If
-                    Next
-                Else
-                    FrameworkData.Succeeded = False
-                End If
+                    End Using
+                End Using
             Catch ex As Exception
                 Return
             End Try
@@ -286,8 +300,10 @@ Namespace Utilities
                 Try
                     Using regController As New Impersonator(cnUsername, cnPassword, cnWMIClass, True)
                         If regController.IsImpersonating Then
-                            frameWorkData.Versions._entries.Add(New VersionCollection.VersionEntry(GetFrameworkVersion( _
-                                                        GetAllSubKeys(cnName, scope, frameWorkData))))
+                            Dim scanned As Decimal = GetFrameworkVersion(GetAllSubKeys(cnName, scope, frameWorkData))
+                            If scanned > 0 Then
+                                frameWorkData.Versions._entries.Add(New VersionCollection.VersionEntry(scanned))
+                            End If
                         Else
                             ' Jumps to the empty Catch so the folder scan is skipped when
                             ' impersonation did not start.
@@ -312,7 +328,7 @@ Namespace Utilities
 
         Private Function IsReachable(ByVal cnTarget As String, ByVal cnTimeout As Int32) As Boolean
 
-            Dim objPing As Ping = New Ping()
+            Using objPing As Ping = New Ping()
             ' Timeout is in milliseconds. Exceptions from Send, such as a host name that cannot be
             ' resolved, are not caught here and reach the caller of DetectRemoteFramework.
             Dim objStatus = objPing.Send(cnTarget, cnTimeout)
@@ -332,6 +348,7 @@ Namespace Utilities
             End Select
 
             Return output
+            End Using
         End Function
 
 #End Region
@@ -388,8 +405,8 @@ Namespace Utilities
             Public Sub New()
                 _versionNames = New Dictionary(Of Decimal, String)()
                 _versionNames.Add(1.1D, "1.1")
-                _versionNames.Add(2D, "2")
-                _versionNames.Add(3D, "3")
+                _versionNames.Add(2D, "2.0.50727")
+                _versionNames.Add(3D, "3.0")
                 _versionNames.Add(3.5D, "3.5")
                 _versionNames.Add(4D, "4")
             End Sub
@@ -437,8 +454,10 @@ Namespace Utilities
                     ElseIf Version = other.Version Then
                         If ServicePack > other.ServicePack Then
                             Return 1
-                        Else
+                        ElseIf ServicePack < other.ServicePack Then
                             Return -1
+                        Else
+                            Return 0
                         End If
                     Else
                         Return -1
