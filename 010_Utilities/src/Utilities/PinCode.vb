@@ -66,7 +66,7 @@ Namespace Utilities
             Set(ByVal value As String)
                 value = value.ToUpperInvariant.Replace("-", "").Replace("I", "L").Replace("O", "0")
                 'succeeds only if the pin holds the expected number of word characters
-                If Not Regex.Match(value, "\w{" & _pinLength & "}", RegexOptions.IgnoreCase).Success Then _
+                If Not Regex.Match(value, "\A\w{" & _pinLength & "}\z", RegexOptions.IgnoreCase).Success Then _
                     Throw New ArgumentException(EmbeddedResources.ReadLengthPrefixedString(14237))
                 _value = value
             End Set
@@ -169,7 +169,7 @@ Namespace Utilities
         Private Function GenerateRandomCharacters(ByVal length As Integer, Optional ByVal characterSet As String = "ABCDEF") As String
             Dim result As String = ""
             For n As Integer = 1 To length
-                result &= characterSet(NextRandom(characterSet.Length - 1))
+                result &= characterSet(NextRandom(characterSet.Length))
             Next
             Return result
         End Function
@@ -182,7 +182,7 @@ Namespace Utilities
         Private Function GenerateRandomDigits(ByVal length As Integer) As String
             Dim result As String = ""
             For n As Integer = 1 To length
-                result &= NextRandom(9).ToString
+                result &= NextRandom(10).ToString
             Next
             Return result
         End Function
