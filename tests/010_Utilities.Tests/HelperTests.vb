@@ -40,4 +40,20 @@ Public Class HelperTests
         End Using
     End Sub
 
+    ''' <summary>Stop before the first launch, and Stop in the pause before a restart, end the runner with no further launch.</summary>
+    <Fact>
+    Public Sub StoppedRunnerLaunchesNoMore()
+        Dim runner As New ProcessRunner("true", Nothing, True) With {.RestartDelay = 500}
+        runner.Stop()
+        Dim starts As Integer = 0
+        Dim exited As New Threading.ManualResetEvent(False)
+        AddHandler runner.Started, Sub() starts += 1
+        AddHandler runner.Exited, Sub(code As Integer) exited.Set()
+        Dim worker As Threading.Thread = runner.StartInBackground()
+        Assert.True(exited.WaitOne(10000))
+        runner.Stop()
+        Assert.True(worker.Join(5000))
+        Assert.Equal(1, starts)
+    End Sub
+
 End Class

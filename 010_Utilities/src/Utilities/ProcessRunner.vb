@@ -61,7 +61,13 @@ Namespace Utilities
                 ' The flag is set before the kill so that when WaitForExit returns in
                 ' RunWithRestart, the loop ends instead of restarting.
                 mCancelProcess = True
-                mProcess.Kill()
+                If mProcess IsNot Nothing Then
+                    Try
+                        mProcess.Kill()
+                    Catch ex As InvalidOperationException
+                        ' The process has already exited or was never started.
+                    End Try
+                End If
             End SyncLock
         End Sub
 
@@ -75,6 +81,11 @@ Namespace Utilities
 
         Public Function StartProcess() As Process
             SyncLock mSync
+                If mProcess IsNot Nothing Then
+                    RemoveHandler mProcess.OutputDataReceived, AddressOf OnOutputDataReceived
+                    RemoveHandler mProcess.ErrorDataReceived, AddressOf OnErrorDataReceived
+                    mProcess.Dispose()
+                End If
                 mProcess = New Process()
                 With mProcess
                     .StartInfo = New ProcessStartInfo()
@@ -113,8 +124,11 @@ Namespace Utilities
                 If Not first Then
                     Threading.Thread.Sleep(RestartDelay)
                 End If
+                SyncLock mSync
+                    If Not first AndAlso mCancelProcess Then Exit Do
+                    StartProcess() 'Starts an instance of the process and waits for it to close
+                End SyncLock
                 first = False
-                StartProcess() 'Starts an instance of the process and waits for it to close
                 mProcess.WaitForExit()
                 RaiseEvent Exited(mProcess.ExitCode)
 
