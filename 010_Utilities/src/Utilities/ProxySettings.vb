@@ -116,7 +116,7 @@ Namespace Utilities
                 'a proxy else it will return a blank.
                 Dim DefaultUriString = proxyObject.GetProxy(New Uri(serverUrl)).AbsoluteUri
                 ' GetProxy returns the destination itself when no proxy applies to it.
-                If DefaultUriString = serverUrl Then
+                If DefaultUriString = New Uri(serverUrl).AbsoluteUri Then
                     'No proxy server is required
                     Return Nothing
                 Else
@@ -182,7 +182,6 @@ Namespace Utilities
                 ' The logged-on user's credentials are used. The userName, password and domain
                 ' arguments are ignored in this branch.
                 Dim CredCache As New CredentialCache()
-                CredCache.Add(New Uri(proxyUrl), authType, CredentialCache.DefaultCredentials)
                 CredCache.Add(New Uri(proxyUrl), authType, CredentialCache.DefaultNetworkCredentials)
                 result = CredCache
             End If
