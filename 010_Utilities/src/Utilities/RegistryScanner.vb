@@ -15,7 +15,7 @@ Namespace Utilities
             Dim childKeyNames As List(Of String)
             Dim subKeyNames As List(Of String)
 
-            Dim rootKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(EmbeddedResources.ReadLengthPrefixedString(17614))
+            Using rootKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(EmbeddedResources.ReadLengthPrefixedString(17614))
             Dim results As New List(Of String)
 
             subKeyNames = New List(Of String)(rootKey.GetSubKeyNames())
@@ -29,7 +29,7 @@ Namespace Utilities
                         childKeyNames = New List(Of String)(subKey.GetSubKeyNames())
                         For Each KeyName2 As String In childKeyNames
                             Try
-                                Dim WinKey As Microsoft.Win32.RegistryKey = subKey.OpenSubKey(KeyName2 & EmbeddedResources.ReadLengthPrefixedString(17756))
+                                Using WinKey As Microsoft.Win32.RegistryKey = subKey.OpenSubKey(KeyName2 & EmbeddedResources.ReadLengthPrefixedString(17756))
                                 If Not WinKey Is Nothing Then
                                     Dim objAppName As Object = WinKey.GetValue(EmbeddedResources.ReadLengthPrefixedString(17793))
                                     If Not objAppName Is Nothing Then
@@ -46,16 +46,20 @@ Namespace Utilities
                                         End If
                                     End If
                                 End If
+                                End Using
                             Catch
                             End Try
                         Next
                     End If
                 Catch
+                Finally
+                    If subKey IsNot Nothing Then subKey.Close()
                 End Try
 
             Next
 
             Return results
+            End Using
         End Function
 
         Public Shared Sub LaunchMatchingEntries(ByVal displayName As String, ByVal runInBackground As Boolean)
@@ -90,8 +94,12 @@ Namespace Utilities
                         .StartInfo.UseShellExecute = True
                         ' In the foreground, each command is started and waited on in list order.
                         If Not runInBackground Then
-                            Dim started As Boolean = .Start()
-                            .WaitForExit()
+                            Try
+                                Dim started As Boolean = .Start()
+                                .WaitForExit()
+                            Finally
+                                .Dispose()
+                            End Try
                         Else
                             pendingProcesses.Add(MyProcess)
                         End If
@@ -119,7 +127,11 @@ Namespace Utilities
         Private Shared Sub StartProcesses(ByVal processList As List(Of Process))
             For Each proc As Process In processList
                 ' The Start result is ignored, and a failure to start throws on this thread.
-                Dim started As Boolean = proc.Start()
+                Try
+                    Dim started As Boolean = proc.Start()
+                Finally
+                    proc.Dispose()
+                End Try
             Next
         End Sub
 
