@@ -63,4 +63,13 @@ Public Class RulesTests
         Assert.Throws(Of RecurrenceRule.RecurrenceException)(Function() New DailyRecurrence(0, Now))
     End Sub
 
+    ''' <summary>A rule is unequal to Nothing and to other types, and takes no interval that never moves on.</summary>
+    <Fact>
+    Public Sub RuleEqualsOthersAndIntervalChecks()
+        Dim rule As New MonthlyRecurrence2(MonthlyRecurrence2.OffsetValue.First, DayOfWeek.Monday, 1, #1/10/2024 9:00:00 AM#)
+        Assert.False(rule.Equals(CObj(Nothing)))
+        Assert.False(rule.Equals(CObj("FREQ=MONTHLY")))
+        Assert.Throws(Of RecurrenceRule.RecurrenceException)(Sub() rule.Interval = 0)
+    End Sub
+
 End Class

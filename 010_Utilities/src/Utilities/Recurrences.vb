@@ -131,7 +131,20 @@ Namespace Utilities
         Public Const RuleFormat As String = """FREQ=MONTHLY"";""INTERVAL={0}"";""BYMONTHDAY={1}"";""STARTDATE={2}"""
 
         Public Property DayOfMonth As Integer
+
+        Private _monthInterval As Integer
         Public Property MonthInterval As Integer
+            Get
+                Return _monthInterval
+            End Get
+            Set(ByVal value As Integer)
+                ' Zero would leave NextOccurrence in the same month for ever.
+                If value <= 0 Then
+                    Throw New RecurrenceException(RecurrenceException.ErrorKind.Interval, GetType(MonthlyRecurrence))
+                End If
+                _monthInterval = value
+            End Set
+        End Property
 
         Public Sub New(ByVal Day As Integer, ByVal Interval As Integer, ByVal InitialSendDateAndTime As DateTime)
             MyBase.New(InitialSendDateAndTime)

@@ -48,6 +48,9 @@ Namespace Utilities
                 Return CInt(_interval)
             End Get
             Set(ByVal value As Integer)
+                If value <= 0 Then
+                    Throw New RecurrenceException(RecurrenceException.ErrorKind.Interval, GetType(MonthlyRecurrence2))
+                End If
                 _interval = value
             End Set
         End Property
@@ -55,8 +58,7 @@ Namespace Utilities
         Public Sub New(ByVal Position As OffsetValue, ByVal Day As DayOfWeek, ByVal Interval As Integer, ByVal InitialSendDateAndTime As DateTime)
             MyBase.New(InitialSendDateAndTime)
             ' Zero would leave IncrementTime in the same month, and NextOccurrence would then loop
-            ' forever. Only the constructor checks this; the Interval setter does not repeat the
-            ' check.
+            ' forever. The Interval setter repeats this check.
             If Interval <= 0 Then
                 Throw New RecurrenceException(RecurrenceException.ErrorKind.Interval, GetType(MonthlyRecurrence2))
             End If
@@ -214,9 +216,11 @@ Namespace Utilities
 
             'Validate Date 
             If AtMatch.Success Then
-                ' The result of TryParse is ignored. On failure, and when no date part is present
-                ' at all, the start stays DateTime.MinValue.
-                DateTime.TryParse(AtMatch.Groups(1).Value, CultureInfo.GetCultureInfo(EmbeddedResources.ReadLengthPrefixedString(2793)).DateTimeFormat, Nothing, InitialSendDateAndTime)
+                ' A date part that does not parse raises StartDate. When the date part is empty
+                ' or not present at all, the start stays DateTime.MinValue.
+                If Not DateTime.TryParse(AtMatch.Groups(1).Value, CultureInfo.GetCultureInfo(EmbeddedResources.ReadLengthPrefixedString(2793)).DateTimeFormat, Nothing, InitialSendDateAndTime) AndAlso AtMatch.Groups(1).Value <> "" Then
+                    Throw New RecurrenceException(RecurrenceException.ErrorKind.StartDate, GetType(RecurrenceRule))
+                End If
                 ' A zero offset is skipped. With reverseOffset set, an offset of +02:00 turns
                 ' 10:00 into 08:00 instead of 12:00.
                 If localOffset.HasValue AndAlso localOffset.Value.TotalSeconds <> 0 Then
@@ -227,7 +231,7 @@ Namespace Utilities
                     End If
                 End If
                 'declare the kind to prevent unexpected 'now' comparisons to fail.
-                Dim result = DateTime.SpecifyKind(InitialSendDateAndTime, DateTimeKind.Utc)
+                InitialSendDateAndTime = DateTime.SpecifyKind(InitialSendDateAndTime, DateTimeKind.Utc)
             End If
 
             If FrequencyMatch.Success Then
@@ -370,10 +374,9 @@ Namespace Utilities
         ''' <param name="obj">RecurrenceRule</param>
         ''' <returns>Bool</returns>
         Public Overrides Function Equals(ByVal obj As Object) As Boolean
-            ' Any object that is not a RecurrenceRule, including Nothing, raises ArgumentException
-            ' instead of returning False.
+            ' Any object that is not a RecurrenceRule, including Nothing, returns False.
             If Not TypeOf obj Is RecurrenceRule Then
-                Throw New ArgumentException(EmbeddedResources.ReadLengthPrefixedString(2916))
+                Return False
             End If
             Return Equals(DirectCast(obj, RecurrenceRule))
         End Function
