@@ -72,4 +72,13 @@ Public Class RulesTests
         Assert.Throws(Of RecurrenceRule.RecurrenceException)(Sub() rule.Interval = 0)
     End Sub
 
+    ''' <summary>Beta ranks between Alpha and RC, and a non-zero inner extra part orders two versions.</summary>
+    <Fact>
+    Public Sub SemanticVersionRanksBetaAndExtraParts()
+        Assert.True(Version("2", "0", SemanticVersion.ReleaseLevel.Beta) < Version("2", "0", SemanticVersion.ReleaseLevel.RC))
+        Assert.True(Version("2", "0", SemanticVersion.ReleaseLevel.Beta) > Version("2", "0", SemanticVersion.ReleaseLevel.Alpha))
+        Assert.True(Version("1", "2") < Version("1", "2", "3", "0"))
+        Assert.True(Version("1", "2", "3", "0") > Version("1", "2"))
+    End Sub
+
 End Class

@@ -49,7 +49,7 @@ Public Class SemanticVersion
     End Property
     Public ReadOnly Property Label() As String
         Get
-            Return Prefix.ToString() & Level.ToString() & ReleaseNumber
+            Return Prefix & Level.ToString() & ReleaseNumber
         End Get
     End Property
     ''' <summary>
@@ -168,7 +168,7 @@ Public Class SemanticVersion
                     Dim rightLevel As ReleaseLevel = DirectCast(right.Parts(i), ReleaseLevel)
                     If leftLevel = rightLevel Then
                         Continue For
-                    ElseIf leftLevel = ReleaseLevel.Alpha OrElse (leftLevel = ReleaseLevel.Beta AndAlso Not rightLevel = ReleaseLevel.RC) Then
+                    ElseIf leftLevel = ReleaseLevel.Alpha OrElse (leftLevel = ReleaseLevel.Beta AndAlso Not rightLevel = ReleaseLevel.Alpha) Then
                         Return True
                     Else
                         Return False
@@ -204,7 +204,7 @@ Public Class SemanticVersion
             ElseIf Not inLeft Then
                 ' A final extra part of zero does not create an order, so "1.2" and "1.2.0"
                 ' compare equal.
-                If right.Parts.Count = i + 1 Then
+                If right.Parts.Count = i + 1 OrElse right.Parts(i) > 0 Then
                     Return right.Parts(i) > 0
                 End If
             ElseIf Not inRight Then
@@ -249,7 +249,7 @@ Public Class SemanticVersion
                     Dim rightLevel As ReleaseLevel = DirectCast(right.Parts(i), ReleaseLevel)
                     If leftLevel = rightLevel Then
                         Continue For
-                    ElseIf leftLevel = ReleaseLevel.Alpha OrElse (leftLevel = ReleaseLevel.Beta AndAlso Not rightLevel = ReleaseLevel.RC) Then
+                    ElseIf leftLevel = ReleaseLevel.Alpha OrElse (leftLevel = ReleaseLevel.Beta AndAlso Not rightLevel = ReleaseLevel.Alpha) Then
                         Return False
                     Else
                         Return True
@@ -282,7 +282,7 @@ Public Class SemanticVersion
                     Return right.Parts(i) > 0
                 End If
             ElseIf Not inRight Then
-                If left.Parts.Count = i + 1 Then
+                If left.Parts.Count = i + 1 OrElse left.Parts(i) > 0 Then
                     Return left.Parts(i) > 0
                 End If
             End If
