@@ -74,8 +74,8 @@ Namespace Utilities
                     Return DirectCast(result, RSAParameters)
                 End If
 
-            Catch
-                Return Nothing
+            Catch ex As Exception
+                Throw New ArgumentException("The serialized key could not be read.", "serializedKey", ex)
             End Try
         End Function
 
