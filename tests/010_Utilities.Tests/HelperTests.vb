@@ -56,4 +56,10 @@ Public Class HelperTests
         Assert.Equal(1, starts)
     End Sub
 
+    ''' <summary>A character outside the table is written as the replacement character.</summary>
+    <Fact>
+    Public Sub UnmappedCharacterBecomesReplacement()
+        Assert.Equal(New Byte() {65, 63}, New TableEncoding().GetBytes("A" & ChrW(8364)))
+    End Sub
+
 End Class

@@ -371,9 +371,9 @@ Public NotInheritable Class TableEncoding
     End Function
 
     ''' <summary>
-    ''' Maps chars to bytes one to one through charToByte. An unmapped char and a real code point 0
-    ''' both become byte 0, so decoding cannot tell them apart. Example: chars 65, 8364 encode to
-    ''' bytes 65, 0.
+    ''' Maps chars to bytes one to one through charToByte. An unmapped char becomes the byte of
+    ''' replacementChar, so decoding cannot tell it apart from that char. Example: chars 65, 8364
+    ''' encode to bytes 65, 63.
     ''' </summary>
     Private Function EncodeChars(chars As Char(), charIndex As Integer, charCount As Integer, _
         bytes As Byte(), byteIndex As Integer) As Integer
@@ -389,12 +389,12 @@ Public NotInheritable Class TableEncoding
             ch = chars(i + charIndex)
 
             ' Matching is exact per UTF-16 unit, with no normalization. Precomposed code point 233
-            ' encodes as 197, but 101 followed by combining 769 encodes as 101 then 0. A surrogate
-            ' pair yields two zero bytes.
+            ' encodes as 197, but 101 followed by combining 769 encodes as 101 then 63. A surrogate
+            ' pair yields two replacement bytes.
             Dim found As Boolean = Me.charToByte.TryGetValue(ch, mapped)
 
-            ' a character without a mapping becomes byte 0.
-            bytes(byteIndex + i) = CByte(If(found, mapped, 0))
+            ' a character without a mapping becomes the byte of replacementChar.
+            bytes(byteIndex + i) = If(found, mapped, Me.charToByte(Me.replacementChar))
         Next
 
         ' The byte count returned always equals charCount.
