@@ -9,7 +9,7 @@ Namespace Utilities
             Try
                 Dim stxdStart As Integer = value.IndexOf("Stxd,")
                 If stxdStart > 0 Then
-                    value = Mid(value, value.IndexOf("Stxd,") + 2, value.Length)
+                    value = Mid(value, value.IndexOf("Stxd,") + 6, value.Length)
                     value = value.TrimEnd("0")
                     ret = value.Length
                 End If
