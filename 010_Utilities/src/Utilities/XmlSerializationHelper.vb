@@ -31,13 +31,13 @@ Namespace Utilities
                 stream = New System.IO.MemoryStream()
                 Dim writer As System.Xml.XmlTextWriter
                 Dim serializer As New System.Xml.Serialization.XmlSerializer(GetType(T))
-                writer = New System.Xml.XmlTextWriter(stream, System.Text.Encoding.UTF8)
+                writer = New System.Xml.XmlTextWriter(stream, New System.Text.UTF8Encoding(False))
                 serializer.Serialize(writer, obj)
                 stream = CType(writer.BaseStream, System.IO.MemoryStream)
                 xmlString = CStr(UTF8ByteArrayToString(stream.ToArray()))
                 result = xmlString
             Catch ex As Exception
-                result = String.Empty
+                Throw
             End Try
             Return result
         End Function
