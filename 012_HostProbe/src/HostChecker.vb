@@ -108,10 +108,20 @@ Public Class HostChecker
         options.DontFragment = True
 
         Dim pinger As New System.Net.NetworkInformation.Ping
+        Dim status As System.Net.NetworkInformation.IPStatus
 
         'Send a ping to the destination to test accessibility (host as ip, netbios, or hostname, timeout)
         'If the name resolves, but the IP times out it could be because the destination computer has it's firewall blocking the ping
-        Dim status As System.Net.NetworkInformation.IPStatus = pinger.Send(host, timeout).Status
+        Try
+            status = pinger.Send(host, timeout).Status
+        Catch ex As System.Net.NetworkInformation.PingException
+            status = System.Net.NetworkInformation.IPStatus.Unknown
+        Catch ex As SocketException
+            ' Mono throws this, not a PingException, for a name that cannot be resolved.
+            status = System.Net.NetworkInformation.IPStatus.Unknown
+        Finally
+            pinger.Dispose()
+        End Try
 
         ' Only Success sets IsReachable. Every other status leaves it at the constructor's False.
         Select Case status
@@ -147,6 +157,8 @@ Public Class HostChecker
     ''' <exception cref="">Throws no exceptions.</exception>
     ''' <remarks>Best method of doing this, uses the remote registry (fails against server 2008 - there security is locked down )</remarks>
     Private Shared Sub CheckRegistry(ByVal host As String, ByRef result As CheckResult)
+        Dim rk As RegistryKey = Nothing
+        Dim subrk As RegistryKey = Nothing
         Try
             ' Set before the attempt, so it stays Registry on failure until CheckPorts replaces
             ' it.
@@ -155,8 +167,8 @@ Public Class HostChecker
             ' Any failure here or below ends in the Catch with IsReachable still False. This
             ' includes no remote registry access, and a missing subkey where OpenSubKey returns
             ' Nothing. CheckPorts then runs.
-            Dim rk As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, host)
-            Dim subrk As RegistryKey = rk.OpenSubKey(ResourceStrings.ResolveString(662), False)
+            rk = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, host)
+            subrk = rk.OpenSubKey(ResourceStrings.ResolveString(662), False)
             ' GetValue returns Nothing for a missing value, which the next check allows for.
             result.ComputerName = subrk.GetValue(ResourceStrings.ResolveString(751))
             If Not String.IsNullOrEmpty(result.ComputerName) Then
@@ -169,7 +181,7 @@ Public Class HostChecker
             End If
 
             result.Details = subrk.GetValue(ResourceStrings.ResolveString(810))
-            subrk = Nothing
+            subrk.Close()
 
             ' Set only after both reads succeed. An exception after the first read leaves
             ' ComputerName filled while Outcome stays Unknown.
@@ -179,6 +191,9 @@ Public Class HostChecker
 
         Catch ex As Exception
 
+        Finally
+            If subrk IsNot Nothing Then subrk.Close()
+            If rk IsNot Nothing Then rk.Close()
         End Try
     End Sub
 
@@ -275,11 +290,12 @@ Public Class HostChecker
         Try
             ' The socket is IPv4 only, so Connect needs a host that resolves to an IPv4 address.
             ' Cancellation is checked before connecting, not during a blocked connect.
-            Dim client As New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
-            If mCancelRequested Then Return False
-            client.Connect(host, CInt(port))
-            client.Close()
-            Return True
+            Using client As New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
+                If mCancelRequested Then Return False
+                client.Connect(host, CInt(port))
+                client.Close()
+                Return True
+            End Using
         Catch
             Return False
         End Try

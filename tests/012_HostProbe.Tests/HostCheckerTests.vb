@@ -28,4 +28,11 @@ Public Class HostCheckerTests
         Assert.Equal(HostChecker.ProbeOutcome.Unknown, result.Outcome)
     End Sub
 
+    ''' <summary>A name that does not resolve is reported unreachable, not thrown.</summary>
+    <Fact>
+    Public Sub UnknownHostNameIsUnreachable()
+        Dim result As HostChecker.CheckResult = HostChecker.CheckHost("no-such-host.invalid", 2000, "", "", "root\cimv2")
+        Assert.False(result.IsReachable)
+    End Sub
+
 End Class
