@@ -85,10 +85,10 @@ Public Class NetworkAddressFinder
                             End If
                         ElseIf vReturnValue = NetworkInfoKind.SubnetMask Then
                             If vNetOperationalStatus = NetworkInformation.OperationalStatus.Up Then
-                                ' vIncludeIPv6 is not consulted here, so every unicast entry
-                                ' whose mask text is non-empty is added.
+                                ' Only IPv4 entries are read, whatever vIncludeIPv6 says: the
+                                ' mask of an IPv6 entry reads as all zeros.
                                 For Each vUnicastIPInfo As NetworkInformation.UnicastIPAddressInformation In vNetInterfaces(vInterfaceIndex).GetIPProperties.UnicastAddresses
-                                    If vUnicastIPInfo.IPv4Mask.ToString <> "" Then
+                                    If vUnicastIPInfo.Address.AddressFamily = AddressFamily.InterNetwork AndAlso vUnicastIPInfo.IPv4Mask.ToString <> "" Then
                                         vAllAddresses.Add(vUnicastIPInfo.IPv4Mask.ToString)
                                     End If
                                 Next
@@ -112,7 +112,7 @@ Public Class NetworkAddressFinder
                         ElseIf vReturnValue = NetworkInfoKind.Gateway Then
                             If vNetOperationalStatus = NetworkInformation.OperationalStatus.Up Then
                                 For Each vGatewayIPAddress As NetworkInformation.GatewayIPAddressInformation In vNetInterfaces(vInterfaceIndex).GetIPProperties().GatewayAddresses
-                                    vAllAddresses.Add(vGatewayIPAddress.ToString)
+                                    vAllAddresses.Add(vGatewayIPAddress.Address.ToString)
                                 Next
                             Else
                                 vAllAddresses.Add("")
@@ -181,7 +181,7 @@ Public Class NetworkAddressFinder
                 ElseIf vReturnValue = NetworkInfoKind.SubnetMask Then
                     If vNetOperationalStatus = NetworkInformation.OperationalStatus.Up Then
                         For Each vUnicastIPInfo As NetworkInformation.UnicastIPAddressInformation In vNetInterface.GetIPProperties.UnicastAddresses
-                            If vUnicastIPInfo.IPv4Mask.ToString <> "" Then
+                            If vUnicastIPInfo.Address.AddressFamily = AddressFamily.InterNetwork AndAlso vUnicastIPInfo.IPv4Mask.ToString <> "" Then
                                 Return vUnicastIPInfo.IPv4Mask.ToString
                             End If
                         Next
@@ -310,12 +310,21 @@ Public Class NetworkAddressFinder
         ' Subkeys named "0" to "100" are tried, 101 names in all. Missing subkeys and any
         ' exception are skipped silently.
         For i As Integer = 0 To 100
+            vAdapterSubKey = Nothing
             Try
                 vAdapterSubKey = vAdapterKey.OpenSubKey(i.ToString)
                 If vAdapterSubKey IsNot Nothing Then
                     ' If no subkey matches, vAdapterId keeps the last non-empty value read.
                     ' The final lookup then uses that value.
-                    vAdapterId = CStr(vAdapterSubKey.GetValue("IPAddress"))
+                    Dim vValue As Object = vAdapterSubKey.GetValue("IPAddress")
+                    If TypeOf vValue Is String() Then
+                        For Each vEntry As String In DirectCast(vValue, String())
+                            If Not String.IsNullOrEmpty(vEntry) Then vAdapterId = vEntry
+                            If vInterfaceIds.Contains(vEntry) Then Exit For
+                        Next
+                    Else
+                        vAdapterId = CStr(vValue)
+                    End If
                     If Not String.IsNullOrEmpty(vAdapterId) Then
                         If vInterfaceIds.Contains(vAdapterId) Then
                             Exit For
@@ -323,8 +332,11 @@ Public Class NetworkAddressFinder
                     End If
                 End If
             Catch ex As Exception
+            Finally
+                If vAdapterSubKey IsNot Nothing Then vAdapterSubKey.Close()
             End Try
         Next
+        If vAdapterKey IsNot Nothing Then vAdapterKey.Close()
         Return GetNetworkInterfaceAddress(vAdapterId, NetworkInfoKind.Id, NetworkInfoKind.Description, True, False)
     End Function
 
