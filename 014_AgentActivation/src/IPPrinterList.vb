@@ -85,7 +85,7 @@ Public Class RuleFileParser
         Dim validPrinters As New List(Of AddressRule)
         Dim invalidPrinters As New List(Of String)
         ' A missing or unreadable file throws here, because nothing in this method catches it.
-        Dim sr As New StreamReader(file)
+        Using sr As New StreamReader(file)
         While Not sr.EndOfStream
             Dim text As String = sr.ReadLine
             Dim entry As AddressRule = AddressRule.Parse(text)
@@ -126,6 +126,7 @@ Public Class RuleFileParser
             End If
         End While
         sr.Close()
+        End Using
         Return New ReadResult(validPrinters, invalidPrinters)
     End Function
 
