@@ -12,6 +12,7 @@ Public Class IniFile
     Public Sub New(ByVal fileName As String)
         _filePath = fileName
         Dim content As String = ReadFileText(_filePath)
+        If content Is Nothing Then Throw New IOException("Could not read " & _filePath)
         _sections = New IniSections(content)
     End Sub
 
@@ -290,7 +291,7 @@ Public Class IniFile
             Dim builder As New StringBuilder
             For Each pair In Me
                 If pair.Value.Count > 0 Then
-                    builder.AppendLine("[" & pair.Key & "]")
+                    If pair.Key <> String.Empty Then builder.AppendLine("[" & pair.Key & "]")
                     builder.Append(pair.Value.ToString)
                 End If
             Next
@@ -346,7 +347,13 @@ Public Class IniFile
 
                 ' The loop only flushes when the next header appears, so the last section is added
                 ' here.
-                If Not IsNothing(sectionName) Or section.Count > 0 Then Add(sectionName, section)
+                If Not IsNothing(sectionName) Or section.Count > 0 Then
+                    If ContainsKey(sectionName) Then
+                        Item(sectionName).AddRange(section)
+                    Else
+                        Add(sectionName, section)
+                    End If
+                End If
             End If
         End Sub
     End Class
@@ -495,7 +502,7 @@ Public Class IniFile
                 For Each line In Me
                     If TypeOf line Is IniRawLine Then
                         If Not CType(line, IniRawLine).IsSectionHeader Then
-                            If ContainsString(newLines, CType(line, IniRawLine).Text) Then
+                            If newLines.Contains(CType(line, IniRawLine).Text) Then
                                 newLines.Remove(CType(line, IniRawLine).Text)
                             Else
                                 obsoleteLines.Add(line)

@@ -128,4 +128,26 @@ Public Class AgentActivationTests
         Assert.Equal({file}, Directory.GetFiles(folder))
     End Sub
 
+    ''' <summary>
+    ''' An ini file whose last header repeats an earlier section loads with both parts of that
+    ''' section; lines before the first header save back unchanged, with no empty header, and a
+    ''' comment line set again in other letter case replaces the old one.
+    ''' </summary>
+    <Fact>
+    Public Sub IniFileKeepsRepeatedSectionsAndLeadingLines()
+        Dim file As String = Path.Combine(NewFolder(), "dca.ini")
+        IO.File.WriteAllText(file, "; settings" & vbCrLf & "[Server]" & vbCrLf & "Url=http://127.0.0.1/" & vbCrLf & "[Scan]" & vbCrLf & "Interval=60" & vbCrLf & "[Server]" & vbCrLf & "Port=8080" & vbCrLf)
+        Dim ini As New IniFile(file)
+        Assert.Equal("http://127.0.0.1/", ini("Server")("Url"))
+        Assert.Equal("8080", ini("Server")("Port"))
+        Assert.True(ini.Save())
+        Dim saved As String = IO.File.ReadAllText(file)
+        Assert.True(New IniFile(file).Save())
+        Assert.Equal(saved, IO.File.ReadAllText(file))
+
+        ini("Scan").Lines = {"; Every hour"}
+        ini("Scan").Lines = {"; every hour"}
+        Assert.Equal({"; every hour"}, ini("Scan").Lines)
+    End Sub
+
 End Class
