@@ -248,6 +248,9 @@ Public Class PulseUpgrader
                 Dim exitCode As Integer = ServiceManager.RunInstaller(msiPath, interval, Log, ResourceStrings.GetResourceString(22151))
 
                 edgeResp = ReadPulseInstallStatus()
+                If edgeResp Is Nothing Then
+                    edgeResp = New PFE_WS.PulseInstallResponse
+                End If
                 edgeResp.ExitCode = exitCode
 
                 If exitCode = 0 Then
