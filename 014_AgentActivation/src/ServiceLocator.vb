@@ -47,7 +47,7 @@ Public Class ServiceLocator
                 waitHandles.Add(aResetEvent)
                 Dim fileDelegate As ProbeDelegate = AddressOf CheckFile
                 ' Each candidate gets its own event, and the events are added in the same
-                ' order as altURLs, so a wait index is also a candidate position.
+                ' order as altURLs.
                 Dim pAsyncResult As IAsyncResult = fileDelegate.BeginInvoke(checkURL & _fileNameToCheck, timeout, aResetEvent, Nothing, Nothing)
                 threadlist.Add(aResetEvent, New KeyValuePair(Of IAsyncResult, ProbeDelegate)(pAsyncResult, fileDelegate))
             Next
@@ -66,7 +66,7 @@ Public Class ServiceLocator
 
                     ' Each wait may last timeout times the candidate count, for example 5000
                     ' ms and 6 candidates gives 30000 ms.
-                    index = Threading.WaitHandle.WaitAny(waitHandles.ToArray, timeout * waitHandles.Count)
+                    index = Threading.WaitHandle.WaitAny(waitHandles.ToArray, timeout * altURLs.Count)
 
                     'timeout
                     If index = WaitHandle.WaitTimeout Then
@@ -75,6 +75,7 @@ Public Class ServiceLocator
                     End If
 
                     Dim currentCheck As KeyValuePair(Of IAsyncResult, ProbeDelegate) = threadlist.Item(waitHandles.Item(index))
+                    waitHandles.RemoveAt(index)
                     ' CheckFile sets the event just before it returns, so EndInvoke waits only
                     ' briefly. EndInvoke also completes the BeginInvoke call.
                     Dim currentCheckResult As DiscoveryResult = currentCheck.Value.EndInvoke(currentCheck.Key)
