@@ -195,6 +195,7 @@ Public Class UpdateChecker
                 Threading.Thread.Sleep(10)
                 Application.DoEvents()
             End While
+            UpdateProcess.Dispose()
 
             Logger.Write2(ResourceStrings.GetResourceString(35514) + strApp + ResourceStrings.GetResourceString(35531), True, 0)
         Catch ex As Exception
@@ -236,6 +237,7 @@ Public Class UpdateChecker
                     Logger.Write2(ResourceStrings.GetResourceString(35658) + CStr(thisProc.ExitCode), True, 0)
                 Catch ex As Exception
                     Logger.Write2(ResourceStrings.GetResourceString(35514) + ex.ToString, True, 0)
+                    bResult = False
                 End Try
 
                 'wait till done
