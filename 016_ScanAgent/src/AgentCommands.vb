@@ -9,7 +9,7 @@ Partial Public Class AgentScanner
     Partial Private Class LocalTransmissionParser
 
         ''' <summary>
-        ''' Any exception is swallowed and the partly filled transmission is returned.
+        ''' Any exception is passed on to the caller and no transmission is returned.
         ''' TransmissionObject is set only after every response parses, so one failure drops all
         ''' device responses.
         ''' </summary>
@@ -43,6 +43,7 @@ Partial Public Class AgentScanner
                 ' Assigned only here, after the loop completes.
                 transmission.TransmissionObject = responses
             Catch ex As Exception
+                Throw
             End Try
             Return transmission
         End Function
