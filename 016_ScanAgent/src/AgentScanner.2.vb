@@ -43,7 +43,7 @@ Partial Public Class AgentScanner
         Else
             Dim values As New Dictionary(Of String, List(Of String))
             With values
-                ' Any exception ends the parse here and is swallowed without logging. Whatever
+                ' Any exception ends the parse here and is logged. Whatever
                 ' was already collected is returned.
                 Try
                     Dim document As New Config.Documents.CounterDocument(data)
@@ -124,6 +124,7 @@ Partial Public Class AgentScanner
                         .Remove(StringTable.GetString(8636) & suffix)
                     Next
                 Catch ex As Exception
+                    _logger.LogError("Failed to parse counter report.", ex)
                 End Try
             End With
             Return values
@@ -203,7 +204,7 @@ Partial Public Class AgentScanner
                 ' All values under this key are collapsed into one joined string.
                 If values.ContainsKey(StringTable.GetString(1695)) Then values(StringTable.GetString(1695)) = New List(Of String)(New String() {JoinValues(values(StringTable.GetString(1695)), False, False)})
             Catch ex As Exception
-                ' Unlike the other readers, failures here are logged. The partial map is still
+                ' Failures here are logged. The partial map is still
                 ' returned.
                 _logger.LogError(StringTable.GetString(9017), ex)
             End Try
@@ -224,7 +225,7 @@ Partial Public Class AgentScanner
                         Dim entryValue As String = entry.Value
                         ' Trim removes every leading and trailing double-quote character, not
                         ' just one pair.
-                        If entryValue IsNot Nothing AndAlso (entryValue.StartsWith(StringTable.GetString(8851)) OrElse entryValue.StartsWith(StringTable.GetString(8851))) Then entryValue = entryValue.Trim(New Char() {""""c})
+                        If entryValue IsNot Nothing AndAlso (entryValue.StartsWith(StringTable.GetString(8851)) OrElse entryValue.EndsWith(StringTable.GetString(8851))) Then entryValue = entryValue.Trim(New Char() {""""c})
                         If values.ContainsKey(label) Then
                             values(label).Add(entryValue)
                         Else
@@ -276,6 +277,7 @@ Partial Public Class AgentScanner
                     End If
                 End If
             Catch ex As Exception
+                _logger.LogError("Failed to read counters from document.", ex)
             End Try
             Return values
         End If
