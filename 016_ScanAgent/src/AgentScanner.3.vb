@@ -173,8 +173,10 @@ Partial Public Class AgentScanner : Implements IDisposable
         ' text, and nothing in this method catches that.
         If v2 IsNot Nothing AndAlso v3 IsNot Nothing Then
             Dim total As Integer = Integer.Parse(CStr(v2)) + Integer.Parse(CStr(v3))
-            Dim percentage As Object = Math.Round((v3 / total) * 100, 1)
-            values(StringTable.GetString(9131)) = New List(Of String) From {String.Format(StringTable.GetString(8983), percentage, v3, total)}
+            If total <> 0 Then
+                Dim percentage As Object = Math.Round((v3 / total) * 100, 1)
+                values(StringTable.GetString(9131)) = New List(Of String) From {String.Format(StringTable.GetString(8983), percentage, v3, total)}
+            End If
         End If
         Return values
     End Function
