@@ -48,7 +48,8 @@ Partial Public Class AgentScanner
 
         For Each device As DataResponses.DeviceSpecificResponse In data.DeviceSpecificResponses
             Dim formattedDeviceResponse As Dictionary(Of String, String) = New ResponseDictionary(Of String)()
-            formattedDeviceResponse.Add(StringTable.GetString(9429), Format(Now, StringTable.GetString(9446)) & Format(Now, StringTable.GetString(9455)) & Format(Now, StringTable.GetString(9460)) & StringTable.GetString(9465) & Format(Now, StringTable.GetString(9468)) & Format(Now, StringTable.GetString(9473)) & Format(Now, StringTable.GetString(9478)) & StringTable.GetString(9483))
+            Dim recordTime As DateTime = Now
+            formattedDeviceResponse.Add(StringTable.GetString(9429), Format(recordTime, StringTable.GetString(9446)) & Format(recordTime, StringTable.GetString(9455)) & Format(recordTime, StringTable.GetString(9460)) & StringTable.GetString(9465) & Format(recordTime, StringTable.GetString(9468)) & Format(recordTime, StringTable.GetString(9473)) & Format(recordTime, StringTable.GetString(9478)) & StringTable.GetString(9483))
 
             Dim localAgentInfo As AgentHostInfo = agentHost
             ' The ID combines host and printer name, so the same printer on another host gets
