@@ -189,7 +189,7 @@ Partial Public Class AgentScanner
                     ' Text not listed here passes through unchanged.
                     Select Case temp
                         Case "EMPTY"
-                            supplyLevelString = "PAPEREMPTY"
+                            supplyLevelString = "TONEREMPTY"
                         Case "NO-PAPER"
                             supplyLevelString = "TONEREMPTY"
                         Case "NO-DATA"
@@ -201,7 +201,7 @@ Partial Public Class AgentScanner
                     End Select
 
 
-                    If supplyColor.ToUpper() = "Black" OrElse supplyColor.ToUpper() = "Cyan" OrElse supplyColor.ToUpper() = "Magenta" OrElse supplyColor.ToUpper() = "Yellow" Then
+                    If supplyColor.ToUpper() = "BLACK" OrElse supplyColor.ToUpper() = "CYAN" OrElse supplyColor.ToUpper() = "MAGENTA" OrElse supplyColor.ToUpper() = "YELLOW" Then
                         requestResponseData.Add("CARTRIDGESTATUS_" + supplyColor, New List(Of String)(New String() {supplyLevelString}))
                         requestResponseData.Add("CARTRIDGELEVEL_" + supplyColor, New List(Of String)(New String() {CStr(100)}))
                     Else
