@@ -85,6 +85,7 @@ Partial Public Class AgentScanner
         Catch ex As Exception
             ' Any failure discards the partly built list. Callers then append nothing for the
             ' registry but keep their own requests.
+            _logger.Debug(StringTable.GetString(10734), ex)
             Return New List(Of RequestResponse)
         End Try
 
@@ -202,6 +203,7 @@ Partial Public Class AgentScanner
                 ' lookup.
                 addresses.Add(New RequestResponse(count, LocalCommunicationProtocol.NPAP, StringTable.GetString(10841)))
             Catch ex As Exception
+                _logger.Debug(StringTable.GetString(10734), ex)
             End Try
             ' The count advances even if adding the NPAP request failed, so the registry
             ' requests always start at 1.
@@ -242,12 +244,12 @@ Partial Public Class AgentScanner
                     Next
                     Dim pjlCommand As New Config.Commands.CommandPayload(vendorStrings)
                     ' The count advances only when this request was added. A failure is
-                    ' ignored, and the registry requests then start at 0.
+                    ' logged, and the registry requests then start at 0.
                     addresses.Add(New RequestResponse(count, LocalCommunicationProtocol.OKIResource, pjlCommand.ScanLabelOkiSnmpStatus))
 
                     count += 1
-                Catch
-
+                Catch ex As Exception
+                    _logger.Debug(StringTable.GetString(10734), ex)
                 End Try
 
             End If
@@ -303,7 +305,8 @@ Partial Public Class AgentScanner
                         addresses.Add(New RequestResponse(count, vendorDest, pjlInitList.Serialize(pmlAndPjl)))
                         count += 1
                     End If
-                Catch
+                Catch ex As Exception
+                    _logger.Debug(StringTable.GetString(10734), ex)
                 End Try
             End If
 
@@ -347,7 +350,8 @@ Partial Public Class AgentScanner
                         addresses.Add(New RequestResponse(count, LocalCommunicationProtocol.PJL, eioInitList.Serialize(pmlAndPjl)))
                         count += 1
                     End If
-                Catch
+                Catch ex As Exception
+                    _logger.Debug(StringTable.GetString(10734), ex)
                 End Try
             End If
 
