@@ -328,20 +328,31 @@ Partial Public Class AgentScanner
                 Return
             End If
             ' The same timeout, in milliseconds, bounds both the lookup and the wait for it.
-            Dim asyncResult As IAsyncResult = resolver.BeginInvoke(agent.RequestText, timeout, Nothing, Nothing)
+            Dim asyncResult As IAsyncResult = resolver.BeginInvoke(agent.RequestText, timeout, Nothing, resolver)
             ' If the lookup does not finish in time, the hostname is set to empty instead of
             ' blocking the scan. Exceptions also leave it empty.
             If asyncResult.AsyncWaitHandle.WaitOne(timeout, False) Then
                 If _cancelled Then
+                    EndResolve(asyncResult, False)
                     Return
                 End If
                 agent.Hostname2 = resolver.EndInvoke(asyncResult)
             Else
+                ThreadPool.RegisterWaitForSingleObject(asyncResult.AsyncWaitHandle, AddressOf EndResolve, asyncResult, -1, True)
                 agent.Hostname2 = ""
             End If
         Catch ex As Exception
             agent.Hostname2 = ""
         End Try
+    End Sub
+
+    Private Shared Sub EndResolve(ByVal state As Object, ByVal timedOut As Boolean)
+        Dim asyncResult As IAsyncResult = DirectCast(state, IAsyncResult)
+        Try
+            DirectCast(asyncResult.AsyncState, IpResolver).EndInvoke(asyncResult)
+        Catch
+        End Try
+        asyncResult.AsyncWaitHandle.Close()
     End Sub
 
 End Class
