@@ -77,13 +77,23 @@ End Class
             If _cancelled Then Exit Sub
 
             ' The timeout is passed to the callee and also bounds the wait. On timeout EndInvoke
-            ' is never called, so the call keeps running in the background and info.Result keeps
-            ' its previous value. Errors, including ones rethrown by EndInvoke, are swallowed.
+            ' runs only once the call ends, so the call keeps running in the background and
+            ' info.Result keeps its previous value. Errors, including ones rethrown by EndInvoke,
+            ' are swallowed.
             Dim asyncResult As IAsyncResult = provider.BeginInvoke(hostName, userName, password, domain, timeout, Nothing, Nothing)
             If asyncResult.AsyncWaitHandle.WaitOne(timeout, False) Then
+                Dim frameworkResult As NetFrameworkDetector.DetectionResult = provider.EndInvoke(asyncResult)
                 If _cancelled Then Exit Sub
 
-                info.Result = provider.EndInvoke(asyncResult)
+                info.Result = frameworkResult
+            Else
+                ThreadPool.RegisterWaitForSingleObject(asyncResult.AsyncWaitHandle, Sub(state As Object, timedOut As Boolean)
+                                                                                         Try
+                                                                                             provider.EndInvoke(asyncResult)
+                                                                                         Catch ex As Exception
+                                                                                         End Try
+                                                                                         asyncResult.AsyncWaitHandle.Close()
+                                                                                     End Sub, Nothing, -1, True)
             End If
         Catch ex As Exception
 
@@ -97,10 +107,23 @@ End Class
 
             Dim asyncResult As IAsyncResult = scanDelegate.BeginInvoke(info.RequestText, timeout, accountInfo.UserName, accountInfo.Password, accountInfo.Domain, Nothing, Nothing)
             If asyncResult.AsyncWaitHandle.WaitOne(timeout, False) Then
-                If _cancelled Then Exit Sub
+                If _cancelled Then
+                    Try
+                        scanDelegate.EndInvoke(asyncResult)
+                    Catch ex As Exception
+                    End Try
+                    Exit Sub
+                End If
 
                 info.Device = scanDelegate.EndInvoke(asyncResult)
             Else
+                ThreadPool.RegisterWaitForSingleObject(asyncResult.AsyncWaitHandle, Sub(state As Object, timedOut As Boolean)
+                                                                                         Try
+                                                                                             scanDelegate.EndInvoke(asyncResult)
+                                                                                         Catch ex As Exception
+                                                                                         End Try
+                                                                                         asyncResult.AsyncWaitHandle.Close()
+                                                                                     End Sub, Nothing, -1, True)
                 ' On timeout the existing Device is kept but its Details are cleared. Any
                 ' exception, including a Nothing accountInfo, leaves Device as Nothing.
                 If info.Device IsNot Nothing Then
