@@ -91,7 +91,11 @@ Public Class ContentParser
 
                             ' If this is a non-descriptor property that is directly equivalent to a descriptor,
                             ' convert it to that descriptor
-                            result.Add(PropertyDescriptorMap(key), New List(Of String)(New String() {value}))
+                            If result.ContainsKey(PropertyDescriptorMap(key)) Then
+                                result(PropertyDescriptorMap(key)).Add(value)
+                            Else
+                                result.Add(PropertyDescriptorMap(key), New List(Of String)(New String() {value}))
+                            End If
                         End If
 
                     End If
