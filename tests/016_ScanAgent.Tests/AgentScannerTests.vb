@@ -41,4 +41,26 @@ Public Class AgentScannerTests
         Assert.Empty(agent.Payload)
     End Sub
 
+    ''' <summary>
+    ''' Host details with no system text are written whole, so the agent version reads back
+    ''' (the scanner picks UDP or TCP by it).
+    ''' </summary>
+    <Fact>
+    Public Sub HostInfoWithoutSystemTextKeepsItsVersion()
+        Dim serializer As New Xml.Serialization.XmlSerializer(GetType(LocalTransmission.AgentHostInfo))
+        Dim text As New IO.StringWriter()
+        serializer.Serialize(text, New LocalTransmission.AgentHostInfo() With {.WindowsID = "PC1", .AgentVersion = New Version(2, 1, 0, 5)})
+        Dim back As LocalTransmission.AgentHostInfo = DirectCast(serializer.Deserialize(New IO.StringReader(text.ToString())), LocalTransmission.AgentHostInfo)
+        Assert.Equal("PC1", back.WindowsID)
+        Assert.Equal(New Version(2, 1, 0, 5), back.AgentVersion)
+    End Sub
+
+    ''' <summary>Printer details that are equal (same name and port) find one another as keys.</summary>
+    <Fact>
+    Public Sub EqualPrinterDetailsFindEachOtherAsKeys()
+        Dim labels As New Dictionary(Of LocalTransmission.JalrovikBasedLocalInfo, Integer) From {{New LocalTransmission.JalrovikBasedLocalInfo("Printer1", "Maker", "Driver", "USB001", "INIT1"), 1}}
+        Dim same As New LocalTransmission.JalrovikBasedLocalInfo("Printer1", "Maker", "Driver", "USB001", "INIT2")
+        Assert.True(labels.ContainsKey(same))
+    End Sub
+
 End Class

@@ -152,7 +152,7 @@ Public Class LocalTransmission
         End Function
 
         Public Overrides Function GetHashCode() As Integer
-            Return (Me.PrinterName + Me.PhysicalPort + Me.InitializationString).GetHashCode
+            Return (Me.PrinterName + Me.PhysicalPort).GetHashCode
         End Function
 
     End Class
@@ -219,12 +219,12 @@ Public Class LocalTransmission
                     For Each field In fields
                         .WriteStartElement(field.Name)
                         If field.Name.Equals("AgentVersion") Then
-                            .WriteString(AgentVersion.ToString)
+                            If AgentVersion IsNot Nothing Then .WriteString(AgentVersion.ToString)
                         Else
-                            .WriteValue(field.GetValue(Me))
+                            .WriteValue(If(field.GetValue(Me), String.Empty))
                         End If
 
-                        .WriteEndElement()
+                        .WriteFullEndElement()
                     Next
                 Catch ex As Exception
 
@@ -301,6 +301,7 @@ Public Class LocalTransmission
                     item.Manufacturer = config.Manufacturer
                     item.DriverInfo = config.DriverInfo
                     item.PhysicalPort = config.PhysicalPort
+                    item.ConfigurationDetails = config.ConfigurationDetails
                 End If
             Next
         End Sub
