@@ -59,9 +59,12 @@ Public Class PrinterDataParser
                         End If
                     Else
                         If _jalrovikScan.ContainsKey(label) Then
-                            ' Add throws if the key already exists. The catch then stops the loop
-                            ' and keeps the rows read so far.
-                            ds.Add(_jalrovikScan(label), New List(Of String) From {value})
+                            ' A key that already exists collects the value into its list, in row order.
+                            If ds.ContainsKey(_jalrovikScan(label)) Then
+                                ds(_jalrovikScan(label)).Add(value)
+                            Else
+                                ds.Add(_jalrovikScan(label), New List(Of String) From {value})
+                            End If
                         End If
                     End If
                 Next
