@@ -127,8 +127,8 @@ Public Class AlertReport
     Public Function ContainsAlert(severityLevel As String, alertCode As String, alertDescription As String) As Boolean
         For Each entry In Values
             If entry.prtAlertSeverityLevel.Trim().Equals(severityLevel.Trim(), StringComparison.OrdinalIgnoreCase) Then
-                If entry.prtAlertCode.Trim().Equals(alertCode.Trim(), StringComparison.OrdinalIgnoreCase) Then
-                    If entry.prtAlertDescription.Trim().Equals(alertDescription.Trim(), StringComparison.OrdinalIgnoreCase) Then
+                If If(entry.prtAlertCode, "").Trim().Equals(alertCode.Trim(), StringComparison.OrdinalIgnoreCase) Then
+                    If If(entry.prtAlertDescription, "").Trim().Equals(alertDescription.Trim(), StringComparison.OrdinalIgnoreCase) Then
                         Return True
                     End If
                 End If
