@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Collects one device's counters into Cache: four direct reads, then a walk of the counter
-''' table, then two group totals. Any exception ends the constructor silently, so later steps
-''' and Loaded can be left unset.
+''' table, then two group totals. Any exception ends the constructor, writes its message,
+''' skips later steps and leaves Loaded False.
 ''' </summary>
 Public Class ConfigLoader
     Inherits RecordParser
@@ -27,6 +27,8 @@ Public Class ConfigLoader
             SumCounters(StringTable.Lookup(215), StringTable.Lookup(13434), StringTable.Lookup(38815), StringTable.Lookup(38770), StringTable.Lookup(38696), StringTable.Lookup(38743))
 
         Catch ex As Exception
+            Loaded = False
+            Console.Write(ex.Message)
         End Try
     End Sub
 
