@@ -14,7 +14,7 @@ Public Class ConfigValueRecord
       Dim strTotalBlack As String = .ce1fda039adb546ca37c54a9b02b5fb55(ipAddress, "1.3.6.1.4.1.367.3.2.1.2.10.8.0", community, timeout, False, False, False, False, Nothing)
       ' The queried setting selects which counter reference is cached. 1 and 2 map to fixed
       ' references, and any other reply falls to the default.
-      Select Case strTotalBlack
+      Select Case Val(strTotalBlack)
 
         Case 1
           strTotalBlack = "1.3.6.1.4.1.367.3.2.1.2.1.1.1.0"
