@@ -95,7 +95,7 @@ Partial Public Class ReportBuilder2
                     Else
                         Dim section As Dictionary(Of String, String) = New ReportSectionBase.TextSection(host, community, port, Parser).Cache
                         For Each pair As KeyValuePair(Of String, String) In section
-                            If Not String.IsNullOrEmpty(result) Then
+                            If Not String.IsNullOrEmpty(pair.Value) Then
                                 result = pair.Value
                                 Exit For
                             End If
