@@ -298,7 +298,7 @@ Namespace Global.DalmeBex.DCA.ScanEngine.Network
                     sManufacturer = nic.ResolveMessage(sDeviceDescr, sBaseDeviceDescr, iDeviceType, sDeviceID)
                     sModel = nic.NormalizeValue(sDeviceDescr, sBaseDeviceDescr, iDeviceType, sDeviceID)
 
-                    ScanTime = Now
+                    ScanTime = DateTime.UtcNow
                     ' SCAN TIME - Unique Scan Identifier
                     sScanTime = Format(ScanTime, "yyyy") & Format(ScanTime, "MM") & Format(ScanTime, "dd") & "T" & Format(ScanTime, "HH") & Format(ScanTime, "mm") & Format(ScanTime, "ss") & "Z"
 
@@ -450,16 +450,19 @@ Namespace Global.DalmeBex.DCA.ScanEngine.Network
         Public Sub StopScan()
             ' Stops the scan
             _blnStopScan = True
-            ' ScanComplete is raised here at once. Initialize raises it again once outstanding
-            ' items have signaled, so handlers can see it twice for one scan.
+            ' ScanComplete is raised here at once. Initialize raises it again once it stops
+            ' waiting for outstanding items, so handlers can see it twice for one scan.
             RaiseEvent ScanComplete()
 
             If _DCA4 Then
                 'Prevents more work items from being enqueued and closes idle threads
-                If Not IsNothing(poolWorkItems) Then
-                    For Each workItem As SmartThreadPool.WorkItem In poolWorkItems
-                        SmartThreadPool.SmartThreadPool.Cancel(workItem, True)
-                    Next
+                Dim items As List(Of SmartThreadPool.WorkItem) = poolWorkItems
+                If Not IsNothing(items) Then
+                    SyncLock items
+                        For Each workItem As SmartThreadPool.WorkItem In items
+                            SmartThreadPool.SmartThreadPool.Cancel(workItem, True)
+                        Next
+                    End SyncLock
                 End If
             Else
                 For I As Integer = 0 To _MaxThreads
@@ -849,14 +852,17 @@ Namespace Global.DalmeBex.DCA.ScanEngine.Network
                 Loop
                 Dim workState As New WorkState(New AutoResetEvent(False), ip)
                 states.Add(workState)
-                poolWorkItems.Add(SmartThreadPool.SmartThreadPool.QueueWorkItem(New WaitCallback(AddressOf Thread_DoWork), workState))
+                SyncLock poolWorkItems
+                    poolWorkItems.Add(SmartThreadPool.SmartThreadPool.QueueWorkItem(New WaitCallback(AddressOf Thread_DoWork), workState))
+                End SyncLock
                 Thread.Sleep(1)
             Next
 
-            ' Blocks until every queued item has signaled, in queue order. This runs on the
+            ' Blocks until every queued item has signaled, in queue order, or the scan is stopped. This runs on the
             ' background thread started by StartScan, so the caller is not blocked.
             For Each doneState As WorkState In states
-                doneState._doneEvent.WaitOne()
+                Do Until doneState._doneEvent.WaitOne(100) OrElse _blnStopScan
+                Loop
             Next
 
             ' Thread_DoWork sets its event before raising the last ProgressChanged, so pool
