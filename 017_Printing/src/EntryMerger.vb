@@ -192,6 +192,10 @@ Public Class DirectoryListing
         If values Is Nothing OrElse values.Count = 0 OrElse values.Count = 1 AndAlso values.ContainsKey("") Then
             values = resolver.WalkValuesFrom(address, "1.3.6.1.2.1.6.19.1.7", "0.0", community, port, True, False)
         End If
+        If values Is Nothing Then
+            Me.Status = ValueKinds.[Enum].Incomplete
+            Return
+        End If
         ' A null value only marks the listing Incomplete. Listing continues.
         If values.ContainsValue(Nothing) Then
             Me.Status = ValueKinds.[Enum].Incomplete
@@ -203,7 +207,7 @@ Public Class DirectoryListing
                 Dim sequence As Integer? = New Integer?()
                 Dim sequenceKey As String
                 If key.EndsWith(".0") Then
-                    sequenceKey = key.Substring(0, key.Length - 4) & ".2"
+                    sequenceKey = key.Substring(0, key.Length - 2) & ".2"
                 Else
                     sequenceKey = key.Substring(0, key.Length - 2) & ".3"
                 End If
@@ -248,9 +252,8 @@ Public Class DirectoryListing
         ' The hex text is padded to at least eight digits and then split into groups of 4, 2
         ' and 2.
         Dim hexText As String = Hex(rawValue).PadLeft(8, "0"c)
-        ' "1." plus the hex digits goes through numeric string conversion, so a group holding
-        ' hex letters can fail to convert.
-        Dim yearPart As Integer = CInt(Int("1." & Left(hexText, 4)))
+        ' Each group of hex digits is converted from base 16.
+        Dim yearPart As Integer = Convert.ToInt32(Left(hexText, 4), 16)
         Select Case yearPart
             Case 68, 69, 79, 80
                 Return CStr(yearPart) & "." & Mid(hexText, 5, 4)
@@ -258,8 +261,8 @@ Public Class DirectoryListing
                 Return CStr(rawValue)
             Case Else
                 ' Both parts are padded to two digits.
-                Dim monthPart As Integer = CInt(Int("1." & Mid(hexText, 5, 2)))
-                Dim dayPart As Integer = CInt(Int("1." & Mid(hexText, 7, 2)))
+                Dim monthPart As Integer = Convert.ToInt32(Mid(hexText, 5, 2), 16)
+                Dim dayPart As Integer = Convert.ToInt32(Mid(hexText, 7, 2), 16)
                 Return CStr(yearPart) & "-" & monthPart.ToString().PadLeft(2, "0"c) & "-" & dayPart.ToString().PadLeft(2, "0"c)
         End Select
     End Function
