@@ -56,9 +56,13 @@ Public Class ListStatusLoader
 
                         ' A shorter description or name list throws at the first missing
                         ' index. The Catch ends the loop and keeps the entries already added.
-                        If Not String.IsNullOrEmpty(descriptions(index)) Then
+                        If Not String.IsNullOrEmpty(descriptions(index)) AndAlso _
+                            names(index) IsNot Nothing Then
 
-                            Cache.Add(names(index).ToUpper(), descriptions(index))
+                            Try
+                                Cache.Add(names(index).ToUpper(), descriptions(index))
+                            Catch ex As ArgumentException
+                            End Try
 
                         End If
 
