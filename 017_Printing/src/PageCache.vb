@@ -76,9 +76,9 @@ Inherits PackedCounts
                 Case StringTable.GetString(697), StringTable.GetString(714), StringTable.GetString(729), StringTable.GetString(750)
                     ' Hex gives uppercase digits with no padding. Three digits split as 1 + 2 and
                     ' four as 2 + 2, so Hex(2660) = "A64" gives "A" and "64". Longer text reads
-                    ' only its first four digits, and fewer than three digits makes Substring
-                    ' throw.
-                    Dim hexText As String = Hex(value)
+                    ' only its first four digits, and shorter text is padded with leading zeros
+                    ' to three digits.
+                    Dim hexText As String = Hex(value).PadLeft(3, "0"c)
                     Dim current As Integer
                     Dim total As Integer
                     If hexText.Length = 3 Then
