@@ -24,6 +24,7 @@ Public Class PageCountParser
                 Dim currentKeys As List(Of String) = currentGroup.c3b2612b57cc02bd1e03f0cecadcab02c()
                 Dim totalKeys As List(Of String) = totalGroup.c3b2612b57cc02bd1e03f0cecadcab02c()
                 Dim duplexKeys As List(Of String) = duplexGroup.c3b2612b57cc02bd1e03f0cecadcab02c()
+                Dim usedNames As New HashSet(Of String)
                 ' Rows are paired across the four groups by position, not by key. When a group
                 ' has fewer rows, current and total fall back to a fixed table value and
                 ' duplex falls back to empty.
@@ -78,11 +79,13 @@ Public Class PageCountParser
                         End If
 
                         ' Names depend only on row position: rows 0 to 3 get fixed names and
-                        ' every later row gets an empty name.
+                        ' every later row gets an empty name, so only the first of those is kept.
                         .Name = GetCounterName(i)
                     End With
 
-                    toReturn.Add(newCounters.Name, newCounters)
+                    If usedNames.Add(newCounters.Name) Then
+                        toReturn.Add(newCounters.Name, newCounters)
+                    End If
                 Next
             End If
         End If
