@@ -51,7 +51,7 @@ Partial Public Class PageFetcher
                 result = ExtractValue(line, "l=")
 
                 ' start of status
-                beginIndex = InStr(UCase(result), "View[", CompareMethod.Binary)
+                beginIndex = InStr(UCase(result), "VIEW[", CompareMethod.Binary)
                 beginIndex = beginIndex + Len("View[")
                 endIndex = InStr(beginIndex, result, "]", CompareMethod.Binary)
                 If endIndex > 0 Then
@@ -178,6 +178,7 @@ Partial Public Class PageFetcher
                     End If
 
                     'going to get the next feild after the sValue///
+                    sType = ""
                     startPos = 1
                     endPos = 1
                     startTag = UCase("sValue=""")
