@@ -57,44 +57,49 @@ Public Class PrinterClient
     Private Function RunQuery(ByVal queryMode As Mode, ByVal address As String, ByVal timeoutMs As Integer) As PrinterReply
         Me.channel.Open(Net.Sockets.ProtocolType.Udp)
         AddHandler (Me.channel.PacketReceived), AddressOf Me.OnPacketReceived
-        Dim requestData As List(Of Byte) = HexToBytes(BuildRequest(Mode.Default, sessionId))
-        Dim requestPacket As Transport.Packet = New Transport.Packet(requestData, address, Net.Sockets.ProtocolType.Udp)
-        requestPacket.Port = 9300
-        Me.channel.Send(requestPacket)
+        Try
+            Dim requestData As List(Of Byte) = HexToBytes(BuildRequest(Mode.Default, sessionId))
+            Dim requestPacket As Transport.Packet = New Transport.Packet(requestData, address, Net.Sockets.ProtocolType.Udp)
+            requestPacket.Port = 9300
+            Me.channel.Send(requestPacket)
 
-        Dim stopwatch As New Stopwatch
-        stopwatch.Start()
+            Dim stopwatch As New Stopwatch
+            stopwatch.Start()
 
-        'Wait for  completion
-        While Not Me.dataComplete AndAlso stopwatch.ElapsedMilliseconds <= timeoutMs
-            System.Threading.Thread.Sleep(100)
-        End While
+            'Wait for  completion
+            While Not Me.dataComplete AndAlso stopwatch.ElapsedMilliseconds <= timeoutMs
+                System.Threading.Thread.Sleep(100)
+            End While
 
-        stopwatch.Stop()
+            stopwatch.Stop()
 
-        Dim reply As PrinterReply = Nothing
-        Dim compiledData As New List(Of Byte) ' Aggregates the data from each packet
+            Dim reply As PrinterReply = Nothing
+            Dim compiledData As New List(Of Byte) ' Aggregates the data from each packet
 
-        ' After a timeout, whatever arrived is joined in ascending index order, even if some
-        ' packets are missing.
-        If Me.receivedPackets IsNot Nothing Then
-            For Each entry As KeyValuePair(Of Integer, List(Of Byte)) In Me.receivedPackets
-                compiledData.AddRange(entry.Value)
-            Next
-            reply = New PrinterReply(compiledData.ToArray(), PrinterReply.ReplyKind.ResultsAreCollected)
-        End If
+            ' After a timeout, whatever arrived is joined in ascending index order, even if some
+            ' packets are missing.
+            If Me.receivedPackets IsNot Nothing Then
+                SyncLock Me.syncRoot
+                    For Each entry As KeyValuePair(Of Integer, List(Of Byte)) In Me.receivedPackets
+                        compiledData.AddRange(entry.Value)
+                    Next
+                End SyncLock
+                reply = New PrinterReply(compiledData.ToArray(), PrinterReply.ReplyKind.ResultsAreCollected)
+            End If
 
-        'Clean up the UDP port
-        Me.channel.Close()
-
-        Return reply
+            Return reply
+        Finally
+            'Clean up the UDP port
+            RemoveHandler Me.channel.PacketReceived, AddressOf Me.OnPacketReceived
+            Me.channel.Close()
+        End Try
     End Function
 
     Private Sub OnPacketReceived(ByVal packet As Transport.Packet)
         'Decode the packet data
         Dim packetKind As PacketType?
         If packet.Data IsNot Nothing Then
-            If packet.Data.Count > 0 Then
+            If packet.Data.Count > 1 Then
                 ' Byte 1 holds the packet type. Only printer responses are handled and all other
                 ' types are ignored.
                 If [Enum].IsDefined(GetType(PacketType), Integer.Parse(packet.Data(1))) Then
@@ -130,9 +135,9 @@ Public Class PrinterClient
                         packet.Port = 9300
                         Me.channel.Send(packet)
 
-                        ' The index joins the decimal text of bytes 6 and 7, so bytes 1 and 2 give
-                        ' 12, and bytes 0 and 5 give 5.
-                        Dim packetIdx As Integer = CLng(String.Format("{0}{1}", responsePacket(6), responsePacket(7)))
+                        ' The index reads bytes 6 and 7 as a big-endian number, so bytes 1 and 2
+                        ' give 258, and bytes 0 and 5 give 5.
+                        Dim packetIdx As Integer = CInt(responsePacket(6)) * 256 + responsePacket(7)
                         If Not Me.receivedPackets.ContainsKey(packetIdx) Then
                             ' A repeated index keeps its first copy, but every repeat is still
                             ' acknowledged above. The first 12 bytes are header and are stripped
