@@ -10,12 +10,12 @@ Public Class PrinterClient2
     Private Const ShortTimeout As Short = 1500
     Private Shared Log As New Logger("Network.c.vb", "DCA")
     Public Function GetStatusCode(ByVal model As String, ByVal address As String) As Short
-        Dim clientSocket As Socket = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Tcp)
+        Dim clientSocket As Socket = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
         Dim result As String = ""
         result = ""
         Try
             Dim index As Short
-            Dim receiveBuffer() As Byte
+            Dim receiveBuffer(511) As Byte
             Dim sendBuffer() As Byte
             Dim response, command As String
             response = ""
@@ -34,7 +34,7 @@ Public Class PrinterClient2
             clientSocket.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, 5000)
             Dim bytesReceived As Integer = clientSocket.ReceiveFrom(receiveBuffer, remoteEndPoint)
             For index = 0 To UBound(receiveBuffer)
-                response &= Asc(receiveBuffer(index))
+                If receiveBuffer(index) <> &H0 Then response &= Chr(receiveBuffer(index))
             Next
 
             If response = "" Then
@@ -46,11 +46,11 @@ Public Class PrinterClient2
                 result = Mid(response, 21, Len(response) - 23)
             End If
 
-            GetStatusCode = result
+            GetStatusCode = Val(result)
 
         Catch x As Exception
             result = ""
-            GetStatusCode = result
+            GetStatusCode = Val(result)
         End Try
 
         clientSocket.Close()
@@ -349,7 +349,7 @@ L0:
             client.Connect(printerEndPoint)
 
             Dim stream As NetworkStream = client.GetStream()
-            stream.Write(Text.Encoding.UTF8.GetBytes(command), 0, command.Length)
+            stream.Write(Text.Encoding.UTF8.GetBytes(command), 0, Text.Encoding.UTF8.GetByteCount(command))
 
             ' The stopwatch measures idle time only. Reset stops and zeroes it whenever data
             ' arrives, and the next empty poll starts it again. With a 5000 ms timeout and chunks
@@ -375,9 +375,9 @@ L0:
         Catch x As IO.IOException
         Catch x As ObjectDisposedException
         Catch x As Exception
-            result = Nothing
+            result = ""
         Finally
-            client.GetStream().Close()
+            If client.Connected Then client.GetStream().Close()
             client.Close()
         End Try
 
@@ -405,6 +405,7 @@ L0:
         Catch x As Exception
             Log.LogError("Error occurred on connection: {0}", x.Message)
             Log.LogDebug(x.StackTrace)
+            client.Close()
             client = Nothing
         End Try
 
