@@ -253,18 +253,18 @@ Public Class PaperNameMapBuilder
         Dim names As New List(Of String)
         Dim values As List(Of String)
 
-        For Each entry As KeyValuePair(Of String, String) In scanSource.GetTable(ip, StringTable.GetString(15533), community, timeout, True, False)
+        For Each entry As KeyValuePair(Of String, String) In If(scanSource.GetTable(ip, StringTable.GetString(15533), community, timeout, True, False), New Dictionary(Of String, String))
             names.Add(entry.Value)
         Next
 
         values = New List(Of String)
-        For Each entry As KeyValuePair(Of String, String) In scanSource.GetTable(ip, StringTable.GetString(15598), community, timeout, True, False)
+        For Each entry As KeyValuePair(Of String, String) In If(scanSource.GetTable(ip, StringTable.GetString(15598), community, timeout, True, False), New Dictionary(Of String, String))
             values.Add(entry.Value)
         Next
 
-        For index As Integer = 0 To names.Count - 1
-            ' Dictionary.Add throws if a name appears twice. Each name needs a value at the
-            ' same position.
+        For index As Integer = 0 To Math.Min(names.Count, values.Count) - 1
+            ' Dictionary.Add throws if a name appears twice. A name with no value at the same
+            ' position is left out.
             PaperNameMap.Add(names(index), values(index))
         Next
     End Sub
