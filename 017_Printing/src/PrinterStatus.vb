@@ -559,7 +559,7 @@ Public Class PrinterStatus
 
         For Each kvp As KeyValuePair(Of String, String) In GetPrintheadPulls()
             retval.Add( _
-                kvp.Key, _
+                kvp.Key & StringTable.GetString(5560), _
                 kvp.Value)
         Next
 
