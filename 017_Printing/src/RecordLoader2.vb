@@ -25,10 +25,10 @@ Public Class RecordLoader2
         ' of two colliding descriptions is added first and which one causes the exception.
         For Each item As KeyValuePair(Of String, String) In resolver.GetValues(source, StringTable.GetString(66901), section, id, True, False)
             If item.Key Is Nothing Then
-                If Not Entries.ContainsKey(item.Key) Then
-                    Entries.Add(item.Key, CacheEntry.Create(ValueKinds.[Enum].Unknown, item.Value))
+                If Not Entries.ContainsKey("") Then
+                    Entries.Add("", CacheEntry.Create(ValueKinds.[Enum].Unknown, item.Value))
                 Else
-                    Entries(item.Key) = CacheEntry.Create(ValueKinds.[Enum].Unknown, item.Value)
+                    Entries("") = CacheEntry.Create(ValueKinds.[Enum].Unknown, item.Value)
                 End If
             ElseIf item.Value Is Nothing Then
                 ' Only non-null keys reach this branch, so ParseKey never sees Nothing from
