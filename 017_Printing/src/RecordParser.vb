@@ -22,7 +22,7 @@ Public Class RecordParser
                     Dim index As String = response.Split(ControlChars.Tab)(1).Replace(baseOid & StringTable.GetString(88), "").Replace(StringTable.GetString(91), "")
                     List.Add(response.Split(ControlChars.Tab)(3).Replace(StringTable.GetString(96), StringTable.GetString(99)), _
                              Me.Reader.readOID(host, valueOid & StringTable.GetString(88) & index, _
-                                               community, port, extended, False, False, False, ValueKinds.[Enum].None))
+                                               community, port, False, extended, False, False, ValueKinds.[Enum].None))
                 End If
             End While
         Catch
@@ -89,7 +89,7 @@ Public Class RecordParser
             End If
             Return LookupStatus.Found
         Catch
-            Return LookupStatus.NotFound
+            Return LookupStatus.Failed
         End Try
     End Function
 
