@@ -82,7 +82,12 @@ Public Class RecordTableBuilder : Inherits RecordParser
                   If Not String.IsNullOrEmpty(sColor) Then
                     If Not String.IsNullOrEmpty(sScanFamily) Then
                       ' Ok, add item now
-                      Me.Cache.Add(sFamily & sScanMode & StringTable.GetString(99) & sColor & StringTable.GetString(99) & sScanFamily, CStr(iCount))
+                      Dim sKey As String = sFamily & sScanMode & StringTable.GetString(99) & sColor & StringTable.GetString(99) & sScanFamily
+                      If Me.Cache.ContainsKey(sKey) Then
+                        Me.Cache(sKey) = CStr(CInt(Me.Cache(sKey)) + iCount)
+                      Else
+                        Me.Cache.Add(sKey, CStr(iCount))
+                      End If
                     End If
                   End If
                 End If
