@@ -142,7 +142,7 @@ Partial Public Class ReportBuilder2
                     {MeterKey.copy_total, values.Item(StringTable.GetString(19664))},
                     {MeterKey.copy_total_large, values.Item(StringTable.GetString(38846))},
                     {MeterKey.copy_total_small, values.Item(StringTable.GetString(84903))},
-                    {MeterKey.color_scan, values.Item(StringTable.GetString(188))},
+                    {MeterKey.color_scan, values.Item(StringTable.GetString(20550) & StringTable.GetString(188))},
                     {MeterKey.scan_total, values.Item(StringTable.GetString(19600))}
                 }
 
