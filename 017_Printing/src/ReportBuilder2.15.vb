@@ -65,10 +65,10 @@ Partial Public Class ReportBuilder2
                         Dim parts() As String
                         value = GetToken(value, 4, StringTable.GetString(45256))
                         parts = value.Split(New String() {StringTable.GetString(91246)}, StringSplitOptions.None)
-                        ' A row with no separator ends the walk and returns an empty string,
-                        ' discarding every entry already collected.
+                        ' A row with no separator ends the walk and returns the entries
+                        ' already collected.
                         If parts.Length <= 1 Then
-                            Return ""
+                            Return retVal
                         End If
                         name = parts(0)
                         ' Only the first two parts are used. Text after a second separator in the
