@@ -191,8 +191,8 @@ Partial Public Class ReportBuilder2
                     If SNMPColList(StringTable.GetString(96468)).Status = ValueKinds.[Enum].Success Then
                         If SNMPColList(StringTable.GetString(96562)).Status = ValueKinds.[Enum].Success Then
                             If SNMPColList(StringTable.GetString(96660)).Status = ValueKinds.[Enum].Success Then
-                                SNMPColList.Add(StringTable.GetString(21115),
-                                    CacheEntry.Create(CStr(SNMPColList(StringTable.GetString(96372)).Value + SNMPColList(StringTable.GetString(96468)).Value * 2 + SNMPColList(StringTable.GetString(96562)).Value * 2 + SNMPColList(StringTable.GetString(96660)).Value * 4), False))
+                                SNMPColList(StringTable.GetString(21115)) =
+                                    CacheEntry.Create(CStr(SNMPColList(StringTable.GetString(96372)).Value + SNMPColList(StringTable.GetString(96468)).Value * 2 + SNMPColList(StringTable.GetString(96562)).Value * 2 + SNMPColList(StringTable.GetString(96660)).Value * 4), False)
                             End If
                         End If
                     End If
