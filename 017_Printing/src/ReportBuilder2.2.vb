@@ -72,10 +72,9 @@ Partial Public Class ReportBuilder2
                                     Else
                                         attributes(item.Key) = CacheEntry.Format(CacheEntry.Create(ValueKinds.[Enum].Text, FirstNonEmpty(item.Value)))
                                     End If
-                                    ' Dictionary.Add throws on a key Statuses already holds, for
-                                    ' example on a repeated call with the same instance. The Catch
-                                    ' then empties the result.
-                                    Me.Statuses.Add(item.Key, ValueKinds.[Enum].Text)
+                                    ' The indexer replaces a key Statuses already holds, for
+                                    ' example on a repeated call with the same instance.
+                                    Me.Statuses(item.Key) = ValueKinds.[Enum].Text
                                 Next
                             End If
                         End If
