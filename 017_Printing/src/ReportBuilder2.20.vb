@@ -114,8 +114,8 @@ Partial Public Class ReportBuilder2
                         total += Val(counterValue)
                     End If
                 Next
-                ' Val stops at the first non-numeric character and returns 0 for empty text.
-                Dim pageCount As Integer = Val(Parser.GetValue(ipAddress, StringTable.GetString(17205), community, snmpPort, False, False, False, False, Nothing))
+                ' The reply is kept as text, so an empty one leaves the fallbacks below to fill it.
+                Dim pageCount As String = Parser.GetValue(ipAddress, StringTable.GetString(17205), community, snmpPort, False, False, False, False, Nothing)
                 values.Add(StringTable.GetString(19600), pageCount)
                 values.Add(StringTable.GetString(30900), Parser.GetValue(ipAddress, StringTable.GetString(99467), community, snmpPort, False, True, False, False, Nothing))
                 values.Add(StringTable.GetString(19664), Parser.GetValue(ipAddress, StringTable.GetString(99540), community, snmpPort, False, True, False, False, Nothing))
