@@ -212,7 +212,7 @@ Partial Public Class ReportBuilder2
 
                         Dim notSpecial As Boolean = pType <> StringTable.GetString(68587)
 
-                        name = name.Replace(StringTable.GetString(23677), StringTable.GetString(96))
+                        name = If(name, String.Empty).Replace(StringTable.GetString(23677), StringTable.GetString(96))
 
                         ' The name is chosen in this order. First, a label for models with the
                         ' keyword. Next, category resolution for prefixed models or known
@@ -350,16 +350,16 @@ Partial Public Class ReportBuilder2
                     ElseIf pModel.Trim.ToUpper.Contains(StringTable.GetString(108111)) OrElse pModel.Trim.ToUpper.Contains(StringTable.GetString(108148)) Then
                         ' Here each main supply is rescaled only when IsValidRange accepts its
                         ' current entry.
-                        If IsValidRange(entries(StringTable.GetString(1767))) Then
+                        If entries.ContainsKey(StringTable.GetString(1767)) AndAlso IsValidRange(entries(StringTable.GetString(1767))) Then
                             entries(StringTable.GetString(1767)) = New ProgressTracker(entries(StringTable.GetString(1767)).Name, entries(StringTable.GetString(1767)).Current, 100)
                         End If
-                        If IsValidRange(entries(StringTable.GetString(1778))) Then
+                        If entries.ContainsKey(StringTable.GetString(1778)) AndAlso IsValidRange(entries(StringTable.GetString(1778))) Then
                             entries(StringTable.GetString(1778)) = New ProgressTracker(entries(StringTable.GetString(1778)).Name, entries(StringTable.GetString(1778)).Current, 100)
                         End If
-                        If IsValidRange(entries(StringTable.GetString(1787))) Then
+                        If entries.ContainsKey(StringTable.GetString(1787)) AndAlso IsValidRange(entries(StringTable.GetString(1787))) Then
                             entries(StringTable.GetString(1787)) = New ProgressTracker(entries(StringTable.GetString(1787)).Name, entries(StringTable.GetString(1787)).Current, 100)
                         End If
-                        If IsValidRange(entries(StringTable.GetString(1802))) Then
+                        If entries.ContainsKey(StringTable.GetString(1802)) AndAlso IsValidRange(entries(StringTable.GetString(1802))) Then
                             entries(StringTable.GetString(1802)) = New ProgressTracker(entries(StringTable.GetString(1802)).Name, entries(StringTable.GetString(1802)).Current, 100)
                         End If
                     End If
@@ -369,7 +369,7 @@ Partial Public Class ReportBuilder2
                     If HasSecureToken(pModel) Then
                         Dim supplyLevels As List(Of ProgressTracker) = New PrinterStatus(pIp, _port).GetAllSupplyLevels()
                         Dim levelMap As New EntryDictionary(Of String, ProgressTracker)
-                        For Each level As ProgressTracker In supplyLevels
+                        For Each level As ProgressTracker In If(supplyLevels, New List(Of ProgressTracker))
                             levelMap.Add(level.Name, level)
                         Next
                         If supplyLevels IsNot Nothing Then
@@ -708,24 +708,23 @@ Partial Public Class ReportBuilder2
                 ' The four main supplies leave the list here and go into the ByRef outputs, so
                 ' the returned list holds only the remaining supplies. An output whose key
                 ' never appears keeps whatever the caller passed in. A Nothing Current or
-                ' Total makes .Value throw, and outputs already written for earlier keys stay
-                ' set.
+                ' Total likewise leaves that output as the caller passed it.
                 Select Case True
                     Case key.ToUpper.Equals(StringTable.GetString(1767))
-                        pLevel1 = CStr(entries(key).Current.Value)
-                        pMax1 = CStr(entries(key).Total.Value)
+                        If entries(key).Current.HasValue Then pLevel1 = CStr(entries(key).Current.Value)
+                        If entries(key).Total.HasValue Then pMax1 = CStr(entries(key).Total.Value)
                         entries.Remove(key)
                     Case key.ToUpper.Equals(StringTable.GetString(1778))
-                        pLevel2 = CStr(entries(key).Current.Value)
-                        pMax2 = CStr(entries(key).Total.Value)
+                        If entries(key).Current.HasValue Then pLevel2 = CStr(entries(key).Current.Value)
+                        If entries(key).Total.HasValue Then pMax2 = CStr(entries(key).Total.Value)
                         entries.Remove(key)
                     Case key.ToUpper.Equals(StringTable.GetString(1787))
-                        pLevel3 = CStr(entries(key).Current.Value)
-                        pMax3 = CStr(entries(key).Total.Value)
+                        If entries(key).Current.HasValue Then pLevel3 = CStr(entries(key).Current.Value)
+                        If entries(key).Total.HasValue Then pMax3 = CStr(entries(key).Total.Value)
                         entries.Remove(key)
                     Case key.ToUpper.Equals(StringTable.GetString(1802))
-                        pLevel4 = CStr(entries(key).Current.Value)
-                        pMax4 = CStr(entries(key).Total.Value)
+                        If entries(key).Current.HasValue Then pLevel4 = CStr(entries(key).Current.Value)
+                        If entries(key).Total.HasValue Then pMax4 = CStr(entries(key).Total.Value)
                         entries.Remove(key)
                 End Select
             Next
