@@ -86,7 +86,7 @@ Partial Public Class ReportBuilder2 : Implements IDisposable
                     Dim multiValue As String = resolver.GetValue(oid, valueName, community, port, firstFlag, secondFlag, thirdFlag, fourthFlag, state)
                     If Not String.IsNullOrEmpty(multiValue) Then
                         value = multiValue
-                        Statuses.Add("SNMP_OID", ValueKinds.[Enum].Found)
+                        Statuses.Add("SNMP_OID_MULTI", ValueKinds.[Enum].Found)
                     End If
             End Select
         Catch
