@@ -154,9 +154,9 @@ Partial Public Class ReportBuilder2
                     result = ValidateFileName(host, community, snmpVersion)
                 End If
             End If
-            ' And binds tighter than Or, so an empty result always fetches the page. The model
-            ' check applies only when result holds the placeholder.
-            If result = "" Or result = StringTable.GetString(4414) And (InStr(model, StringTable.GetString(70467)) > 0 OrElse InStr(model, StringTable.GetString(70478)) > 0) Then
+            ' The page is fetched only for matching models, when result is empty or holds the
+            ' placeholder.
+            If (result = "" Or result = StringTable.GetString(4414)) And (InStr(model, StringTable.GetString(70467)) > 0 OrElse InStr(model, StringTable.GetString(70478)) > 0) Then
                 Dim fetcher As New PageFetcher(_port)
                 Dim page = fetcher.DownloadText(StringTable.GetString(8596) & host & StringTable.GetString(72665))
                 If Trim(page) <> "" Then fetcher.ComputeDifference(page, "", "", "", result)
