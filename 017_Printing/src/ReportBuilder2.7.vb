@@ -76,7 +76,7 @@ Partial Public Class ReportBuilder2
             ' sysDescr is read only when the model does not already contain the hint, because
             ' OrElse stops at the first true side.
             If Not candidateDeviceType = StringTable.GetString(68587) AndAlso _
-                (candidateModel.ToUpper.IndexOf(StringTable.GetString(68587)) >= 0 OrElse candidateSysDescr.ToUpper.IndexOf(StringTable.GetString(68587)) >= 0) Then
+                (candidateModel.ToUpper.IndexOf(StringTable.GetString(68587)) >= 0 OrElse (candidateSysDescr IsNot Nothing AndAlso candidateSysDescr.ToUpper.IndexOf(StringTable.GetString(68587)) >= 0)) Then
                 candidateDeviceType = StringTable.GetString(68587)
             End If
             ' The dedicated flag is set only on this path. A device that reaches 26844 through the
