@@ -21,7 +21,7 @@ Partial Public Class ReportBuilder2
             str_xml = ""
             ' For vendors matching this marker, an alert lookup is turned into the label-map
             ' lookup with the command runner. The alert reader never runs for them.
-            If str_lookup = StringTable.GetString(70861) And vendor.ToUpper.IndexOf(StringTable.GetString(26844)) >= 0 Then
+            If Trim(UCase(str_lookup)) = StringTable.GetString(70861) And vendor.ToUpper.IndexOf(StringTable.GetString(26844)) >= 0 Then
                 useRunner = True
                 str_lookup = StringTable.GetString(26844)
             End If
