@@ -39,7 +39,7 @@ Public Class PrinterInfoParser
         Dim valuePattern As Regex
         Dim cleanupPattern As Regex
         If values IsNot Nothing Then
-            modelPattern = New Regex(StringTable.GetString(44040) & model & StringTable.GetString(44043), RegexOptions.IgnoreCase)
+            modelPattern = New Regex(StringTable.GetString(44040) & Regex.Escape(model) & StringTable.GetString(44043), RegexOptions.IgnoreCase)
             valuePattern = New Regex(StringTable.GetString(44050), RegexOptions.IgnoreCase)
             cleanupPattern = New Regex(StringTable.GetString(44099), RegexOptions.IgnoreCase)
             For Each entry As KeyValuePair(Of String, String) In values
@@ -76,9 +76,9 @@ Public Class PrinterStatusDecoder
         ' A missing or non-numeric status fails TryParse, and no status entries are added.
         If Integer.TryParse(resolver.GetValue(ipAddress, StringTable.GetString(44128), community, timeout, False, True, False, False, ValueKinds.[Enum].None), status) Then
             For Each flag As Integer In [Enum].GetValues(GetType(printerSta_Enum))
-                If (status And flag) <> 0 Then
-                    ' Every matching member adds its own entry under the same label, so one
-                    ' status can give several names.
+                If status = flag Then
+                    ' The member equal to the status adds its entry under the label, so one
+                    ' status gives at most one name.
                     Cache.Add(StringTable.GetString(44185), [Enum].GetName(GetType(printerSta_Enum), flag))
                 End If
             Next
