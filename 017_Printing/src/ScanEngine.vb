@@ -170,20 +170,20 @@ Public Class RecordValidator
         ' A Nothing entry overrides hp_style with hp_style_halt.
         If (typeList.Contains(Nothing) OrElse
             unitList.Contains(Nothing) OrElse
-            unitList.Contains(Nothing) OrElse
-            unitList.Contains(Nothing) OrElse
-            unitList.Contains(Nothing) OrElse
-            unitList.Contains(Nothing)) Then
+            valueList.Contains(Nothing) OrElse
+            valueList2.Contains(Nothing) OrElse
+            valueList3.Contains(Nothing) OrElse
+            valueList4.Contains(Nothing)) Then
             currentState = ValueKinds.[Enum].hp_style_halt
         End If
 
-        ' Rows are driven by typeList. Where another list is shorter, its value becomes "", and
-        ' AddValue skips that value.
+        ' Rows are driven by typeList. Rows past the end of unitList are skipped. Where a value
+        ' list is shorter, its value becomes "", and AddValue skips that value.
         For i As Integer = 0 To typeList.Count - 1
             Dim unitValue As String
             If (unitList.Count - 1 >= i) Then
                 unitValue = unitList(i)
-            Else : unitValue = ""
+            Else : Continue For
             End If
             Dim typeValue As String
             If (typeList.Count - 1 >= i) Then
