@@ -216,10 +216,11 @@ Public Class PercentageReport
 				               community, _
 				               port, strictMatch, _
 				               resolver)
+			If dctColorKey Is Nothing Then Continue For
 
-			' Only a level of Nothing is stored as NotSupported. A level that was actually
-			' read is stored with its rounded percentage.
-			If level Is Nothing Then
+			' Only a level of Nothing or an empty level is stored as NotSupported. A level that
+			' was actually read is stored with its rounded percentage.
+			If String.IsNullOrEmpty(level) Then
 				Entries.Add(dctColorKey, _
 				            CacheEntry.cdfaa81ddf495cf2107d542da566add2a _
 				              (ValueKinds.[Enum].NotSupported, Nothing))
