@@ -76,11 +76,12 @@ Public Class EntryCatalog
                 ' to get an id, and that id is appended to a second base key to get the
                 ' catalog key.
                 Dim descId As String = QueryClient.snmpGetAsString(ipAddress, StringTable.GetString(30640) & description, communityName, version, False, True, False, False, ValueKinds.ValueState.UNKNOWN)
-                Dim uniId As String = QueryClient.snmpGetAsString(ipAddress, StringTable.GetString(30109) & descId, communityName, version, False, True, False, False, ValueKinds.ValueState.UNKNOWN)
+                Dim uniId As String = Nothing
+                If Not descId Is Nothing Then uniId = QueryClient.snmpGetAsString(ipAddress, StringTable.GetString(30109) & descId, communityName, version, False, True, False, False, ValueKinds.ValueState.UNKNOWN)
 
-                ' Add throws if two units resolve to the same key, or if the key lookup
-                ' returned Nothing. Either case aborts the whole constructor.
-                Entries.Add(uniId, CacheEntry.Create(ValueKinds.ValueState.VALID, unit))
+                ' Add throws if two units resolve to the same key, which aborts the whole
+                ' constructor. A unit whose lookups return Nothing is skipped.
+                If Not uniId Is Nothing Then Entries.Add(uniId, CacheEntry.Create(ValueKinds.ValueState.VALID, unit))
 
             End If
 
