@@ -152,6 +152,7 @@ Partial Public Class SnmpAgentClient
                             success = True
                     End Select
                 Else
+                    attempt += 1
                     success = False
                 End If
             Loop Until success Or attempt > maxAttempts
@@ -222,7 +223,7 @@ Partial Public Class SnmpAgentClient
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Me.target.Close()
+        If Me.target IsNot Nothing Then Me.target.Close()
     End Sub
 
     Public Function GetRawValue(ByVal host As String, ByRef objectId As String, Optional ByRef community As String = "public", Optional ByRef timeout As Integer = 50, Optional ByRef asHex As Boolean = False, Optional ByRef nothingOnError As Boolean = False, Optional ByRef getNext As Boolean = False, Optional ByRef requestFlag As Boolean = False, Optional ByRef state As MibStatus.ValueState = MibStatus.ValueState.Unknown) As String
@@ -384,9 +385,9 @@ Partial Public Class SnmpAgentClient
     Public Function GetValue(ByRef host As String, Optional ByRef community As String = "public", Optional ByRef timeout As Integer = 50) As String
         Try
             Dim objectId As String = My.Resources.s_1_3_6_1_2_1_1_1_0
-            Me.GetRawValue(host, objectId, community, timeout, False, True, True, False, MibStatus.ValueState.Unknown)
+            Dim rawValue As String = Me.GetRawValue(host, objectId, community, timeout, False, True, True, False, MibStatus.ValueState.Unknown)
 
-            Return If(objectId <> My.Resources.s_1_3_6_1_2_1_1_1_0, objectId, "")
+            Return If(objectId <> My.Resources.s_1_3_6_1_2_1_1_1_0, rawValue, "")
         Catch
             Return ""
         End Try
@@ -939,7 +940,7 @@ errGetDelim:
                 Case My.Resources.Arabic_ASMO_708
                     Return Encoding.GetEncoding(My.Resources.ENC_708)
                 Case My.Resources.Arabic_Transparent_ASMO
-                    Return Encoding.GetEncoding(My.Resources.ENC_KOI8_U)
+                    Return Encoding.GetEncoding(My.Resources.ENC_720)
                 Case My.Resources.Estonian_C4_ASCII
                     Return Encoding.GetEncoding(My.Resources.ENC_C4_ASCII)
                 Case My.Resources.Hebrew_ISO_8859_8
@@ -951,7 +952,7 @@ errGetDelim:
                 Case My.Resources.Estonian_C4_ISO_8859_13
                     Return Encoding.GetEncoding(My.Resources.ISO_8859_13)
                 Case My.Resources.Hebrew_ISO_8859_8_I
-                    Return Encoding.GetEncoding(My.Resources.ENC_1048)
+                    Return Encoding.GetEncoding(My.Resources.ISO_8859_8_I)
                 Case My.Resources.Estonian_C4_ISO_8859_4
                     Return Encoding.GetEncoding(My.Resources.ISO_8859_4)
                 Case My.Resources.Baltic_Rim_ISO_8859_4
@@ -975,7 +976,7 @@ errGetDelim:
                 Case My.Resources.Europe_HP_PiFont
                     Return Encoding.UTF8
                 Case My.Resources.Cyrillic_ISO_8859_5
-                    Return Encoding.GetEncoding(My.Resources.ENC_708)
+                    Return Encoding.GetEncoding(My.Resources.ISO_8859_5)
                 Case My.Resources.Ukrainian_KOI8_U
                     Return Encoding.GetEncoding(My.Resources.ENC_KOI8_U)
                 Case My.Resources.Kazakh_KZ_1048
@@ -997,7 +998,7 @@ errGetDelim:
                 Case My.Resources.Europe_NatIsoLatin2_Win_Code_Page_1250
                     Return Encoding.GetEncoding(My.Resources.ENC_1250)
                 Case My.Resources.Baltic_Windows_Code_Page_1257
-                    Return Encoding.GetEncoding(My.Resources.ENC_1250)
+                    Return Encoding.GetEncoding(My.Resources.ENC_1257)
                 Case My.Resources.Hungarian_ISO_8859_2
                     Return Encoding.GetEncoding(My.Resources.ISO_8859_2)
                 Case My.Resources.Europe_NatIsoLatin2_Alt

@@ -83,4 +83,21 @@ Public Class SnmpAgentClientTests
         Assert.Equal(MibStatus.ValueState.Unknown, state)
     End Sub
 
+    ''' <summary>GetValue hands back what the agent answered after sysDescr (sysObjectID), not only its OID.</summary>
+    <Fact>
+    Public Sub GetValueReturnsTheFetchedValue()
+        Dim reply As String = Connect(Nothing).GetValue(Printer.Host, "public", Timeout)
+        Assert.EndsWith("1.3.6.1.4.1.8072.3.2.10", reply)
+    End Sub
+
+    ''' <summary>A device's language setting names the code page its text is read with.</summary>
+    <Theory>
+    <InlineData("Cyrillic ISO-8859-5", 28595)>
+    <InlineData("Hebrew ISO-8859-8 I", 38598)>
+    <InlineData("Baltic Windows Code Page 1257", 1257)>
+    Public Sub LanguageSettingPicksItsCodePage(ByVal setting As String, ByVal codePage As Integer)
+        Dim encodings As New SnmpAgentClient.EncodingSettings("", "", setting, "", Nothing, "")
+        Assert.Equal(codePage, encodings("1.3.6.1.2.1.43.11.1.1.6.1.1").CodePage)
+    End Sub
+
 End Class
