@@ -38,4 +38,13 @@ Public Class ScanFileTests
         Assert.Equal("11", CStr(diff.Devices(1).Data("METER_LIFECOUNT").Value))
     End Sub
 
+    ''' <summary>A differential file asked for before any earlier scan sends every device in full.</summary>
+    <Fact>
+    Public Sub FirstDifferentialFileSendsEveryDevice()
+        Dim delta As New DeltaFile("4.0", "4.1", "http://127.0.0.1/PFE_WS/Main.asmx", True)
+        delta.AddScanItem(Reading("0011AABBCC", "1234"))
+        Dim diff As ScanData = ScanData.Deserialize(delta.FileContents(False, "", True))
+        Assert.Equal("1234", CStr(Assert.Single(diff.Devices).Data("METER_LIFECOUNT").Value))
+    End Sub
+
 End Class

@@ -149,7 +149,7 @@ Public Class DeltaFile
 
     Private Sub ConstructDiff()
         ' _contents_Previous stays Nothing until NewScan runs, so a differential request before
-        ' then throws here and falls through to the catch, giving a diff with no devices.
+        ' then treats every current device as new and sends it in full.
         Try
 			' The diff is rebuilt on every call, so calling FileContents more than once never adds
 			' the same device twice.
@@ -160,6 +160,7 @@ Public Class DeltaFile
                 Dim isNewDevice As Boolean = True
                 ' A device counts as unchanged only if some previous device has the same DeviceID
                 ' and equal Data. Any other match leaves it marked new, so it is sent in full.
+                If Not IsNothing(_contents_Previous) Then
                 For Each device_Previous As Device In _contents_Previous.Devices
                     If device_Current.DeviceID = device_Previous.DeviceID Then
                         If device_Current.Data = device_Previous.Data Then
@@ -167,6 +168,7 @@ Public Class DeltaFile
                         End If
                     End If
                 Next
+                End If
 
                 If isNewDevice = True Then
                     _contents_Diff.Devices.Add(device_Current)
