@@ -1,3 +1,4 @@
+Imports System.Text.RegularExpressions
 Imports DalmeBex.DCA.ScanEngine.Common
 Imports DalmeBex.DCA.Transmission
 
@@ -45,6 +46,19 @@ Public Class ScanFileTests
         delta.AddScanItem(Reading("0011AABBCC", "1234"))
         Dim diff As ScanData = ScanData.Deserialize(delta.FileContents(False, "", True))
         Assert.Equal("1234", CStr(Assert.Single(diff.Devices).Data("METER_LIFECOUNT").Value))
+    End Sub
+
+    ''' <summary>A scan file written without indentation reads back with all of its values.</summary>
+    <Fact>
+    Public Sub UnindentedScanFileKeepsEveryValue()
+        Dim delta As New DeltaFile("4.0", "4.1", "http://127.0.0.1/PFE_WS/Main.asmx", True)
+        Dim item As DeviceMetricCollection = Reading("0011AABBCC", "1234")
+        item.Add("METER_COLORCOUNT", CacheEntry.Create(ValueKinds.[Enum].Ok, "56"))
+        delta.AddScanItem(item)
+        Dim text As String = Regex.Replace(delta.FileContents(False, "", False), ">\s+<", "><")
+        Dim device = Assert.Single(ScanData.Deserialize(text).Devices)
+        Assert.Equal("1234", CStr(device.Data("METER_LIFECOUNT").Value))
+        Assert.Equal("56", CStr(device.Data("METER_COLORCOUNT").Value))
     End Sub
 
 End Class

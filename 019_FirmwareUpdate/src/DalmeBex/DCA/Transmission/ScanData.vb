@@ -78,7 +78,8 @@ Namespace DalmeBex.DCA.Transmission
                 newScanItem.Remove("DEVICEID")
                 newDevice.Data = newScanItem
                 Me.Devices.Add(newDevice)
-            Catch
+            Catch ex As Exception
+                Log.Error("There was an error adding a scan item.", ex)
             End Try
         End Sub
 
@@ -217,7 +218,11 @@ Namespace DalmeBex.DCA.Transmission
         End Sub
 
         Public Sub New(ByVal list As IList(Of DeviceMetric))
-            MyBase.New(CType(list, IDictionary(Of String, DeviceMetric2)))
+            MyBase.New()
+            Dim state As ValueStateTypes.[Enum] = 0 'default to indeterminate
+            For Each metric As DeviceMetric In list
+                Me.Add(metric.Name, DeviceMetric2.Create(state, metric.Value))
+            Next
         End Sub
 
         Public Sub New(ByVal dictionary As IDictionary(Of String, DeviceMetric2))
@@ -264,7 +269,9 @@ Namespace DalmeBex.DCA.Transmission
                         'Move the reader to the value element
                         elementReader.ReadToFollowing("Data")
                         'Loop through the elements for this device
-                        While elementReader.Read()
+                        Dim readerAdvanced As Boolean = False
+                        While readerAdvanced OrElse elementReader.Read()
+                            readerAdvanced = False
                             If elementReader.NodeType = XmlNodeType.Element Then
                                 If elementReader.Name = "errors" Then
                                     ' This runs for every <errors> element, so when both WriteXml
@@ -331,6 +338,8 @@ Namespace DalmeBex.DCA.Transmission
                                     Dim name As String = elementReader.GetAttribute("name")
                                     Dim valueStateText As String = elementReader.GetAttribute("valueState")
                                     Dim value As String = elementReader.ReadElementContentAsString()
+                                    ' The reader is already on the node after this item.
+                                    readerAdvanced = True
                                     ' A missing or empty valueState, or one that is not a defined
                                     ' enum number, leaves the state at 0.
                                     Dim state As ValueStateTypes.[Enum] = 0 'default to indeterminate
