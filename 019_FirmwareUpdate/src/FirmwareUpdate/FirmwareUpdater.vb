@@ -185,9 +185,11 @@ Public Class FirmwareUpdater
                             If kvpEntry.Value.Trim <> "" AndAlso sFirmwareVersion.Trim <> "" AndAlso sFirmwareFile.Trim <> "" Then
                                 If Not (sFirmwareVersion > kvpEntry.Value.Trim) Then
                                     status(j) = UpdateStatus.Incompatible
+                                    Exit Select
                                 End If
                             Else
                                 status(j) = UpdateStatus.Skipped
+                                Exit Select
                             End If
 
                             Dim sFirmwareFileName As String = AppPaths.DCADirectory() & ResourceStrings.GetResourceString(195) & IO.Path.GetFileName(sFirmwareFile.Trim)
@@ -283,8 +285,12 @@ Public Class FirmwareUpdater
         Catch ex As Exception
             Return TransferResult.Failed
         Finally
-            deviceSocket.Close()
-            fsFirmware.Close()
+            If Not IsNothing(deviceSocket) Then
+                deviceSocket.Close()
+            End If
+            If Not IsNothing(fsFirmware) Then
+                fsFirmware.Close()
+            End If
         End Try
 
     End Function
@@ -337,13 +343,17 @@ Public Class FirmwareUpdater
             reqstrm.Close()
 
             Dim ftpResponse As System.Net.FtpWebResponse = ftpRequest.GetResponse
-            If ftpResponse.StatusCode = System.Net.FtpStatusCode.ClosingData _
-                    Or ftpResponse.StatusCode = System.Net.FtpStatusCode.CommandOK _
-                    Or ftpResponse.StatusCode = System.Net.FtpStatusCode.FileActionOK Then
-                Return TransferResult.Succeeded
-            Else
-                Return TransferResult.Failed
-            End If
+            Try
+                If ftpResponse.StatusCode = System.Net.FtpStatusCode.ClosingData _
+                        Or ftpResponse.StatusCode = System.Net.FtpStatusCode.CommandOK _
+                        Or ftpResponse.StatusCode = System.Net.FtpStatusCode.FileActionOK Then
+                    Return TransferResult.Succeeded
+                Else
+                    Return TransferResult.Failed
+                End If
+            Finally
+                ftpResponse.Close()
+            End Try
         Catch ex As Exception
             Return TransferResult.Failed
         End Try
@@ -396,8 +406,14 @@ Public Class FirmwareUpdater
 
         Catch ex As Exception
             ReDim status(0)
-            status(0) = UpdateStatus.Incompatible
+            status(0) = UpdateStatus.Failed
         End Try
+
+        For i As Integer = 0 To status.Length - 1
+            If status(i) = UpdateStatus.Skipped Then
+                status(i) = UpdateStatus.Incompatible
+            End If
+        Next
 
         Return CType(CObj(status), TransferResult())
     End Function
