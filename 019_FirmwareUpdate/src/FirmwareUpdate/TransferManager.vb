@@ -54,7 +54,11 @@ Public Class TransferManager
             ' The server is probed once per instance, and every upload from this instance uses
             ' that answer.
             Me.canUploadDetailed = SupportsDetailedUpload()
-        Catch
+        Catch ex As Exception
+            log.Error("The pending transmission files could not be prepared.", ex)
+            If Me.filePaths Is Nothing Then
+                Me.filePaths = New String() {}
+            End If
         End Try
     End Sub
 
@@ -157,7 +161,9 @@ Public Class TransferManager
                     service.GetConfig(settings.InstanceID, localConfig)
 
                 ' A failed fetch leaves ranges_updated False, so scan ranges are deferred below.
-                If result Is Nothing OrElse Not result.Success Then
+                If result Is Nothing Then
+                    Throw New Exception("The configuration service returned no result.")
+                ElseIf Not result.Success Then
                     Throw New Exception(String.Format(ResourceStrings.GetResourceString(1628), _
                                    result.ErrorCode, result.ErrorMessage))
                 ElseIf result.Result Is Nothing Then
