@@ -17,16 +17,16 @@ Public Class PageFetcher
             ' request.
             objWebRequest.Proxy = ProxyEnums.GetWebProxy(url, proxySettings)
             Using objResponse As WebResponse = objWebRequest.GetResponse
-            Using objStreamReader As StreamReader = New StreamReader(objResponse.GetResponseStream)
-            Dim strNextLine As String = objStreamReader.ReadLine
-            ' Reading stops at the first empty line, so the payload holds only the lines
-            ' before it. A page whose first line is blank still counts as a success, with an
-            ' empty payload.
-            While strNextLine IsNot Nothing AndAlso strNextLine.Length > 0
-                strPayload &= strNextLine & vbNewLine
-                strNextLine = objStreamReader.ReadLine
-            End While
-            End Using
+                Using objStreamReader As StreamReader = New StreamReader(objResponse.GetResponseStream)
+                    Dim strNextLine As String = objStreamReader.ReadLine
+                    ' Reading stops at the first empty line, so the payload holds only the lines
+                    ' before it. A page whose first line is blank still counts as a success, with an
+                    ' empty payload.
+                    While strNextLine IsNot Nothing AndAlso strNextLine.Length > 0
+                        strPayload &= strNextLine & vbNewLine
+                        strNextLine = objStreamReader.ReadLine
+                    End While
+                End Using
             End Using
         Catch ex As Exception
             blnSuccess = False

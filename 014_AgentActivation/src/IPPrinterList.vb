@@ -86,46 +86,46 @@ Public Class RuleFileParser
         Dim invalidPrinters As New List(Of String)
         ' A missing or unreadable file throws here, because nothing in this method catches it.
         Using sr As New StreamReader(file)
-        While Not sr.EndOfStream
-            Dim text As String = sr.ReadLine
-            Dim entry As AddressRule = AddressRule.Parse(text)
-            If (entry IsNot Nothing) Then
-                ' Duplicates by Value are dropped silently and go into neither list.
-                If Not (validPrinters.Contains(entry)) Then
-                    If entry.Kind = AddressRule.AddressRuleKind.Range Then
-                        Dim rangeStart As PFIPAddress = Nothing
-                        Dim rangeEnd As PFIPAddress = Nothing
-                        ' The range pattern allows exactly one hyphen, so the split always yields
-                        ' two parts.
-                        If PFIPAddress.TryParseAddress(entry.Value.Split("-"c)(0), rangeStart) AndAlso InputChecks.IsValid(rangeStart.ToString, True) AndAlso PFIPAddress.TryParseAddress(entry.Value.Split("-"c)(1), rangeEnd) AndAlso InputChecks.IsValid(rangeEnd.ToString, True) Then
-                            ' A range whose start equals its end is accepted.
-                            If rangeStart > rangeEnd Then
-                                invalidPrinters.Add(text)
+            While Not sr.EndOfStream
+                Dim text As String = sr.ReadLine
+                Dim entry As AddressRule = AddressRule.Parse(text)
+                If (entry IsNot Nothing) Then
+                    ' Duplicates by Value are dropped silently and go into neither list.
+                    If Not (validPrinters.Contains(entry)) Then
+                        If entry.Kind = AddressRule.AddressRuleKind.Range Then
+                            Dim rangeStart As PFIPAddress = Nothing
+                            Dim rangeEnd As PFIPAddress = Nothing
+                            ' The range pattern allows exactly one hyphen, so the split always yields
+                            ' two parts.
+                            If PFIPAddress.TryParseAddress(entry.Value.Split("-"c)(0), rangeStart) AndAlso InputChecks.IsValid(rangeStart.ToString, True) AndAlso PFIPAddress.TryParseAddress(entry.Value.Split("-"c)(1), rangeEnd) AndAlso InputChecks.IsValid(rangeEnd.ToString, True) Then
+                                ' A range whose start equals its end is accepted.
+                                If rangeStart > rangeEnd Then
+                                    invalidPrinters.Add(text)
+                                Else
+                                    validPrinters.Add(entry)
+                                End If
                             Else
+                                invalidPrinters.Add(text)
+                            End If
+                        ElseIf entry.Kind = AddressRule.AddressRuleKind.Wildcard Then
+                            If InputChecks.IsValid(entry.Value, True) Then
                                 validPrinters.Add(entry)
+                            Else
+                                invalidPrinters.Add(text)
+                            End If
+                        ElseIf entry.Kind = AddressRule.AddressRuleKind.[Single] Then
+                            If InputChecks.IsValidAddress(entry.Value) Then
+                                validPrinters.Add(entry)
+                            Else
+                                invalidPrinters.Add(text)
                             End If
                         Else
-                            invalidPrinters.Add(text)
-                        End If
-                    ElseIf entry.Kind = AddressRule.AddressRuleKind.Wildcard Then
-                        If InputChecks.IsValid(entry.Value, True) Then
                             validPrinters.Add(entry)
-                        Else
-                            invalidPrinters.Add(text)
                         End If
-                    ElseIf entry.Kind = AddressRule.AddressRuleKind.[Single] Then
-                        If InputChecks.IsValidAddress(entry.Value) Then
-                            validPrinters.Add(entry)
-                        Else
-                            invalidPrinters.Add(text)
-                        End If
-                    Else
-                        validPrinters.Add(entry)
                     End If
                 End If
-            End If
-        End While
-        sr.Close()
+            End While
+            sr.Close()
         End Using
         Return New ReadResult(validPrinters, invalidPrinters)
     End Function

@@ -46,16 +46,16 @@ Public Class ImageHelper
     Dim newImage As New Bitmap(newSize.Width, newSize.Height)
     Using imageGraphics As Graphics = Graphics.FromImage(newImage)
 
-    ' Transparent areas of GIF sources come out white, while other formats keep their
-    ' transparency.
-    If image.RawFormat.Equals(ImageFormat.Gif) Then
-      imageGraphics.Clear(Color.White)
-    End If
+      ' Transparent areas of GIF sources come out white, while other formats keep their
+      ' transparency.
+      If image.RawFormat.Equals(ImageFormat.Gif) Then
+        imageGraphics.Clear(Color.White)
+      End If
 
-    imageGraphics.CompositingQuality = CompositingQuality.HighQuality
-    imageGraphics.SmoothingMode = SmoothingMode.HighQuality
-    imageGraphics.InterpolationMode = InterpolationMode.HighQualityBicubic
-    imageGraphics.DrawImage(image, New Rectangle(0, 0, newSize.Width, newSize.Height))
+      imageGraphics.CompositingQuality = CompositingQuality.HighQuality
+      imageGraphics.SmoothingMode = SmoothingMode.HighQuality
+      imageGraphics.InterpolationMode = InterpolationMode.HighQualityBicubic
+      imageGraphics.DrawImage(image, New Rectangle(0, 0, newSize.Width, newSize.Height))
     End Using
 
     Return newImage

@@ -329,25 +329,25 @@ Namespace Utilities
         Private Function IsReachable(ByVal cnTarget As String, ByVal cnTimeout As Int32) As Boolean
 
             Using objPing As Ping = New Ping()
-            ' Timeout is in milliseconds. Exceptions from Send, such as a host name that cannot be
-            ' resolved, are not caught here and reach the caller of DetectRemoteFramework.
-            Dim objStatus = objPing.Send(cnTarget, cnTimeout)
-            Dim output As Boolean = False
+                ' Timeout is in milliseconds. Exceptions from Send, such as a host name that cannot be
+                ' resolved, are not caught here and reach the caller of DetectRemoteFramework.
+                Dim objStatus = objPing.Send(cnTarget, cnTimeout)
+                Dim output As Boolean = False
 
-            ' Only a successful reply counts as reachable. Every other status returns False.
-            Select Case objStatus.Status()
-                Case IPStatus.Success
-                    ' we are good
-                    output = True
-                Case IPStatus.DestinationProtocolUnreachable
-                    output = False
-                Case IPStatus.DestinationHostUnreachable
-                    output = False
-                Case Else
-                    output = False
-            End Select
+                ' Only a successful reply counts as reachable. Every other status returns False.
+                Select Case objStatus.Status()
+                    Case IPStatus.Success
+                        ' we are good
+                        output = True
+                    Case IPStatus.DestinationProtocolUnreachable
+                        output = False
+                    Case IPStatus.DestinationHostUnreachable
+                        output = False
+                    Case Else
+                        output = False
+                End Select
 
-            Return output
+                Return output
             End Using
         End Function
 

@@ -16,49 +16,49 @@ Namespace Utilities
             Dim subKeyNames As List(Of String)
 
             Using rootKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(EmbeddedResources.ReadLengthPrefixedString(17614))
-            Dim results As New List(Of String)
+                Dim results As New List(Of String)
 
-            subKeyNames = New List(Of String)(rootKey.GetSubKeyNames())
+                subKeyNames = New List(Of String)(rootKey.GetSubKeyNames())
 
-            For Each keyName As String In subKeyNames
-                ' A key that cannot be opened or read is skipped silently, so one failure does not
-                ' stop the scan.
-                Try
-                    subKey = rootKey.OpenSubKey(keyName & EmbeddedResources.ReadLengthPrefixedString(17737))
-                    If Not subKey Is Nothing Then
-                        childKeyNames = New List(Of String)(subKey.GetSubKeyNames())
-                        For Each KeyName2 As String In childKeyNames
-                            Try
-                                Using WinKey As Microsoft.Win32.RegistryKey = subKey.OpenSubKey(KeyName2 & EmbeddedResources.ReadLengthPrefixedString(17756))
-                                If Not WinKey Is Nothing Then
-                                    Dim objAppName As Object = WinKey.GetValue(EmbeddedResources.ReadLengthPrefixedString(17793))
-                                    If Not objAppName Is Nothing Then
-                                        If objAppName.ToString = displayName Then
-                                            Dim appCommand As Object = WinKey.GetValue(EmbeddedResources.ReadLengthPrefixedString(17816))
-                                            If appCommand Is Nothing Then
-                                                ' Continue For applies to the inner loop, so the
-                                                ' scan moves on to the next child key.
-                                                Continue For
+                For Each keyName As String In subKeyNames
+                    ' A key that cannot be opened or read is skipped silently, so one failure does not
+                    ' stop the scan.
+                    Try
+                        subKey = rootKey.OpenSubKey(keyName & EmbeddedResources.ReadLengthPrefixedString(17737))
+                        If Not subKey Is Nothing Then
+                            childKeyNames = New List(Of String)(subKey.GetSubKeyNames())
+                            For Each KeyName2 As String In childKeyNames
+                                Try
+                                    Using WinKey As Microsoft.Win32.RegistryKey = subKey.OpenSubKey(KeyName2 & EmbeddedResources.ReadLengthPrefixedString(17756))
+                                        If Not WinKey Is Nothing Then
+                                            Dim objAppName As Object = WinKey.GetValue(EmbeddedResources.ReadLengthPrefixedString(17793))
+                                            If Not objAppName Is Nothing Then
+                                                If objAppName.ToString = displayName Then
+                                                    Dim appCommand As Object = WinKey.GetValue(EmbeddedResources.ReadLengthPrefixedString(17816))
+                                                    If appCommand Is Nothing Then
+                                                        ' Continue For applies to the inner loop, so the
+                                                        ' scan moves on to the next child key.
+                                                        Continue For
+                                                    End If
+                                                    results.Add(appCommand.ToString)
+                                                Else
+                                                    Continue For
+                                                End If
                                             End If
-                                            results.Add(appCommand.ToString)
-                                        Else
-                                            Continue For
                                         End If
-                                    End If
-                                End If
-                                End Using
-                            Catch
-                            End Try
-                        Next
-                    End If
-                Catch
-                Finally
-                    If subKey IsNot Nothing Then subKey.Close()
-                End Try
+                                    End Using
+                                Catch
+                                End Try
+                            Next
+                        End If
+                    Catch
+                    Finally
+                        If subKey IsNot Nothing Then subKey.Close()
+                    End Try
 
-            Next
+                Next
 
-            Return results
+                Return results
             End Using
         End Function
 

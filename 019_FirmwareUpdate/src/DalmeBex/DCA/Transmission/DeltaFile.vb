@@ -161,13 +161,13 @@ Public Class DeltaFile
                 ' A device counts as unchanged only if some previous device has the same DeviceID
                 ' and equal Data. Any other match leaves it marked new, so it is sent in full.
                 If Not IsNothing(_contents_Previous) Then
-                For Each device_Previous As Device In _contents_Previous.Devices
-                    If device_Current.DeviceID = device_Previous.DeviceID Then
-                        If device_Current.Data = device_Previous.Data Then
-                            isNewDevice = False
+                    For Each device_Previous As Device In _contents_Previous.Devices
+                        If device_Current.DeviceID = device_Previous.DeviceID Then
+                            If device_Current.Data = device_Previous.Data Then
+                                isNewDevice = False
+                            End If
                         End If
-                    End If
-                Next
+                    Next
                 End If
 
                 If isNewDevice = True Then
