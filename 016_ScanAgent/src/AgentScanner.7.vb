@@ -328,17 +328,17 @@ Partial Public Class AgentScanner
                 Return
             End If
             ' The same timeout, in milliseconds, bounds both the lookup and the wait for it.
-            Dim asyncResult As IAsyncResult = resolver.BeginInvoke(agent.RequestText, timeout, Nothing, resolver)
+            Dim asyncResult As IAsyncResult = resolver.BeginInvoke(agent.RequestText, timeout, Nothing, Nothing)
             ' If the lookup does not finish in time, the hostname is set to empty instead of
             ' blocking the scan. Exceptions also leave it empty.
             If asyncResult.AsyncWaitHandle.WaitOne(timeout, False) Then
                 If _cancelled Then
-                    EndResolve(asyncResult, False)
+                    EndQuietly(asyncResult, AddressOf resolver.EndInvoke)
                     Return
                 End If
                 agent.Hostname2 = resolver.EndInvoke(asyncResult)
             Else
-                ThreadPool.RegisterWaitForSingleObject(asyncResult.AsyncWaitHandle, AddressOf EndResolve, asyncResult, -1, True)
+                EndWhenDone(asyncResult, AddressOf resolver.EndInvoke)
                 agent.Hostname2 = ""
             End If
         Catch ex As Exception
@@ -346,13 +346,23 @@ Partial Public Class AgentScanner
         End Try
     End Sub
 
-    Private Shared Sub EndResolve(ByVal state As Object, ByVal timedOut As Boolean)
-        Dim asyncResult As IAsyncResult = DirectCast(state, IAsyncResult)
+    ''' <summary>
+    ''' Ends an asynchronous call whose result is no longer wanted, ignoring its error, and
+    ''' releases its wait handle.
+    ''' </summary>
+    Private Shared Sub EndQuietly(ByVal asyncResult As IAsyncResult, ByVal endCall As Action(Of IAsyncResult))
         Try
-            DirectCast(asyncResult.AsyncState, IpResolver).EndInvoke(asyncResult)
+            endCall(asyncResult)
         Catch
         End Try
         asyncResult.AsyncWaitHandle.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Ends, once it finishes, a call that outlived the wait for it.
+    ''' </summary>
+    Private Shared Sub EndWhenDone(ByVal asyncResult As IAsyncResult, ByVal endCall As Action(Of IAsyncResult))
+        ThreadPool.RegisterWaitForSingleObject(asyncResult.AsyncWaitHandle, Sub(state As Object, timedOut As Boolean) EndQuietly(asyncResult, endCall), Nothing, -1, True)
     End Sub
 
 End Class

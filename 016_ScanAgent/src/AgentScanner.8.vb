@@ -87,13 +87,7 @@ End Class
 
                 info.Result = frameworkResult
             Else
-                ThreadPool.RegisterWaitForSingleObject(asyncResult.AsyncWaitHandle, Sub(state As Object, timedOut As Boolean)
-                                                                                         Try
-                                                                                             provider.EndInvoke(asyncResult)
-                                                                                         Catch ex As Exception
-                                                                                         End Try
-                                                                                         asyncResult.AsyncWaitHandle.Close()
-                                                                                     End Sub, Nothing, -1, True)
+                EndWhenDone(asyncResult, AddressOf provider.EndInvoke)
             End If
         Catch ex As Exception
 
@@ -108,22 +102,13 @@ End Class
             Dim asyncResult As IAsyncResult = scanDelegate.BeginInvoke(info.RequestText, timeout, accountInfo.UserName, accountInfo.Password, accountInfo.Domain, Nothing, Nothing)
             If asyncResult.AsyncWaitHandle.WaitOne(timeout, False) Then
                 If _cancelled Then
-                    Try
-                        scanDelegate.EndInvoke(asyncResult)
-                    Catch ex As Exception
-                    End Try
+                    EndQuietly(asyncResult, AddressOf scanDelegate.EndInvoke)
                     Exit Sub
                 End If
 
                 info.Device = scanDelegate.EndInvoke(asyncResult)
             Else
-                ThreadPool.RegisterWaitForSingleObject(asyncResult.AsyncWaitHandle, Sub(state As Object, timedOut As Boolean)
-                                                                                         Try
-                                                                                             scanDelegate.EndInvoke(asyncResult)
-                                                                                         Catch ex As Exception
-                                                                                         End Try
-                                                                                         asyncResult.AsyncWaitHandle.Close()
-                                                                                     End Sub, Nothing, -1, True)
+                EndWhenDone(asyncResult, AddressOf scanDelegate.EndInvoke)
                 ' On timeout the existing Device is kept but its Details are cleared. Any
                 ' exception, including a Nothing accountInfo, leaves Device as Nothing.
                 If info.Device IsNot Nothing Then
