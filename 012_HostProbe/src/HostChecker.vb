@@ -181,7 +181,6 @@ Public Class HostChecker
             End If
 
             result.Details = subrk.GetValue(ResourceStrings.ResolveString(810))
-            subrk.Close()
 
             ' Set only after both reads succeed. An exception after the first read leaves
             ' ComputerName filled while Outcome stays Unknown.

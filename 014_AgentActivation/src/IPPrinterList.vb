@@ -125,7 +125,6 @@ Public Class RuleFileParser
                     End If
                 End If
             End While
-            sr.Close()
         End Using
         Return New ReadResult(validPrinters, invalidPrinters)
     End Function
