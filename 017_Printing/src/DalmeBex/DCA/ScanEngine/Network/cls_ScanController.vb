@@ -858,8 +858,9 @@ Namespace Global.DalmeBex.DCA.ScanEngine.Network
                 Thread.Sleep(1)
             Next
 
-            ' Blocks until every queued item has signaled, in queue order, or the scan is stopped. This runs on the
-            ' background thread started by StartScan, so the caller is not blocked.
+            ' Blocks until every queued item has signaled, in queue order, or the scan is
+            ' stopped. This runs on the background thread started by StartScan, so the caller is
+            ' not blocked.
             For Each doneState As WorkState In states
                 Do Until doneState._doneEvent.WaitOne(100) OrElse _blnStopScan
                 Loop
