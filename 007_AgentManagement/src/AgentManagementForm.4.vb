@@ -151,7 +151,7 @@ Partial Public Class AgentManagementForm
         Else
             If Not data Is Nothing Then
                 If Not String.IsNullOrEmpty(data.LogContents) Then
-                    Dim logPath As String = Path.Combine(Path.GetTempPath(), Path.GetFileName(data.FileName))
+                    Dim logPath As String = Path.Combine(Path.GetTempPath(), Path.ChangeExtension(Path.GetFileName(data.FileName), ".txt"))
                     Dim sw As StreamWriter
 
                     If Not File.Exists(logPath) Then
