@@ -37,6 +37,33 @@ Public Class SerializationTests
         Assert.Throws(Of PackageException)(Function() Package.TryDeserializeFromXml("", read))
     End Sub
 
+    ''' <summary>
+    ''' A package goes to base64 and back as its own type with its values; a base64 graph of any
+    ''' other type is refused before it is built.
+    ''' </summary>
+    <Fact>
+    Public Sub PackageBase64RoundTripBuildsOnlyPackageTypes()
+        Dim mapping As New ServiceBridgeMappingItem() With {.LocalPort = 5900, .Host = "127.0.0.1", .RemotePort = 5901}
+        Dim read As Package = Nothing
+        Assert.True(Package.TryDeserializeFromBase64(New ServiceBridgeCreateSessionRequest(New List(Of ServiceBridgeMappingItem) From {mapping}, IPAddress.Loopback).SerializeToBase64(), read))
+        Assert.Equal(5901, Assert.IsType(Of ServiceBridgeCreateSessionRequest)(read).Mapping(0).RemotePort)
+
+        Dim other As New IO.MemoryStream()
+        Call New Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(other, New ForeignGraph())
+        ForeignGraph.Built = False
+        Assert.Throws(Of PackageException)(Function() Package.TryDeserializeFromBase64(Convert.ToBase64String(other.ToArray()), read))
+        Assert.False(ForeignGraph.Built)
+    End Sub
+
+    <Serializable>
+    Private Class ForeignGraph
+        Public Shared Built As Boolean
+        <Runtime.Serialization.OnDeserialized>
+        Private Sub OnBuilt(ByVal context As Runtime.Serialization.StreamingContext)
+            Built = True
+        End Sub
+    End Class
+
     ''' <summary>The server side answers a Void request with a Void response; other request types are refused.</summary>
     <Fact>
     Public Sub WebServiceAnswersVoid()

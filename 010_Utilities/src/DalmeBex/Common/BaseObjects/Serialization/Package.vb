@@ -178,6 +178,7 @@ Namespace DalmeBex.Common.BaseObjects.Serialization
                 End If
 
                 Dim deserializer As System.Runtime.Serialization.IFormatter = New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
+                deserializer.Binder = New PackageBinder()
                 Dim ms As New System.IO.MemoryStream(System.Convert.FromBase64String(inString))
 
                 outPackage = CType(deserializer.Deserialize(ms), Package)
@@ -192,6 +193,35 @@ Namespace DalmeBex.Common.BaseObjects.Serialization
         End Function
 
 #End Region
+
+        ''' <summary>
+        ''' Lets the binary formatter build only the types a package is made of: this library's
+        ''' own, and the base values and generic collections that they hold.
+        ''' </summary>
+        Private Class PackageBinder
+            Inherits System.Runtime.Serialization.SerializationBinder
+
+            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+                Dim result As Type = Type.GetType(typeName & ", " & assemblyName, True)
+                If Not IsPackageType(result) Then
+                    Throw New System.Runtime.Serialization.SerializationException(result.FullName)
+                End If
+                Return result
+            End Function
+
+            Private Shared Function IsPackageType(ByVal t As Type) As Boolean
+                If t.IsArray Then Return IsPackageType(t.GetElementType())
+                If t.IsGenericType Then
+                    For Each argument As Type In t.GetGenericArguments()
+                        If Not IsPackageType(argument) Then Return False
+                    Next
+                End If
+                If t.Assembly Is GetType(Package).Assembly Then Return True
+                If t.Assembly IsNot GetType(Object).Assembly Then Return False
+                Return t.IsPrimitive OrElse t.IsEnum OrElse t.Namespace = GetType(List(Of )).Namespace OrElse _
+                    Array.IndexOf(New Type() {GetType(Object), GetType(String), GetType(Date), GetType(Decimal), GetType(Guid), GetType(TimeSpan)}, t) >= 0
+            End Function
+        End Class
 
     End Class
 
