@@ -171,6 +171,7 @@ Partial Public Class PrintAgentService
 
             If Not pendingMethods Is Nothing Then
                 If pendingMethods.Count > 0 Then
+                    jobInfo = ProbePrinter(String.Join("", pendingMethods.ToArray()), result.Address, timeout, printerName).Key
                     If Not String.IsNullOrEmpty(jobInfo) Then
                         result.Replies.AddRange( _
                           jobInfo.Split(New Char() {Chr(12)}))
