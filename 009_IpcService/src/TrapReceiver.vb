@@ -131,7 +131,11 @@ Public Class TrapReceiver
         If trapSocket IsNot Nothing AndAlso received > 0 Then
             ' Decode before restarting the read, because BeginReceive replaces buffer and
             ' remoteEndPoint, which ProcessPacket reads.
-            Me.ProcessPacket(SnmpPacket.GetProtocolVersion(buffer, received), received)
+            Try
+                Me.ProcessPacket(SnmpPacket.GetProtocolVersion(buffer, received), received)
+            Catch ex As Exception
+                log.WriteError(Resources.GetString(9291) & ex.Message)
+            End Try
             'And start a new asynchronous read
             Me.BeginReceive()
         End If
