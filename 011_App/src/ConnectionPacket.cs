@@ -389,7 +389,7 @@ namespace App
 
 
 		/// <summary>
-		/// Parses ports from bitmap. List of ports (least significant bit first)
+		/// Parses ports from bitmap. The first bit (most significant bit of the first byte) is port 0
 		/// </summary>
 		/// <param name="portBitmap"></param>
 		/// <returns></returns>
@@ -405,10 +405,7 @@ namespace App
 				// x only counts eight passes, 7 down to 0, and stops when the byte wraps to 0xff.
 				for(byte x=7;x!=0xff;x--,j++)
 				{
-					int port = i*8 + j + 1;
-					// The shift happens before the test, so the first test sees bit 6 of the
-					// original byte, not bit 7.
-					bitmap <<= 1;
+					int port = i*8 + j;
 
 					if((bitmap&0x80)==0x80)
 					{
@@ -417,6 +414,8 @@ namespace App
 						intPorts[ports]=(Int16)port;
 						ports++;
 					}
+					// The shift comes after the test, so the first test sees bit 7 of the byte.
+					bitmap <<= 1;
 				}
 			}
 
