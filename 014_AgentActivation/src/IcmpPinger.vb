@@ -92,8 +92,9 @@ Public Class IcmpPinger
         'Initialise Socket
         Dim icmpSocket As New Socket(AddressFamily.InterNetwork, SocketType.Raw, ProtocolType.Icmp)
         icmpSocket.Blocking = False
-        ' Cleared before sending so only a reply to this request can release the wait below.
-        ReplyEvent.Reset()
+        ' A new event for each request, as the last one was closed; only a reply to this request
+        ' can release the wait below.
+        ReplyEvent = New System.Threading.ManualResetEvent(False)
 
         Dim state As New ReceiveState
 
