@@ -248,7 +248,7 @@ Partial Public Class PrinterFirmwareUpdater
     Private Function UploadFileToPrinter(ByVal filePath As String) As UpdateResult
 
         Try
-            Dim uploadUrl As String = "ftp://" + printerAddress.ToString + ":161"
+            Dim uploadUrl As String = "ftp://" + printerAddress.ToString + ":21"
 
             Dim isPassive As Boolean = True
 
@@ -259,12 +259,12 @@ Partial Public Class PrinterFirmwareUpdater
                     uploadUrl += "/port1/" + IO.Path.GetFileName(filePath.Trim())
                     isPassive = False
                 Else
-                    uploadUrl += IO.Path.GetFileName(filePath.Trim())
+                    uploadUrl += "/" + IO.Path.GetFileName(filePath.Trim())
                 End If
 
             ElseIf (protocol.Trim().ToUpper() = "HTTP") Then
 
-                uploadUrl += IO.Path.GetFileName(filePath.Trim())
+                uploadUrl += "/" + IO.Path.GetFileName(filePath.Trim())
             End If
 
             Dim ftpwr As FtpWebRequest = CType(Net.WebRequest.Create(uploadUrl), FtpWebRequest)
@@ -333,6 +333,8 @@ Partial Public Class PrinterFirmwareUpdater
                         Case "FTP"
                             If entry.Key.ToUpper().Trim = "LEXMARK" Or entry.Key.ToUpper().Trim = "QMS" Then
                                 results(i) = SendFileToPrinter(entry.Value.Trim)
+                            ElseIf entry.Key.ToUpper().Trim = "HP" Then
+                                results(i) = UploadFileToPrinter(entry.Value)
                             Else
                                 results(i) = ItemResult.Skipped
                             End If
