@@ -164,6 +164,7 @@ Partial Public Class AgentScanner : Implements IDisposable
         Dim v3 As Object = Nothing
         If values.ContainsKey(StringTable.GetString(8354)) Then
             v3 = JoinValues(values(StringTable.GetString(8354)), False, False)
+            If String.IsNullOrEmpty(CStr(v3)) Then v3 = Nothing
             ' Like the key above, this one is always consumed here, whether or not the summary is
             ' produced.
             values.Remove(StringTable.GetString(8354))
