@@ -135,9 +135,13 @@ Public Class PaperCountReader
                     result = StringTable.GetString(24210) & StrConv(System.Enum.GetName(GetType(UnitsTC), unit), VbStrConv.ProperCase) & StringTable.GetString(23674)
                 End If
             Case countType = paperGeneralCountType.copyColor
-                ' The unit is ignored here, so two copyColor rows with different units give
-                ' the same key and the second one fails on Add in the constructor.
-                result = StringTable.GetString(8371)
+                ' Only sides has a copyColor key; any other unit is unmapped and gets the
+                ' constructor's warning.
+                If unit = UnitsTC.sides Then
+                    result = StringTable.GetString(8371)
+                Else
+                    result = Nothing
+                End If
             Case countType = paperGeneralCountType.faxTotal
                 If unit = UnitsTC.sides Then
                     result = StringTable.GetString(24233)
