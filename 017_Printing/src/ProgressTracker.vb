@@ -97,12 +97,10 @@ Public Class ProgressTracker
         Current = count
 
         Dim analogPage As Boolean
-        ' Total holds the previous value here, so an Option19 tracker already at 100 takes
-        ' totalValue.
         If State <> ParameterMap.ParameterKind.Option19 Then
             analogPage = False
-        ElseIf Total IsNot Nothing Then
-            analogPage = (Not (Total = 100))
+        ElseIf totalValue IsNot Nothing Then
+            analogPage = (Not (totalValue = 100))
         Else
             analogPage = True
         End If

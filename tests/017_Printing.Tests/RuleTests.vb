@@ -11,6 +11,15 @@ Public Class RuleTests
         Assert.Equal(expected, New PackedCounts(packed, hasMarker).Counts("0A"))
     End Sub
 
+    ''' <summary>An analog (Option19) level stays out of 100 when it is updated.</summary>
+    <Fact>
+    Public Sub ProgressTracker_AnalogLevelStaysOutOf100()
+        Dim tracker As New ProgressTracker("Toner", 40, 80, ParameterMap.ParameterKind.Option19)
+        tracker.Update(30, 80, Nothing)
+        Assert.Equal(100, tracker.Total)
+        Assert.Equal(30.0, tracker.Percent)
+    End Sub
+
     <Fact>
     Public Sub PackedCounts_NeedsTheTerminator()
         Assert.Empty(New PackedCounts("0A02012C", False).Counts)
