@@ -72,7 +72,7 @@ Partial Public Class ReportBuilder2
 
     ''' <summary>The vendor's combined and indexed values (ReportLoader).</summary>
     Private Function GetOwnVendorXML(ByVal ipAddress As String, ByVal community As String, ByVal port As Integer) As String
-        Return FormatPairs(New ReportLoader(community, ipAddress, port, Parser).Cache)
+        Return FormatPairs(New ReportLoader(ipAddress, community, port, Parser).Cache)
     End Function
 
     ''' <summary>The summary of the device's XML status page, read over HTTP.</summary>
