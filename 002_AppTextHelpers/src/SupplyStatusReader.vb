@@ -123,9 +123,10 @@ Public Class SupplyStatusReader
                         Me.AddValue(Me._computedValues, config, kvp.Key, kvp.Value)
                     Next
 
-                    ' A non-numeric stored value makes CDbl throw inside the Sum functions.
-                    ' That aborts the whole parse, so nothing reaches _values. Each total is
-                    ' only written when at least one of its source keys exists.
+                    ' A non-numeric count makes CDbl throw inside the Sum functions. That aborts
+                    ' the whole parse, so nothing reaches _values; the Sum functions pass over
+                    ' a supply description that is no number. Each total is only written when
+                    ' at least one of its source keys exists.
                     Dim cyan As Integer? = Me.SumCyanCount(Me._computedValues)
                     If (cyan.HasValue) Then
                         If Not (Me._computedValues.ContainsKey("CYAN")) Then Me._computedValues.Add("CYAN", New List(Of String))
@@ -564,7 +565,7 @@ Public Class SupplyStatusReader
             End If
         End If
         If (counts.ContainsKey(".1.1.3.1")) Then
-            If (Not counts(".1.1.3.1") Is Nothing) Then
+            If (Not counts(".1.1.3.1") Is Nothing) AndAlso IsNumeric(counts(".1.1.3.1")(0)) Then
                 If (Not magenta.HasValue) Then
                     magenta = 0
                 End If
@@ -599,7 +600,7 @@ Public Class SupplyStatusReader
         Dim black As Integer?
         ' These are the same rules as SumCyanCount, over five keys.
         If (counts.ContainsKey(".1.2.3.1")) Then
-            If (Not counts(".1.2.3.1") Is Nothing) Then
+            If (Not counts(".1.2.3.1") Is Nothing) AndAlso IsNumeric(counts(".1.2.3.1")(0)) Then
                 If (Not black.HasValue) Then
                     black = 0
                 End If
@@ -623,7 +624,7 @@ Public Class SupplyStatusReader
             End If
         End If
         If (counts.ContainsKey(".1.3.3.1")) Then
-            If (Not counts(".1.3.3.1") Is Nothing) Then
+            If (Not counts(".1.3.3.1") Is Nothing) AndAlso IsNumeric(counts(".1.3.3.1")(0)) Then
                 If (Not black.HasValue) Then
                     black = 0
                 End If

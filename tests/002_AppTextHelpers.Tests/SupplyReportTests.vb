@@ -27,6 +27,14 @@ Public Class SupplyReportTests
         Assert.False(values.ContainsKey("MAGENTA"))
     End Sub
 
+    ''' <summary>A supply's description is text: it is kept, and is no count to add up.</summary>
+    <Fact>
+    Public Sub SupplyDescriptionIsKeptAndNotCounted()
+        Dim values = New SupplyStatusReader().ParseSupplyText(Report("<Supplies_Description_CYAN>Cyan Cartridge</Supplies_Description_CYAN>"))
+        Assert.Equal("Cyan Cartridge", values(".1.1.3.1")(0))
+        Assert.False(values.ContainsKey("MAGENTA"))
+    End Sub
+
     ''' <summary>Text that is no XML, or a count that is no number, gives no values at all.</summary>
     <Fact>
     Public Sub BadReportsGiveNoValues()
