@@ -24,7 +24,7 @@ Public Class IcmpPinger
     Private dataSize As Byte
     Private timeout As Integer
     Private localHostEntry As IPHostEntry
-    Protected ReplyEvent As New System.Threading.ManualResetEvent(False)
+    Protected ReplyEvent As System.Threading.ManualResetEvent
     Private targetAddress As IPAddress
     Private identifier As Int16
     Private remoteEndPoint As EndPoint 'End point create just before beginning the WSA get data from the connected socket
