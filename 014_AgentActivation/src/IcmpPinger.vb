@@ -132,9 +132,10 @@ Public Class IcmpPinger
             Return NoResult
         Else
             With result
-                .Status = BitConverter.ToInt16(state.Buffer, 19)
+                ' Byte 20 is the first ICMP byte (the type) when the IPv4 header carries no
+                ' options; an echo reply is type 0, which is StatusSuccess.
+                .Status = state.Buffer(20)
 
-                ' Byte 20 is the first ICMP byte when the IPv4 header carries no options.
                 Select Case state.Buffer(20) 'get icmp code
 
                     Case 0
@@ -207,11 +208,12 @@ Public Class IcmpPinger
             If state.IsTimedOut = False Then
                 state.MessageLength = state.ClientSocket.EndReceiveFrom(ar, state.RemoteEndPoint)
 
-                ' A raw socket receives every ICMP packet that reaches the host. A reply with
-                ' another identifier is skipped and the receive is started again.
+                ' A raw socket receives every ICMP packet that reaches the host, and a ping of
+                ' this host also gets its own echo request. A request, or a reply with another
+                ' identifier, is skipped and the receive is started again.
                 If state.MessageLength > 0 Then
                     'Check the icmp packet gets returned to the correct process.
-                    If identifier = BitConverter.ToInt16(state.Buffer, 24) Then
+                    If identifier = BitConverter.ToInt16(state.Buffer, 24) AndAlso state.Buffer(20) <> IcmpEchoRequest Then
                         state.ReceivedTime = receivedTime
                         ReplyEvent.Set()
                     Else

@@ -110,12 +110,13 @@ Public Class AgentActivationTests
         Assert.Equal({"10.0.0.9-10.0.0.1", "300.1.1.1"}, result.RawLines.ToArray())
     End Sub
 
-    ''' <summary>One pinger answers a second ping of this machine as it did the first.</summary>
+    ''' <summary>One pinger answers a second ping of this machine as it did the first, and the reply counts as success.</summary>
     <Fact>
     Public Sub PingerPingsMoreThanOnce()
         Dim pinger As New IcmpPinger(4242)
         Assert.NotEqual(-1, pinger.PingAddress("127.0.0.1", 32, 2000))
         Assert.NotEqual(-1, pinger.PingAddress("127.0.0.1", 32, 2000))
+        Assert.Equal(CInt(IcmpPinger.StatusSuccess), pinger.GetResult().Status)
     End Sub
 
     ''' <summary>An ini file read, changed and saved reads back with the change and leaves no temporary files.</summary>
