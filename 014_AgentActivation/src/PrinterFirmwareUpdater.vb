@@ -11,6 +11,7 @@ Partial Public Class PrinterFirmwareUpdater
         Success
         Failure
         Unknown
+        Skipped
     End Enum
 
 #End Region
@@ -169,17 +170,18 @@ Partial Public Class PrinterFirmwareUpdater
         For Each entry As KeyValuePair(Of String, String) In vendorUrls
             If Not String.IsNullOrEmpty(entry.Key.Trim) Then
                 Try
-                    Dim localPath As String = AppPaths.GetDataDirectory() + "\" + IO.Path.GetFileName(entry.Value.Trim())
+                    ' Each vendor's file keeps its own name in a folder of its own, and is
+                    ' downloaded each time, so no vendor or later update gets an older file.
+                    Dim vendorFolder As String = AppPaths.GetDataDirectory() + "\" + entry.Key.Trim() + "\"
+                    Dim localPath As String = vendorFolder + IO.Path.GetFileName(entry.Value.Trim())
                     downloadedFiles.Add(entry.Key.Trim(), localPath)
-                    If Not IO.File.Exists(localPath) Then
-                        If Not IO.Directory.Exists(AppPaths.GetDataDirectory() + "\") Then
-                            System.IO.Directory.CreateDirectory(AppPaths.GetDataDirectory() + "\")
-                        End If
-
-                        Dim web As New System.Net.WebClient()
-                        web.Proxy = ProxyFactory.GetWebProxy(entry.Value.Trim(), proxySettings)
-                        web.DownloadFile(entry.Value.Trim(), localPath)
+                    If Not IO.Directory.Exists(vendorFolder) Then
+                        System.IO.Directory.CreateDirectory(vendorFolder)
                     End If
+
+                    Dim web As New System.Net.WebClient()
+                    web.Proxy = ProxyFactory.GetWebProxy(entry.Value.Trim(), proxySettings)
+                    web.DownloadFile(entry.Value.Trim(), localPath)
 
                 Catch ex As Exception
                     logger.LogError(ResourceStrings.GetResourceString(334), New Object() {entry.Value.Trim()})

@@ -7,13 +7,34 @@ Imports Agent.Activation
 Public Class FirmwareUpdateTests
 
     ''' <summary>
-    ''' An HP firmware file is uploaded over FTP (port 21) to the printer, here an FTP responder on
-    ''' this machine that keeps the file it is sent.
+    ''' An HP firmware file is downloaded, though an older file of its name lies in the data folder,
+    ''' and uploaded over FTP (port 21) to the printer, here an FTP responder on this machine that
+    ''' keeps the file it is sent. Another vendor's file of the same name is kept apart, and that
+    ''' vendor, which has no way to this printer, is skipped.
     ''' </summary>
     <Fact>
     Public Sub HpFirmwareIsUploadedOverFtp()
         Dim firmware As Byte() = {1, 2, 3, 4, 5}
-        File.WriteAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "hp-test.glf"), firmware)
+        File.WriteAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "firmware.glf"), {9, 9})
+        Dim probe As New TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim web As String = "http://127.0.0.1:" & CType(probe.LocalEndpoint, IPEndPoint).Port & "/"
+        probe.Stop()
+        Dim server As New HttpListener()
+        server.Prefixes.Add(web)
+        server.Start()
+        Dim files As New Thread(Sub()
+                                    Try
+                                        While server.IsListening
+                                            Dim context As HttpListenerContext = server.GetContext()
+                                            Dim body As Byte() = If(context.Request.Url.AbsolutePath.StartsWith("/hp/"), firmware, New Byte() {7, 7, 7})
+                                            context.Response.OutputStream.Write(body, 0, body.Length)
+                                            context.Response.Close()
+                                        End While
+                                    Catch
+                                    End Try
+                                End Sub) With {.IsBackground = True}
+        files.Start()
         Dim received As New MemoryStream()
         Dim listener As New TcpListener(IPAddress.Loopback, 21)
         listener.Start()
@@ -21,12 +42,13 @@ Public Class FirmwareUpdateTests
         printer.Start()
         Try
             Dim updater As New PrinterFirmwareUpdater("FTP", "", IPAddress.Loopback, New Dictionary(Of String, String) From {{"HP", ""}},
-                New Dictionary(Of String, String) From {{"HP", "http://127.0.0.1/hp-test.glf"}}, Nothing)
-            Assert.Equal({PrinterFirmwareUpdater.UpdateResult.Success}, updater.GetResults())
+                New Dictionary(Of String, String) From {{"HP", web & "hp/firmware.glf"}, {"XEROX", web & "xerox/firmware.glf"}}, Nothing)
+            Assert.Equal({PrinterFirmwareUpdater.UpdateResult.Success, PrinterFirmwareUpdater.UpdateResult.Skipped}, updater.GetResults())
             Assert.True(printer.Join(5000))
             Assert.Equal(firmware, received.ToArray())
         Finally
             listener.Stop()
+            server.Stop()
         End Try
     End Sub
 
