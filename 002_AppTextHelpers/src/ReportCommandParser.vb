@@ -270,17 +270,16 @@ Public Class ReportCommandParser
 
                     End If
 
-                    ' Size counts the bytes after the length field. Once it reaches zero, a Busy
-                    ' frame restarts at Start with this same byte, so that byte is tested as a
-                    ' possible start byte. A frame without Busy keeps parsing past its declared
-                    ' size.
+                    ' Size counts the bytes after the length field. Once it reaches zero, the
+                    ' frame is over and parsing restarts at Start with this same byte, so that
+                    ' byte is tested as a possible start byte.
                     If .Remaining IsNot Nothing Then
 
                         If .Remaining > 0 Then
 
                             .Remaining -= 1
 
-                        ElseIf .Flags.Contains(StatusFlag.Busy) Then
+                        Else
 
                             .Remaining = Nothing
                             _step = ParseStep.Start

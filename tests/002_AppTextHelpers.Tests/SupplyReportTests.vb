@@ -5,11 +5,19 @@ Public Class SupplyReportTests
 
     ''' <summary>
     ''' A report as the printer sends it: a busy frame holding the report header (command 0x5C,
-    ''' report 0x83, version), then a ready frame whose bytes after the flags are the report text.
+    ''' report 0x83, version), then ready frames whose bytes after the flags are the report text.
     ''' </summary>
     Private Shared Function Report(ByVal text As String) As String
-        Dim header As Byte() = {&HA5, 0, 5, &H20, 0, &H5C, &H83, 1, &HA5, 0, 1, &H4, 0}
-        Return Encoding.GetEncoding(1252).GetString(header) & text
+        Dim header As Byte() = {&HA5, 0, 5, &H20, 0, &H5C, &H83, 1}
+        Dim frames As New StringBuilder(Encoding.GetEncoding(1252).GetString(header))
+        ' A frame's size counts the flags, the byte after them and its text. Each frame holds at
+        ' most seven characters, so its size stays under 10 and its hex digits read the same
+        ' without the string table's number prefix.
+        For start As Integer = 0 To text.Length - 1 Step 7
+            Dim part As String = text.Substring(start, Math.Min(7, text.Length - start))
+            frames.Append(Encoding.GetEncoding(1252).GetString(New Byte() {&HA5, 0, CByte(part.Length + 2), &H4, 0})).Append(part)
+        Next
+        Return frames.ToString()
     End Function
 
     <Fact>
