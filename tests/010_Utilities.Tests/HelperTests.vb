@@ -62,4 +62,16 @@ Public Class HelperTests
         Assert.Equal(New Byte() {65, 63}, New TableEncoding().GetBytes("A" & ChrW(8364)))
     End Sub
 
+    ''' <summary>A fraction is written as JSON wants it, with a point, also where the culture writes a comma.</summary>
+    <Fact>
+    Public Sub JsonFractionHasAPoint()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Equal("1.5", New JsonNumber(1.5D).ToString())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
 End Class

@@ -110,12 +110,12 @@ Public Class JsonNumber
     Public Overrides Function ToString() As String Implements ITextSerializable.ToString
 
         ' Whole values print without a fractional part, so 42.0 becomes "42". CLng throws
-        ' OverflowException when a whole value lies outside the Long range. Other values use
-        ' Decimal.ToString, which follows the current culture.
+        ' OverflowException when a whole value lies outside the Long range. Other values are
+        ' written with the invariant culture, so the decimal separator is always a point.
         If Math.Floor(Value) = Value Then
             Return CStr(CLng(Math.Floor(Value)))
         Else
-            Return Value.ToString()
+            Return Value.ToString(Globalization.CultureInfo.InvariantCulture)
         End If
 
     End Function
