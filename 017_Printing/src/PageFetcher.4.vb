@@ -379,10 +379,9 @@ Partial Public Class PageFetcher
 
                     'splits up all passed variables
                     mPassedVariables = Split(definition, ",", -1, CompareMethod.Binary)
-                    ' Dropping the last split piece also drops the final parameter along with ")
-                    ' {". For "function f(a, b, c) {" the kept items are "(a" and " b". With no
-                    ' comma the array becomes empty.
-                    ReDim Preserve mPassedVariables(UBound(mPassedVariables) - 1)
+                    ' The last split piece is cut at its ")", so the final parameter is kept
+                    ' without ") {". For "function f(a, b, c) {" the items are "(a", " b" and " c".
+                    mPassedVariables(UBound(mPassedVariables)) = Split(mPassedVariables(UBound(mPassedVariables)), ")")(0)
 
                     'putts the items we need into another array
                     For itemNumber = 1 To Len(indexList) - Len(Replace(indexList, ",", "", 1, -1, CompareMethod.Binary)) + 1

@@ -62,4 +62,10 @@ Public Class RuleTests
         Assert.True(item.IsCanceled)
     End Sub
 
+    ''' <summary>A function's last parameter can be picked.</summary>
+    <Fact>
+    Public Sub SelectListItems_PicksTheLastParameter()
+        Assert.Equal(" c,", New PageFetcher(0).SelectListItems("function f(a, b, c) {", "3"))
+    End Sub
+
 End Class
