@@ -16,25 +16,11 @@ Public Class FirmwareUpdateTests
     Public Sub HpFirmwareIsUploadedOverFtp()
         Dim firmware As Byte() = {1, 2, 3, 4, 5}
         File.WriteAllBytes(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "firmware.glf"), {9, 9})
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Dim web As String = "http://127.0.0.1:" & CType(probe.LocalEndpoint, IPEndPoint).Port & "/"
-        probe.Stop()
-        Dim server As New HttpListener()
-        server.Prefixes.Add(web)
-        server.Start()
-        Dim files As New Thread(Sub()
-                                    Try
-                                        While server.IsListening
-                                            Dim context As HttpListenerContext = server.GetContext()
-                                            Dim body As Byte() = If(context.Request.Url.AbsolutePath.StartsWith("/hp/"), firmware, New Byte() {7, 7, 7})
-                                            context.Response.OutputStream.Write(body, 0, body.Length)
-                                            context.Response.Close()
-                                        End While
-                                    Catch
-                                    End Try
-                                End Sub) With {.IsBackground = True}
-        files.Start()
+        Dim source As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "firmware-source")
+        Directory.CreateDirectory(Path.Combine(source, "hp"))
+        Directory.CreateDirectory(Path.Combine(source, "xerox"))
+        File.WriteAllBytes(Path.Combine(source, "hp", "firmware.glf"), firmware)
+        File.WriteAllBytes(Path.Combine(source, "xerox", "firmware.glf"), {7, 7, 7})
         Dim received As New MemoryStream()
         Dim listener As New TcpListener(IPAddress.Loopback, 21)
         listener.Start()
@@ -42,13 +28,12 @@ Public Class FirmwareUpdateTests
         printer.Start()
         Try
             Dim updater As New PrinterFirmwareUpdater("FTP", "", IPAddress.Loopback, New Dictionary(Of String, String) From {{"HP", ""}},
-                New Dictionary(Of String, String) From {{"HP", web & "hp/firmware.glf"}, {"XEROX", web & "xerox/firmware.glf"}}, Nothing)
+                New Dictionary(Of String, String) From {{"HP", New Uri(Path.Combine(source, "hp", "firmware.glf")).AbsoluteUri}, {"XEROX", New Uri(Path.Combine(source, "xerox", "firmware.glf")).AbsoluteUri}}, Nothing)
             Assert.Equal({PrinterFirmwareUpdater.UpdateResult.Success, PrinterFirmwareUpdater.UpdateResult.Skipped}, updater.GetResults())
             Assert.True(printer.Join(5000))
             Assert.Equal(firmware, received.ToArray())
         Finally
             listener.Stop()
-            server.Stop()
         End Try
     End Sub
 
